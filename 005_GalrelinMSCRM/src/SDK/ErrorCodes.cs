@@ -1,0 +1,7 @@
+namespace Galrelin.MSCRM.SDK
+{
+    public sealed partial class ErrorCodes
+    {
+        private ErrorCodes() { }
+    }
+}

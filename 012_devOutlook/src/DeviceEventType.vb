@@ -1,0 +1,23 @@
+Public Class DeviceEventType
+    Public Const Ready As String = "READY"
+    Public Const NotReady As String = "NOTREADY"
+    Public Const StateUpdate As String = "STATEUPDATE"
+    Public Const MessageUpdate As String = "MESSAGEUPDATE"
+    Public Const MessageRemove As String = "MESSAGEREMOVE"
+    Public Const ConnectionUpdate As String = "CONNECTIONUPDATE"
+    Public Const ConnectionRemove As String = "CONNECTIONREMOVE"
+    Public Const ConnectionComplete As String = "CONNECTIONCOMPLETE"
+    Public Const ContactUpdate As String = "CONTACTUPDATE"
+    Public Const ContactRemove As String = "CONTACTREMOVE"
+    Public Const PeerRequest As String = "PEERREQUEST"
+    Public Const PeerAccept As String = "PEERACCEPT"
+    Public Const PeerReject As String = "PEERREJECT"
+    Public Const PeerUpdate As String = "PEERUPDATE"
+    Public Const PeerRemove As String = "PEERREMOVE"
+    Public Const MeetingUpdate As String = "MEETINGUPDATE"
+    Public Const MeetingRemove As String = "MEETINGREMOVE"
+    Public Const AccountUpdate As String = "ACCOUNTUPDATE"
+
+    Public Const [Error] As String = "ERROR"
+    Public Const [Private] As String = "PRIVATE"
+End Class

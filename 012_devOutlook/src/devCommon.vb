@@ -1,0 +1,6 @@
+Imports UCClient.dbApp
+
+Module devCommon
+    Public ConfigTemp As UCClient.dbPacket = Nothing
+
+End Module

@@ -1,0 +1,6 @@
+Imports UCClient
+
+Friend Module devCommon
+    Public ConfigTemp As dbPacket = Nothing
+
+End Module
