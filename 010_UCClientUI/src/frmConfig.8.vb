@@ -149,7 +149,7 @@ as_if:
                 If xDialog Is Nothing Then Exit Sub
                 xDialog.SetProperty("Translation", gTranslate)
                 xDialog.SetProperty("Branding", libBranding.Branding)
-                xResult = xDialog.Configure
+                xResult = xDialog.Configure(Nothing)
                 If xResult.Success Then
                     iRow = grdSocial.Rows.Add(My.Resources.Blank1)
                     xResult.Packet.Value("Id") = GetGuid()

@@ -19,7 +19,7 @@ Public Class Device
 
 #Region " Errors "
 
-    Public Function Install() As UCClient.dbResult Implements UCClient.Interfaces.IDevice.Install
+    Public Function Install() As UCClient.dbResult
         On Error GoTo L0
 
         Return New UCClient.dbResult("SUCCESS")
@@ -316,7 +316,7 @@ L0:
         Resume Next
     End Sub
 
-    Public Function CacheRecord() As UCClient.dbResult
+    Public Function CacheRecord() As UCClient.dbResult Implements UCClient.Interfaces.IDeviceContacts.CacheRecord
         If CheckClient() = False Then Return New UCClient.dbResult("FAILURE", "NOSESSION")
         Return New UCClient.dbResult(m_DeviceSrv.CacheRecord())
     End Function
@@ -394,7 +394,7 @@ L0:
     Public Function Delete(ByVal sType As String, ByVal sEntityId As String) As UCClient.dbResult Implements UCClient.Interfaces.IDevice.Delete
         Return New UCClient.dbResult("FAILURE", "COMMANDNOTSUPPORTED")
     End Function
-    Public Function GetActions(ByVal oEntity As UCClient.dbPacket, ByVal sEntityType As String) As UCClient.dbPacket Implements UCClient.Interfaces.IDevice.GetActions
+    Public Function GetActions(ByVal oEntity As UCClient.dbPacket, ByVal sEntityType As String) As UCClient.dbPacket
         Return New UCClient.dbPacket("Actions")
     End Function
 
@@ -416,7 +416,7 @@ L0:
         Common.DealError(Err.Description & "  @  devOutlook.GetPicture")
         Resume Next
     End Function
-    Public Function Save(ByVal sType As String, ByVal sEntityId As String, ByVal xValues As UCClient.dbPacket) As UCClient.dbResult Implements UCClient.Interfaces.IDevice.Save
+    Public Function Save(ByVal sType As String, ByVal sEntityId As String, ByVal xValues As UCClient.dbPacket) As UCClient.dbResult Implements UCClient.Interfaces.IDeviceMessaging.Save
         Return New UCClient.dbResult("FAILURE", "COMMANDNOTSUPPORTED")
     End Function
 
@@ -436,7 +436,7 @@ L0:
 
 #Region " Capabilities "
 
-    Public Function ValidateDestination(ByVal sDestination As String, ByVal bStyleOnly As Boolean) As UCClient.Interfaces.ValidationResult Implements UCClient.Interfaces.IDeviceMessaging.ValidateDestination
+    Public Function ValidateDestination(ByVal sDestination As String, ByVal bStyleOnly As Boolean) As UCClient.Interfaces.ValidationResult Implements UCClient.Interfaces.IDeviceMessaging.ValidateDestination, UCClient.Interfaces.IDeviceContacts.ValidateDestination
         On Error GoTo L0
 
         If IsFalse(m_Config.Value("SendEmail")) Then Return Interfaces.ValidationResult.vrNoCapability
