@@ -190,10 +190,16 @@ namespace UCServer
             try
             {
                 var s = client.GetStream();
-                XElement p;
-                while ((p = Wire.Read(s)) != null) store.Handle(this, p);
+                while (true)
+                {
+                    XElement p;
+                    try { p = Wire.Read(s); }
+                    catch (System.Xml.XmlException ex) { Program.Log("#" + No + " frame skipped, not XML: " + ex.Message); continue; }
+                    if (p == null) break;
+                    store.Handle(this, p);
+                }
             }
-            catch (Exception ex) when (ex is IOException || ex is System.Xml.XmlException || ex is SocketException || ex is ObjectDisposedException)
+            catch (Exception ex) when (ex is IOException || ex is SocketException || ex is ObjectDisposedException)
             {
                 Program.Log("#" + No + " " + ex.Message);
             }

@@ -172,7 +172,6 @@ namespace UCServer
             return cur;
         }
 
-        #region Change tracking and monitors
         XElement Insert(string table, XElement row)
         {
             if (X.Str(row, "Id") == "") row.AddFirst(new XElement("Id", X.NewId()));
@@ -226,9 +225,7 @@ namespace UCServer
         {
             lock (sync) { connections.Remove(c); c.Monitors.Clear(); }
         }
-        #endregion
 
-        #region Requests
         public void Handle(Connection c, XElement p)
         {
             string cmd = X.Str(p, "Command"), entity = X.Str(p, "Entity"), rid = X.Str(p, "RequestId");
@@ -244,8 +241,9 @@ namespace UCServer
                 catch (UCException ex) { reply = Response(rid, "FAILURE", ex.Code, ex.Message, null); }
                 catch (Exception ex) { reply = Response(rid, "FAILURE", "ERROR", ex.GetType().Name + ": " + ex.Message, null); }
                 finally { touchedDevices.Clear(); }
-                Program.Log("#" + c.No + " " + cmd + " " + entity + " " + (X.Str(p, "CommandName") + " ").TrimStart()
-                    + "-> " + X.Str(reply, "Result") + " " + X.Str(reply, "ErrorCode") + " " + X.Str(reply, "ErrorText"));
+                string code = X.Str(reply, "ErrorCode");
+                Program.Log("#" + c.No + " " + string.Join(" ", new[] { cmd, entity, X.Str(p, "CommandName") }.Where(s => s != ""))
+                    + " -> " + X.Str(reply, "Result") + (code == "" ? "" : " " + code + ": " + X.Str(reply, "ErrorText")));
                 if (rid != "" && !X.Eq(rid, "IGNORE")) c.Send(reply);
                 foreach (var (to, packet) in outbox) to.Send(packet);
                 outbox.Clear();
@@ -268,9 +266,8 @@ namespace UCServer
                 case "DBCREATE": return DbCreate(table, X.Child(p, "Values"));
                 case "DBDELETE": return DbDelete(table, X.Child(p, "Filter"));
                 case "DBMONITOR": return DbMonitor(c, table, p);
-                case "DBMONITOREND":
-                    if (!c.Monitors.Remove(X.Str(p, "MonitorId"))) throw Fail("NOENTITY", "No monitor " + X.Str(p, "MonitorId"));
-                    return null;
+                case "DBMONITOREND": // SUCCESS even for an unknown id (devUC ends UC-RING that it never started)
+                    return new object[] { new XElement("RowsAffected", c.Monitors.Remove(X.Str(p, "MonitorId")) ? 1 : 0) };
                 case "DBCOMMAND":
                     return Command(c, X.Str(p, "CommandName"), table, X.Child(p, "Packet") ?? new XElement("Packet"));
                 case "": throw Fail("MISSINGPARAMETER", "No Command");
@@ -362,9 +359,7 @@ namespace UCServer
                     outbox.Add((c, MonitorPacket(m, "INITIAL", r)));
             return null;
         }
-        #endregion
 
-        #region Filters, fields, sorts
         static bool IsSpecialKey(string n) => IgnoredKeys.Any(k => X.Eq(k, n)) || X.Eq(n, "Condition.Or") || X.Eq(n, "CompanyWord");
 
         /// <summary>Children are field=value conditions, ANDed; repeated names are ORed; a
@@ -412,7 +407,8 @@ namespace UCServer
             text = text.Trim();
             if (text == "") return true;
             var values = row.Descendants().Where(d => !d.HasElements).Select(d => d.Value).ToList();
-            string digits = X.Digits(text);
+            // Leading zeros dropped, so 01632 960123 finds +44 1632 960123.
+            string digits = X.Digits(text).TrimStart('0');
             if (digits.Length >= 3 && !text.Any(char.IsLetter) && values.Any(v => X.Digits(v).Contains(digits))) return true;
             return text.Split((char[])null, StringSplitOptions.RemoveEmptyEntries)
                        .All(w => values.Any(v => v.IndexOf(w, StringComparison.OrdinalIgnoreCase) >= 0));
@@ -451,7 +447,7 @@ namespace UCServer
                 if (target.Length == 0) foreach (var c in node.Elements().ToList()) X.MergeInto(o, c);
                 else Put(o, target, node);
             }
-            X.Child(o, "Password")?.Remove();
+            o.Descendants().Where(d => X.Eq(X.N(d), "Password")).Remove();
             return o;
         }
 
@@ -493,6 +489,5 @@ namespace UCServer
         }
 
         static bool LooksLikeDate(string s) => s.Length >= 8 && s.IndexOfAny(new[] { '-', '/', ':' }) > 0;
-        #endregion
     }
 }
