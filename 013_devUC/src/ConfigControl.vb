@@ -25,7 +25,7 @@ EndSub:
         Dim encoder As New System.Text.UnicodeEncoding
         Dim msg As [Byte]() = encoder.GetBytes("<packet><command>FindServer</command></packet>")
 
-        udp.Send(msg, msg.Length, "255.255.255.255", 21059)
+        udp.Send(msg, msg.Length, GetSetting("Machine\DiscoveryAddress", "127.0.0.1"), 21059)
 
         ThreadPool.QueueUserWorkItem(AddressOf Udp_Async, Nothing)
 

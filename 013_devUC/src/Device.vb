@@ -79,7 +79,7 @@ Public Class Device : Implements UCClient.Interfaces.IDevice, UCClient.Interface
     End Get
   End Property
 
-  Public Function GetConnection(ByVal ConnectionId As String) As Connection Implements UCClient.Interfaces.IDeviceTelephony.GetConnection
+  Public Function GetConnection(ByVal ConnectionId As String) As UCClient.dbPacket Implements UCClient.Interfaces.IDeviceTelephony.GetConnection
     GetConnection = GetConnection(ConnectionId, "")
   End Function
 
@@ -150,7 +150,7 @@ Error_Handler:
     Resume Next
   End Function
 
-  Public Function GetConnection(ByRef iIndex As Integer) As Connection Implements UCClient.Interfaces.IDeviceTelephony.GetConnection
+  Public Function GetConnection(ByRef iIndex As Integer) As UCClient.dbPacket Implements UCClient.Interfaces.IDeviceTelephony.GetConnection
     On Error GoTo Error_Handler
     Dim iSeq As Integer
     Dim oConnection As Connection
@@ -1620,7 +1620,7 @@ UC_CONN:
           PostEvent("MESSAGEREMOVE", xPacket)
         Else
           Select Case UCase(xPacket.Value("Values\ClassType").ToString)
-            Case "MP"
+            Case "MR"
               xPacket.Value("Values\Message") = xPacket.Value("Values\Body")
               PostEvent("PEERREQUEST", xPacket.SubPacket("Values"))
             Case "MA"
@@ -1649,7 +1649,7 @@ Error_Handler:
     'Get home state description
     On Error GoTo Error_Handler
     If InStr(sChanges, "State", vbTextCompare) Then PostStateEvent(CStr(m_Device.Value("State")))
-    PostEvent("Update", m_Device)
+    PostEvent("ACCOUNTUPDATE", m_Device.Clone)
     Exit Sub
 Error_Handler:
     DealError(Err.Description & " @ m_Device_Updated")
@@ -1972,7 +1972,7 @@ Error_Handler:
   End Function
 #End Region
 
-  Public Function GetConnectionId(ByVal sState As String) As String
+  Public Function GetConnectionId(ByVal sState As String) As String Implements UCClient.Interfaces.IDeviceTelephony.GetConnectionId
     On Error GoTo Error_Handler
 
     'GetPartyByValue + GetParty basic function
@@ -2099,7 +2099,7 @@ Error_Handler:
         TransferComplete(sHeldId, sConnId)
       Case "CANCEL"
         TransferCancel(sHeldId, sConnId)
-      Case "SENDDTMF"
+      Case "SENDDTMF", "SENDDIGITS"
         SendDTMF(sConnId, sDestination)
       Case "RECORDSUSPEND"
         RecordSuspend(sConnId)
