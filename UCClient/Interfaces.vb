@@ -18,8 +18,14 @@ Namespace Interfaces
         Ok = vrValid
     End Enum
 
+    ''' <summary>A part whose properties can be set by name.</summary>
+    Public Interface IComponent
+        Sub SetProperty(ByVal sProperty As String, ByVal value As Object)
+    End Interface
+
     ''' <summary>An account device that the program loads: a telephony, messaging or contacts source.</summary>
     Public Interface IDevice
+        Inherits IComponent
         Event DeviceEvent(ByVal xPacket As dbPacket)
         Event PendingEvent(ByVal Result As dbResult)
         Property Id() As String
@@ -30,7 +36,6 @@ Namespace Interfaces
         Function Unload() As dbResult
         Function Configure(ByVal Config As dbPacket) As dbResult
         Function GetProperty(ByVal sProperty As String) As Object
-        Sub SetProperty(ByVal sProperty As String, ByVal value As Object)
         Function GetPicture(ByVal sPicture As String, ByVal sState As String) As Image
         Function GetPicture(ByVal sPicture As String) As Image
         Function Search(ByVal sType As String, ByVal Filter As dbPacket) As dbResult
