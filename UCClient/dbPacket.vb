@@ -158,12 +158,16 @@ Public Class dbPacket
         End Get
     End Property
 
-    ''' <summary>Adds a child even when one of that name exists (an OR list in a filter).</summary>
+    ''' <summary>Adds a child even when one of that name exists (an OR list in a filter); a path
+    ''' adds it under its parents, created when missing ("Unique\ThreadMessageId").</summary>
     Public Sub Add(ByVal sName As String, ByVal oValue As Object)
         If m_Element Is Nothing Then Return
-        Dim oChild As XmlElement = m_Element.OwnerDocument.CreateElement(EncodeName(sName))
+        Dim sParent As String = ParentPath(sName)
+        Dim oParent As XmlElement = If(sParent = "", m_Element, FindElement(sParent, True))
+        If oParent Is Nothing Then Return
+        Dim oChild As XmlElement = m_Element.OwnerDocument.CreateElement(EncodeName(LastName(sName)))
         oChild.InnerText = If(TypeOf oValue Is Boolean, If(CBool(oValue), "1", "0"), CStr(oValue))
-        m_Element.AppendChild(oChild)
+        oParent.AppendChild(oChild)
     End Sub
 
     ''' <summary>Adds the children of a list "Name=Value,Name2=Value2"; "||" stands for a comma.

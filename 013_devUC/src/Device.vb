@@ -960,9 +960,9 @@ Error_Handler:
         xCap.Value("Page1\Name") = "Configuration"
         Return xCap
       Case "CONFIGURATION1"
-        Return New ConfigControl
+        Return New ConfigControl With {.m_Device = Me}
       Case "CONFIGURATIONCONTROL"
-        Return New ConfigControl
+        Return New ConfigControl With {.m_Device = Me}
       Case "SETTINGS"
         xPacket = New UCClient.dbPacket("Settings")
         xPacket.Append(New UCClient.dbPacket("Input", "L=30||40||-70||20,Label=Number:,Name=Device,Value=" & m_Config.Value("Device")))

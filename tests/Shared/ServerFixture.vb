@@ -6,13 +6,18 @@ Public Class ServerFixture
     Private ReadOnly m_Process As Process
 
     Public Sub New()
+        Me.New(0)
+    End Sub
+
+    ''' <summary>A stand-in that answers FindServer on that UDP port (0: a free one).</summary>
+    Friend Sub New(ByVal iUdpPort As Integer)
         Dim oListener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         oListener.Start()
         Port = CType(oListener.LocalEndpoint, Net.IPEndPoint).Port
         oListener.Stop()
         Dim sRoot As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", ".."))
         Dim sServer As String = Path.Combine(sRoot, "stubs", "UCServer")
-        m_Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --quiet --port {1} --udp 0 --data ""{2}""", Path.Combine(sServer, "bin", "UCServer.exe"), Port, Path.Combine(sServer, "data.xml"))) With {.UseShellExecute = False})
+        m_Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --quiet --port {1} --udp {3} --data ""{2}""", Path.Combine(sServer, "bin", "UCServer.exe"), Port, Path.Combine(sServer, "data.xml"), iUdpPort)) With {.UseShellExecute = False})
         Dim dEnd As Date = Now.AddSeconds(20)
         Do
             Try
