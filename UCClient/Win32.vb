@@ -10,6 +10,30 @@ Public Module Win32
     Public Const SWP_NOMOVE As Integer = &H2
     Public Const SW_HIDE As Integer = 0
     Public Const SW_SHOWNORMAL As Integer = 1
+    Public Const WM_COPYDATA As Integer = &H4A
+
+    ''' <summary>The text another program sends a window with WM_COPYDATA.</summary>
+    Public Structure CopyData
+        Public dwData As IntPtr
+        Public cbData As Integer
+        Public lpData As IntPtr
+    End Structure
+
+    Public Structure Win32Rect
+        Public Left As Integer
+        Public Top As Integer
+        Public Right As Integer
+        Public Bottom As Integer
+    End Structure
+
+    Public Structure APPBARDATA
+        Public cbSize As Integer
+        Public hWnd As IntPtr
+        Public uCallbackMessage As Integer
+        Public uEdge As Integer
+        Public rc As Win32Rect
+        Public lParam As IntPtr
+    End Structure
 
     <DllImport("libX11.so.6")> Private Function XOpenDisplay(ByVal sName As IntPtr) As IntPtr
     End Function
@@ -91,5 +115,47 @@ Public Module Win32
             XFlush(m_Display)
         End SyncLock
         Return True
+    End Function
+
+    ''' <summary>Messages to windows (drag by the caption, keys to a list) are Windows' own: here they
+    ''' fail, and the callers' error handling reports it.</summary>
+    Public Function SendMessage(ByVal hWindow As IntPtr, ByVal iMessage As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
+        Throw New PlatformNotSupportedException("SendMessage &H" & Hex(iMessage) & " needs Windows")
+    End Function
+
+    Public Function SendMessage(ByVal hWindow As Integer, ByVal iMessage As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
+        Return SendMessage(New IntPtr(hWindow), iMessage, wParam, lParam)
+    End Function
+
+    Public Function ReleaseCapture() As Boolean
+        Return True
+    End Function
+
+    ''' <summary>No program file here holds Windows icons: none is found.</summary>
+    Public Function ExtractIcon(ByVal hInstance As IntPtr, ByVal sFile As String, ByVal iIndex As Integer) As IntPtr
+        Return IntPtr.Zero
+    End Function
+
+    Public Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
+        Return True
+    End Function
+
+    ''' <summary>The wave output volume is Windows' own mixer: here it fails, and the callers report it.</summary>
+    Public Function waveOutGetVolume(ByVal hDevice As Integer, ByRef iVolume As Integer) As Integer
+        Throw New PlatformNotSupportedException("waveOutGetVolume needs Windows")
+    End Function
+
+    Public Function waveOutSetVolume(ByVal hDevice As Integer, ByVal iVolume As Integer) As Integer
+        Throw New PlatformNotSupportedException("waveOutSetVolume needs Windows")
+    End Function
+
+    ''' <summary>A message number of the registered range for the name.</summary>
+    Public Function RegisterWindowMessage(ByVal sName As String) As UInteger
+        Return CUInt(&HC000 + (sName.GetHashCode() And &H3FFF))
+    End Function
+
+    ''' <summary>No desktop here docks application bars: the message is not handled (0).</summary>
+    Public Function SHAppBarMessage(ByVal iMessage As UInteger, ByRef oData As APPBARDATA) As UInteger
+        Return 0
     End Function
 End Module

@@ -1,6 +1,5 @@
 Imports System.Drawing
 Imports System.Windows.Forms
-Imports UCClient.Interfaces.IBranding
 
 Module libBranding
     Public Branding As UCClient.Interfaces.IBranding = Nothing

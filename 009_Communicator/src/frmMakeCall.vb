@@ -52,7 +52,7 @@ ResumeNext:
         Me.Text = QT("Send digits", False, "", "")
     End Select
 
-    Me.Show(basCommunicator.gfrmPhone)
+    Me.Show(ClientApp.gfrmPhone)
 
   End Sub
 

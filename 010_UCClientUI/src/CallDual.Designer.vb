@@ -25,7 +25,7 @@ Partial Class CallDual
 		Me.components = New System.ComponentModel.Container
 		Dim resources As New System.ComponentModel.ComponentResourceManager(GetType(CallDual))
 		Me.CallPanel1 = New System.Windows.Forms.Panel
-		Me.CallItem1 = New UCClientUI.CallItem
+		Me.CallItem1 = New Global.UCClientUI.CallItem
 		Me.lblShadow = New System.Windows.Forms.Label
 		Me.Caption = New System.Windows.Forms.Label
 		Me.calAction1 = New System.Windows.Forms.Label
@@ -186,7 +186,7 @@ Partial Class CallDual
 	Friend WithEvents Caption As System.Windows.Forms.Label
 	Friend WithEvents calAction1 As System.Windows.Forms.Label
 	Friend WithEvents calAction2 As System.Windows.Forms.Label
-	Friend WithEvents CallItem1 As UCClientUI.CallItem
+	Friend WithEvents CallItem1 As Global.UCClientUI.CallItem
 	Friend WithEvents calBack2 As System.Windows.Forms.Panel
 	Friend WithEvents calBack1 As System.Windows.Forms.Panel
 	Friend WithEvents Back As System.Windows.Forms.Panel

@@ -180,12 +180,9 @@ HandleError:
                     mnuItem = mnuTray.Items.Item(iPos)
                     mnuItem.Text = CType(xItem.Value("Text", UCClientUi.QT("(Enter search text or number to dial)", False, "", "")), String)
                     Canvas = Me.CreateGraphics
-                    Try
-                        mnuItem.AutoSize = False
-                        mnuItem.Width = Canvas.MeasureString(mnuItem.Text, mnuItem.Font, 1000).Width
-                    Finally
-                        If Canvas IsNot Nothing Then CType(Canvas, IDisposable).Dispose()
-                    End Try
+                    mnuItem.AutoSize = False
+                    mnuItem.Width = Canvas.MeasureString(mnuItem.Text, mnuItem.Font, 1000).Width
+                    If Canvas IsNot Nothing Then CType(Canvas, IDisposable).Dispose()
                     With CType(mnuItem, ToolStripTextBox)
                         AddHandler .Click, AddressOf mnuMakeCall_Click
                         AddHandler .GotFocus, AddressOf mnuMakeCall_GotFocus

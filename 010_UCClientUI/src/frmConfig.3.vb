@@ -12,7 +12,7 @@ Partial Public Class frmConfig
     Inherits System.Windows.Forms.Form
 
 #Region "Config Sections"
-    Public Sub ItemClick(ByVal sPage As String, ByVal itm As ctlItem)
+    Public Sub ItemClick(ByVal sPage As String, Optional ByVal itm As ctlItem = Nothing)
         On Error GoTo sub_error
 
         Dim Test As Object = UCase(Mid(sPage, InStr(sPage & ":", ":") + 1))
@@ -330,7 +330,7 @@ sub_error:
 
         On Error GoTo sub_error
 
-        Dim sText As New Text.StringBuilder
+        Dim sText As New System.Text.StringBuilder
         For Each r As DataGridViewRow In verGrid.Rows
             sText.AppendLine(r.Cells(1).Value & vbTab & r.Cells(2).Value & vbTab & r.Cells(3).Value)
         Next
@@ -350,7 +350,7 @@ sub_error:
 
         On Error GoTo sub_error
 
-        Dim sText As New Text.StringBuilder
+        Dim sText As New System.Text.StringBuilder
         For Each r As DataGridViewRow In logGrid.Rows
             sText.AppendLine(r.Cells(1).Value & vbTab & r.Cells(2).Value & vbTab & r.Cells(3).Value)
         Next

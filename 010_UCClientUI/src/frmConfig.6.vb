@@ -132,11 +132,11 @@ L1:
         Do
             found = False
             For Each ths As dbPacket In m_Config.SubPacket(m_DevMode & "\Devices").SubPackets
-                If UCase(Left(ths.Name, 3)) = "CRM" Then
+                If UCase(Strings.Left(ths.Name, 3)) = "CRM" Then
                     deviceConfigs.Remove(ths.Name)
                     found = True
                     Exit For
-                ElseIf UCase(Left(ths.Name, 6)) = "SOCIAL" Then
+                ElseIf UCase(Strings.Left(ths.Name, 6)) = "SOCIAL" Then
                     deviceConfigs.Remove(ths.Name)
                     found = True
                     Exit For
