@@ -341,7 +341,7 @@ HandleError:
                     Exit Sub
                 End If
             Next
-            RaiseAction("Dial(Destination=" & sender.TextBox.Text & ")", sender.tag)
+            RaiseAction("Dial(" & sender.TextBox.Text & ")", sender.tag)
             mnuTray.Hide()
         End If
         Exit Sub
@@ -850,6 +850,15 @@ HandleError:
 
     End Sub
 #End Region
+
+    ' Mono's drop-down takes Enter from the make-call box and closes as if an item was clicked,
+    ' with no KeyPress: the box's Enter is then handled here.
+    Private Sub mnuTray_Closing(ByVal sender As Object, ByVal e As ToolStripDropDownClosingEventArgs) Handles mnuTray.Closing
+        If e.CloseReason <> ToolStripDropDownCloseReason.ItemClicked Then Exit Sub
+        For Each oBox As ToolStripTextBox In mnuTray.Items.OfType(Of ToolStripTextBox)()
+            If oBox.Focused Then mnuMakeCall_KeyPress(oBox, New KeyPressEventArgs(Chr(13)))
+        Next
+    End Sub
 
     Private Sub mnuTray_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles mnuTray.Opening
         On Error GoTo HandleError

@@ -88,7 +88,7 @@ Error_Handler:
             If IsTrue(xDevice.Value("Disabled")) Then Continue For
             Dim sType As String = CStr(xDevice.Value("ShortName"))
             Dim sFile As String = CStr(xDevice.Value("Filename", Split(sType, ".")(0) & ".dll"))
-            Dim oDevice As IDevice = CType(CreateNetObjectFrom(Path.Combine(My.Application.Info.DirectoryPath, sFile), sType), IDevice)
+            Dim oDevice As IDevice = CType(CreateNetObjectFrom(Path.Combine(Path.GetDirectoryName(GetType(TrayMenu).Assembly.Location), sFile), sType), IDevice)
             If oDevice Is Nothing Then
                 DealError("No device " & sType & " in " & sFile & "  @  UCClientUi.LoadDevices")
                 Continue For
