@@ -37,11 +37,14 @@ Public Class ProgramFixture
         Return Check.dbGet(sEntity, New dbFilter(sFilter)).FirstEntity
     End Function
 
-    ''' <summary>Unloads the devices and lets the events under way reach the windows.</summary>
+    ''' <summary>Unloads the devices, lets the events under way reach the windows and takes the tray
+    ''' icons away, as Quit does before it ends the program.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         ClientApp.gDevice.Unload()
         UCClientUI.UCClientUi.gSession.Close()
         Wait(Function() False, 1)
+        basConnect.gTrayMenu.TrayIcon.Dispose()
+        basConnect.gTrayMenu.MessageIcon.Dispose()
         Check.Close()
         Server.Dispose()
     End Sub

@@ -1,0 +1,120 @@
+''' <summary>The tray's and the program's actions on the device, and what the device's events do.</summary>
+<Collection("Program")>
+Public Class ActionTests
+    Private ReadOnly m_Program As ProgramFixture
+
+    Public Sub New(ByVal oProgram As ProgramFixture)
+        m_Program = oProgram
+    End Sub
+
+    Private Function Wait(ByVal oCheck As Func(Of Boolean)) As Boolean
+        Return ProgramFixture.Wait(oCheck)
+    End Function
+
+    ''' <summary>A call from the device to an outside number, connected at once; its connection row.</summary>
+    Private Function ConnectedCall(ByVal sNumber As String) As dbPacket
+        basConnect.DoAction("Dial(" & sNumber & ")", New dbPacket())
+        Assert.True(Wait(Function() m_Program.Row("CONNECTION", "Number=" & sNumber & ",State=CONNECTED").Valid()))
+        Assert.True(Wait(Function() ClientApp.gDevice.ConnectedConnectionId <> ""))
+        Return m_Program.Row("CONNECTION", "Number=" & sNumber)
+    End Function
+
+    ''' <summary>Clicks an item of the tray menu's Availability group.</summary>
+    Private Sub ClickAvailability(ByVal sText As String)
+        Dim oGroup As ToolStripMenuItem = basConnect.gTrayMenu.TrayIcon.ContextMenuStrip.Items.OfType(Of ToolStripMenuItem)().First(Function(i) i.Text = "Availability")
+        oGroup.DropDownItems.OfType(Of ToolStripMenuItem)().First(Function(i) i.Text.Replace("&", "") = sText).PerformClick()
+    End Sub
+
+    <Fact()>
+    Public Sub Availability_FromTheTrayAndAsFourLetters_ReachesTheUser()
+        ClickAvailability("Meeting")
+        Assert.True(Wait(Function() CStr(m_Program.Row("USER", "LoginName=root").Value("UserState")) = "BUSY"))
+        basConnect.DoAction("SetProfile(Away)", New dbPacket())
+        Assert.True(Wait(Function() CStr(m_Program.Row("USER", "LoginName=root").Value("UserState")) = "AWAY"))
+        ClickAvailability("Available")
+        Assert.True(Wait(Function() CStr(m_Program.Row("USER", "LoginName=root").Value("UserState")) = "AVAILABLE"))
+    End Sub
+
+    <Fact()>
+    Public Sub CallActions_HoldUnholdRecordAndHangup_OnTheLiveCall()
+        Dim sId As String = ConnectedCall("5550101").Id
+        basConnect.DoAction("Hold", Nothing)
+        Assert.True(Wait(Function() CStr(m_Program.Row("CONNECTION", "Id=" & sId).Value("State")) = "HELD"))
+        basConnect.DoAction("Unhold", Nothing)
+        Assert.True(Wait(Function() CStr(m_Program.Row("CONNECTION", "Id=" & sId).Value("State")) = "CONNECTED"))
+        basConnect.DoAction("RecordSuspend", Nothing)
+        Assert.True(Wait(Function() CStr(m_Program.Row("CONNECTION", "Id=" & sId).Value("Recording")) = "SUSPENDED"))
+        basConnect.DoAction("RecordResume", Nothing)
+        Assert.True(Wait(Function() CStr(m_Program.Row("CONNECTION", "Id=" & sId).Value("Recording")) = "ACTIVE"))
+        basConnect.DoAction("Hangup", Nothing)
+        Assert.True(Wait(Function() Not m_Program.Row("CONNECTION", "Id=" & sId).Valid()))
+    End Sub
+
+    <Fact()>
+    Public Sub Ringing_ShowsThePhoneOnceRunsTheApplicationAndPreviews()
+        Dim sOut As String = Path.Combine(m_Program.Folder, "ringing.txt")
+        xUserSettings.Value("Interface\RingingAction") = "SHOWPHONEWINDOW"
+        xUserSettings.Value("Events\Applications\App1\Id") = "RINGING"
+        xUserSettings.Value("Events\Applications\App1\Application") = "/bin/sh"
+        xUserSettings.Value("Events\Applications\App1\Parameters") = "-c ""echo %Call\CallerContact\Tel% >> " & sOut & """"
+        ClientApp.gfrmPhone.Hide()
+
+        m_Program.Check.Send(New dbPacket("Packet", "Command=Ring,Entity=DEVICE,Destination=201,From=01632960123,RequestId=IGNORE"))
+        Assert.True(Wait(Function() ClientApp.gfrmPhone.Visible))
+        Assert.True(Wait(Function() File.Exists(sOut) AndAlso File.ReadAllText(sOut).Contains("01632960123")))
+        Assert.True(Wait(Function() Application.OpenForms.OfType(Of UCClientUI.frmPreview)().Any(Function(f) f.Visible)))
+        Assert.Contains("Ringing", basConnect.gTrayMenu.TrayIcon.Text)
+
+        ' The phone is hidden again: a second event of the same call does not show it a second time.
+        ClientApp.gfrmPhone.Hide()
+        basConnect.DoAction("Hold", Nothing)
+        Dim sId As String = ClientApp.gDevice.RingingConnectionId
+        ClientApp.gDevice.Answer(sId)
+        Assert.True(Wait(Function() CStr(m_Program.Row("CONNECTION", "Id=" & sId).Value("State")) = "CONNECTED"))
+        Assert.False(ClientApp.gfrmPhone.Visible)
+        Assert.Single(File.ReadAllLines(sOut))
+
+        ClientApp.gDevice.Hangup(sId)
+        Assert.True(Wait(Function() Not Application.OpenForms.OfType(Of UCClientUI.frmPreview)().Any(Function(f) f.Visible)))
+        xUserSettings.Remove("Events")
+        xUserSettings.Remove("Interface")
+    End Sub
+
+    <Fact()>
+    Public Sub ConnectionApi_WritesXmlTabAndTemplateFiles_DeletesThemAtTheEnd()
+        Dim sDir As String = Path.Combine(m_Program.Folder, "connapi") & "/"
+        Directory.CreateDirectory(sDir)
+        xMachineSettings.Value("ConnectionAPIDir") = sDir
+        For Each sCase As String In New String() {"XML|*|", "TXT|*|", "TXT|Tel=%Call\CalledContact\Tel%;State=%State%|Tel=5550102;State=CONNECTED"}
+            Dim sParts() As String = sCase.Split("|"c)
+            xMachineSettings.Value("ConnectionAPIMode") = sParts(0)
+            xMachineSettings.Value("ConnectionAPIFormat") = sParts(1)
+            ClientApp.gfrmSplash.InitConnectionApi()
+            Dim sId As String = ConnectedCall("5550102").Id
+            Dim sFile As String = sDir & "Connection-" & sId & "." & sParts(0)
+            Assert.True(Wait(Function() File.Exists(sFile) AndAlso File.ReadAllText(sFile).Contains("CONNECTED")))
+            Dim sText As String = File.ReadAllText(sFile)
+            Select Case sParts(0) & sParts(1)
+                Case "XML*" : Assert.Equal("CONNECTIONUPDATE", CStr(StringToPacket(sText).Value("Event")))
+                Case "TXT*" : Assert.Equal(sId, sText.Split(vbTab(0))(3))
+                Case Else : Assert.Equal(sParts(2), sText)
+            End Select
+            basConnect.DoAction("Hangup", Nothing)
+            Assert.True(Wait(Function() Not File.Exists(sFile)))
+        Next
+        xMachineSettings.Remove("ConnectionAPIMode")
+        ClientApp.gfrmSplash.InitConnectionApi()
+    End Sub
+
+    <Fact()>
+    Public Sub WindowPlace_SavedAndRestored()
+        basConnect.DoAction("Phone", Nothing)
+        Assert.True(Wait(Function() ClientApp.gfrmPhone.Visible))
+        ClientApp.gfrmPhone.Location = New Point(120, 140)
+        basConnect.SaveLocation(ClientApp.gfrmPhone)
+        ClientApp.gfrmPhone.Location = New Point(10, 10)
+        basConnect.RestoreLocation(ClientApp.gfrmPhone)
+        Assert.Equal(New Point(120, 140), ClientApp.gfrmPhone.Location)
+        ClientApp.gfrmPhone.Hide()
+    End Sub
+End Class
