@@ -172,6 +172,7 @@ failed:
 
             Dim Fields As New dbFields(sF)
             Fields.Add("sp_Federation_Domain", "''")
+            Fields.Add("Mobile", "")
             m_Devices = gSession.dbGetEntities(sEntityType, Filter, Fields, True)
             If m_Devices IsNot Nothing Then
                 For Each Entity As dbPacket In m_Devices

@@ -41,6 +41,7 @@ Partial Public Class PresenceView2
 
         If m_Devices IsNot Nothing Then m_Devices.Dispose()
         m_Devices = Nothing
+        If IsDisposed Then m_Device = Nothing
 
         If m_ImageList1.Images.Count = 0 OrElse m_ImageList1.Tag & "" = "CUSTOM" Then
             m_ImageList1 = New System.Windows.Forms.ImageList
@@ -84,6 +85,8 @@ oops:
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
+        colState.Tag = "State" : colDirectionState.Tag = "DirectionState" : colUserState.Tag = "UserState" : colAgentState.Tag = "AgentState"
+        colDND.Tag = "DndState" : colForward.Tag = "ForwardState" : colMessageState.Tag = "MessageState"
 
     End Sub
 
@@ -190,6 +193,9 @@ oops:
             If IsTrue(xOther.Value("Privacy")) Then mnuHistory.Visible = False
         End If
         mnuSendSms.Tag = "SendSms"
+        mnuSendSms.Visible = mnuSendMsg.Available And Len(xOther.Value("Mobile")) > 0
+        tsProfile.Tag = "Profile"
+        tsProfile.Visible = UCase(xOther.Value("Type")) = "USER" And Not bTransfer
         mnuHistory.Tag = "History"
 
         ToolStripSeparator1.Visible = (m_FirstParty = False) And IsTrue(m_Caps.Value("Forward", "1")) And Not bTransfer

@@ -62,7 +62,7 @@ Partial Public Class PresenceView2
                 If pThisPacket Is Nothing Then Return
                 RaiseEvent DoAction("Message(,Destination=" & pThisPacket("Mobile") & ")", Nothing)
             Case "PROFILE"
-                Dim oConfig As Object
+                Dim oConfig As Object = New frmProfile
                 vResult = oConfig.AttemptConfigure(pThisPacket)
                 If vResult.Success Then
                     pWorkPacket.Value("UserState") = vResult.Value("UserState")

@@ -71,6 +71,8 @@ ErrorHandler:
     Public Delegate Sub ConfigurationChangedEventHandler(ByVal xConfig As dbPacket)
     Public Delegate Sub DoActionEventHandler(ByVal sAction As String, ByVal xValues As dbPacket)
     Private Delegate Sub Delegate_Devices_Added(ByVal sEntityId As String, ByVal EntityOrPeer As dbPacket)
+    Private Delegate Sub Delegate_Removed(ByVal sEntityId As String)
+    Private Delegate Sub Delegate_ListUpdated(ByVal sEntityId As String, ByVal Entity As dbPacket, ByVal sChanges As String)
     Private Delegate Sub Delegate_RingTimer_Tick(ByVal Quarter As Integer)
     Public Delegate Sub Delegate_SearchCalled(ByVal ConnId As String, ByVal sCalled As String)
     Public Delegate Sub ItemChangedEventHandler(ByVal sId As String, ByVal Item As ListViewItem)

@@ -20,8 +20,6 @@ Public Module UCClientUi
     Public ReadOnly RingTimer As New RingClock()
 
     Public Delegate Sub Delegate_PendingEvent(ByVal Result As dbResult)
-    Public Delegate Sub Delegate_Removed(ByVal sEntityId As String)
-    Public Delegate Sub Delegate_ListUpdated(ByVal sEntityId As String, ByVal Entity As dbPacket, ByVal sChanges As String)
 
     Public Enum SoundType
         Ringing
@@ -300,6 +298,12 @@ Public Class RingClock
             oHandlers = m_Handlers.ToArray()
         End SyncLock
         For Each oHandler As RingTimerTick In oHandlers
+            If TypeOf oHandler.Target Is Control AndAlso CType(oHandler.Target, Control).IsDisposed Then
+                SyncLock m_Handlers
+                    m_Handlers.Remove(oHandler)
+                End SyncLock
+                Continue For
+            End If
             Try
                 oHandler(m_Quarter)
             Catch ex As Exception
