@@ -87,7 +87,7 @@ ErrorHandler:
           Case "MESSAGE"
               Dim xChat As New frmChat
               ' A missing packet is replaced so the lookups below still work.
-              If xValues Is Nothing Then xValues = New UCClient.dbPacket()
+              If xValues Is Nothing Then xValues = New UCClient.dbPacket("Packet", "ShortName=" & UCClientUI.UCClientUi.GetParam(sAction, "Destination"))
 
               Select Case UCase(xValues.Value("Type", Nothing))
                 Case "DEVICE"
