@@ -434,6 +434,10 @@ HandleError:
         On Error GoTo HandleError
 
         Dim sWaitingCount As String
+        If Me.ParentForm IsNot Nothing AndAlso Me.ParentForm.InvokeRequired Then
+            Me.ParentForm.BeginInvoke(New Delegate_SetUserState(AddressOf ShowTrayIcon), New Object() {sState})
+            Exit Sub
+        End If
         If Len(sState) = 0 Then
             sState = m_Device.State
             sWaitingCount = CType(m_Device.GetProperty("MessageState"), String)
@@ -486,6 +490,10 @@ HandleError:
 
         On Error GoTo HandleError
 
+        If Me.ParentForm IsNot Nothing AndAlso Me.ParentForm.InvokeRequired Then
+            Me.ParentForm.BeginInvoke(New RingTimerTick(AddressOf RingTimer_Tick), New Object() {Quarter})
+            Exit Sub
+        End If
         If TrayIcon.Icon IsNot Nothing Then Win32.DestroyIcon(TrayIcon.Icon.Handle)
 
         If m_State = "RINGING" Then
