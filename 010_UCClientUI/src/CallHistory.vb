@@ -19,7 +19,7 @@ Public Class CallHistory
 
     Public Sub New()
         For Each sColumn As String In New String() {"Date", "Direction", "Number", "Name", "Duration"}
-            lvCalls.Columns.Add(sColumn, If(sColumn = "Name", 160, 90))
+            lvCalls.Columns.Add(sColumn, If(sColumn = "Name" Or sColumn = "Date", 130, 90))
         Next
         Navigation.Controls.Add(lblPage)
         Navigation.Controls.Add(btnPrevious)

@@ -36,6 +36,7 @@ Public Class MessageHistory
         Dim Result As dbResult = CType(m_Device, IDeviceMessaging).GetThreads(Nothing, -50)
         lvThreads.BeginUpdate()
         lvThreads.Items.Clear()
+        txtMessages.Clear()
         For Each xMessage As dbPacket In Result.Entities
             Dim oItem As New ListViewItem(New String() {xMessage.Value("CreateUser\Name", xMessage.Value("ReplyName")), xMessage.Value("Body"), NiceDateTime(xMessage.Value("Sent"))}) With {.Tag = xMessage}
             If IsTrue(xMessage.Value("Unread")) Then oItem.Font = New Font(lvThreads.Font, FontStyle.Bold)

@@ -32,6 +32,7 @@ Public Class PresenceList
             m_View.tsMenu.DropDownItems.Add(mnuView)
         End If
         m_View.ExtendedSupport = ExtendedSupport
+        m_View.ListView.Items.Clear()
         If m_sView <> "OPERATOR" Then m_View.ChangeView(View.Details)
         m_View.Initialize(oDevice, If(m_sView = "OPERATOR", "EXTENSION", m_sView), Nothing, If(m_sView = "OPERATOR", "OPERATOR", "STATE"))
         Exit Sub
