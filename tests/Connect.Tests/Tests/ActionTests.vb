@@ -51,6 +51,27 @@ Public Class ActionTests
     End Sub
 
     <Fact()>
+    Public Sub Recent_ListsTheEndedCallAndDialsIt()
+        Dim sId As String = ConnectedCall("5550103").Id
+        basConnect.DoAction("Hangup", Nothing)
+        Assert.True(Wait(Function() Not m_Program.Row("CONNECTION", "Id=" & sId).Valid()))
+        Dim oEntry As ToolStripItem = Nothing
+        Assert.True(Wait(Function()
+                             Dim oMenu As ContextMenuStrip = basConnect.gTrayMenu.TrayIcon.ContextMenuStrip
+                             oMenu.Show(New Point(600, 400))
+                             Dim oRecent As ToolStripMenuItem = oMenu.Items.OfType(Of ToolStripMenuItem)().First(Function(i) i.Text = "Recent")
+                             oEntry = oRecent.DropDownItems.Cast(Of ToolStripItem)().FirstOrDefault(Function(i) i.Text.StartsWith("5550103"))
+                             oMenu.Close()
+                             Return oEntry IsNot Nothing
+                         End Function))
+        oEntry.PerformClick()
+        Assert.True(Wait(Function() m_Program.Row("CONNECTION", "Number=5550103,State=CONNECTED").Valid()))
+        Assert.True(Wait(Function() ClientApp.gDevice.ConnectedConnectionId <> ""))
+        basConnect.DoAction("Hangup", Nothing)
+        Assert.True(Wait(Function() Not m_Program.Row("CONNECTION", "Number=5550103").Valid()))
+    End Sub
+
+    <Fact()>
     Public Sub Ringing_ShowsThePhoneOnceRunsTheApplicationAndPreviews()
         Dim sOut As String = Path.Combine(m_Program.Folder, "ringing.txt")
         xUserSettings.Value("Interface\RingingAction") = "SHOWPHONEWINDOW"
