@@ -170,4 +170,20 @@ ErrorHandler:
         DealError(Err.Description & "  @  frmPhone.MouseDown")
         Resume Next
     End Sub
+
+    ' A call command that still needs its number: make call, consult, transfer, deflect, send digits.
+    Private Sub CallPages_DoAction(ByVal sAction As String, ByVal xValues As UCClient.dbPacket) Handles CallPages.DoAction
+        On Error GoTo ErrorHandler
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New Delegate_CallPages_DoAction(AddressOf CallPages_DoAction), sAction, xValues)
+            Exit Sub
+        End If
+        Dim frm As New frmMakeCall
+        frm.ShowMakeCall(sAction)
+        Exit Sub
+ErrorHandler:
+        DealError(Err.Description & "  @  frmPhone.CallPages_DoAction")
+        Resume Next
+    End Sub
+    Private Delegate Sub Delegate_CallPages_DoAction(ByVal sAction As String, ByVal xValues As UCClient.dbPacket)
 End Class

@@ -31,9 +31,18 @@ Public Class CallItem
 
     Private ReadOnly Property Outbound() As Boolean
         Get
-            Return m_Packet IsNot Nothing AndAlso Strings.Left(CStr(m_Packet.Value("Direction")) & "x", 1) = "O"
+            Return m_Packet IsNot Nothing AndAlso IsOutbound(m_Packet)
         End Get
     End Property
+
+    ''' <summary>Dialled from here: outbound (O), or internal (N) and started here (Initiator).</summary>
+    Friend Shared Function IsOutbound(ByVal xConnection As dbPacket) As Boolean
+        Select Case Strings.Left(CStr(xConnection.Value("Direction")) & "x", 1)
+            Case "O" : Return True
+            Case "N" : Return IsTrue(xConnection.Value("Initiator"))
+        End Select
+        Return False
+    End Function
 
     Public ReadOnly Property Connection() As dbPacket
         Get

@@ -429,9 +429,15 @@ HandleError:
         Resume Next
     End Sub
 
+    Private Delegate Sub Delegate_ShowTrayIcon(ByVal sState As String)
     Public Sub ShowTrayIcon(Optional ByVal sState As String = "")
 
         On Error GoTo HandleError
+
+        If Me.ParentForm IsNot Nothing AndAlso Me.ParentForm.InvokeRequired Then
+            Me.ParentForm.BeginInvoke(New Delegate_ShowTrayIcon(AddressOf ShowTrayIcon), New Object() {sState})
+            Exit Sub
+        End If
 
         Dim sWaitingCount As String
         If Len(sState) = 0 Then
