@@ -23,7 +23,7 @@ Public Class CallItem
         If xConnection Is Nothing Then Return
         Dim xContact As dbPacket = Contact
         Dim sNumber As String = CStr(xContact.Value("DisplayTel", xContact.Value("Tel")))
-        lblName.Text = CStr(xContact.Value("Name", xContact.Value("DisplayName", sNumber)))
+        lblName.Text = PartyName(xContact)
         lblNumber.Text = If(lblName.Text = sNumber, "", sNumber)
         Dim iSeconds As Integer = CInt(Math.Max(0, DateDiff(DateInterval.Second, CDate(xConnection.Value("_LocalStart", Now)), Now)))
         lblState.Text = UCClientUi.QT(Proper(CStr(xConnection.Value("State")), False)) & "  " & TimeSpan.FromSeconds(iSeconds).ToString()
@@ -42,6 +42,14 @@ Public Class CallItem
             Case "N" : Return IsTrue(xConnection.Value("Initiator"))
         End Select
         Return False
+    End Function
+
+    ''' <summary>A party's name, else its display name, else its number (an empty value counts as none).</summary>
+    Friend Shared Function PartyName(ByVal xContact As dbPacket) As String
+        For Each sField As String In New String() {"Name", "DisplayName", "DisplayTel", "Tel"}
+            If CStr(xContact.Value(sField)) <> "" Then Return CStr(xContact.Value(sField))
+        Next
+        Return ""
     End Function
 
     Public ReadOnly Property Connection() As dbPacket

@@ -188,7 +188,7 @@ ErrorHandler:
         m_ConnId = If(xCurrent Is Nothing, "", xCurrent.Id)
         For Each xCall As dbPacket In xCalls.SubPackets
             sParty = "Call\" & IIf(CallItem.IsOutbound(xCall), "CalledContact", "CallerContact")
-            With lstCalls.Items.Add(xCall.Value(sParty & "\Name", xCall.Value(sParty & "\DisplayTel", xCall.Value(sParty & "\Tel", ""))))
+            With lstCalls.Items.Add(CallItem.PartyName(xCall.SubPacket(sParty)))
                 .SubItems.Add(QT(Proper(xCall.Value("State"), False)))
                 .Tag = xCall.Id
                 .Selected = xCall.Id = m_ConnId
