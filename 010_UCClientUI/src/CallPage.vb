@@ -15,11 +15,11 @@ Public Class CallPage
 
     Private ReadOnly lblDial As New Label With {.Name = "lblDial", .Location = New Point(8, 6), .Size = New Size(434, 26), .BorderStyle = BorderStyle.FixedSingle, .BackColor = Color.White, .TextAlign = ContentAlignment.MiddleLeft, .Font = New Font(SystemFonts.DefaultFont.FontFamily, 12, FontStyle.Bold)}
     Private ReadOnly pnlCall As New Panel With {.Name = "pnlCall", .Location = New Point(0, 36), .Size = New Size(450, 184)}
-    Private WithEvents CallItem1 As New CallItem With {.Name = "CallItem1", .Location = New Point(8, 2), .Size = New Size(236, 76), .BackColor = Color.White, .Visible = False}
+    Private ReadOnly CallItem1 As New CallItem With {.Name = "CallItem1", .Location = New Point(8, 2), .Size = New Size(236, 76), .BackColor = Color.White, .Visible = False}
     Private WithEvents lstCalls As New ListView With {.Name = "lstCalls", .Location = New Point(252, 2), .Size = New Size(190, 108), .View = View.Details, .FullRowSelect = True, .HideSelection = False, .MultiSelect = False, .HeaderStyle = ColumnHeaderStyle.Nonclickable}
     Private ReadOnly pnlActions As New FlowLayoutPanel With {.Name = "pnlActions", .Location = New Point(8, 114), .Size = New Size(434, 68)}
     Private ReadOnly pnlDual As New Panel With {.Name = "pnlDual", .Location = New Point(0, 36), .Size = New Size(450, 184)}
-    Private WithEvents dualHeld As New CallDual With {.Name = "dualHeld", .Location = New Point(0, 0), .Size = New Size(225, 184)}
+    Private ReadOnly dualHeld As New CallDual With {.Name = "dualHeld", .Location = New Point(0, 0), .Size = New Size(225, 184)}
     Private WithEvents dualConsult As New CallDual With {.Name = "dualConsult", .Location = New Point(225, 0), .Size = New Size(225, 184)}
 
     Private Delegate Sub Delegate_ShowCalls()
