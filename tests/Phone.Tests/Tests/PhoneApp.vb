@@ -159,10 +159,18 @@ Public Class PhoneApp
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
+            ' The windows and the tray are disposed on their own thread: left to the finalizers they
+            ' fail once the thread is gone and stop the runner.
             Ui(Sub()
-                   UCClientUI.UCClientUi.gTrayMenu.TrayIcon.Dispose()
-                   UCClientUI.UCClientUi.gTrayMenu.MessageIcon.Dispose()
                    Device.Unload()
+                   With UCClientUI.UCClientUi.gTrayMenu
+                       .TrayIcon.ContextMenuStrip.Dispose()
+                       .TrayIcon.Dispose()
+                       .MessageIcon.Dispose()
+                   End With
+                   For Each oForm As Form In Application.OpenForms.Cast(Of Form)().Reverse().ToList()
+                       oForm.Dispose()
+                   Next
                    Application.ExitThread()
                End Sub)
         Finally
