@@ -7,8 +7,8 @@ Public Class SessionStatus
 
     Protected WithEvents m_Device As IDevice
     Private ReadOnly picState As New PictureBox With {.Location = New Point(8, 8), .Size = New Size(32, 32), .SizeMode = PictureBoxSizeMode.Zoom, .BackColor = Color.Transparent}
-    Private ReadOnly lblName As New Label With {.Location = New Point(46, 6), .AutoSize = True, .BackColor = Color.Transparent}
-    Private ReadOnly lblState As New Label With {.Location = New Point(46, 26), .AutoSize = True, .BackColor = Color.Transparent}
+    Private ReadOnly lblName As New Label With {.Name = "lblName", .Location = New Point(46, 6), .AutoSize = True, .BackColor = Color.Transparent}
+    Private ReadOnly lblState As New Label With {.Name = "lblState", .Location = New Point(46, 26), .AutoSize = True, .BackColor = Color.Transparent}
 
     Public Sub New()
         Controls.Add(picState)
@@ -31,7 +31,7 @@ Public Class SessionStatus
         lblName.Font = New Font(Font, FontStyle.Bold)
         lblName.Text = CStr(m_Device.GetProperty("DisplayName"))
         Dim sUserState As String = CStr(m_Device.GetProperty("UserState"))
-        lblState.Text = QT(Proper(m_Device.State, False)) & " - " & QT(Proper(sUserState, False))
+        lblState.Text = QT(Proper(sUserState, False)) & "  -  " & QT(Proper(m_Device.State, False))
         picState.Image = EntityPicture("Profile", sUserState, 32)
         Exit Sub
 Error_Handler:
