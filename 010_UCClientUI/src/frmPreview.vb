@@ -43,11 +43,11 @@ Public Class frmPreview
             lblText.Text = CStr(Packet.Value("Body"))
             Return
         End If
-        Dim sParty As String = If(Strings.Left(CStr(Packet.Value("Direction")) & "x", 1) = "O", "CalledContact", "CallerContact")
+        Dim sParty As String = If(CallItem.IsOutbound(Packet), "CalledContact", "CallerContact")
         Text = UCClientUi.QT(Proper(CStr(Packet.Value("State")), False))
         lblTitle.Text = CStr(Packet.Value("Call\" & sParty & "\Name", Packet.Value("Call\" & sParty & "\DisplayTel")))
         lblText.Text = CStr(Packet.Value("Call\" & sParty & "\DisplayTel", Packet.Value("Call\" & sParty & "\Tel")))
-        For Each xAction As dbPacket In Packet.SubPacket("Actions").SubPackets
+        For Each xAction As dbPacket In Packet.SubPacket("Actions").SubPackets("Action")
             If Not SupportDtmf AndAlso UCase(CStr(xAction.Value("Action"))).StartsWith("SENDDIGITS") Then Continue For
             Dim btnAction As New Button With {.Text = UCClientUi.QT(CStr(xAction.Value("Text"))), .Tag = xAction.Value("Action"), .AutoSize = True}
             AddHandler btnAction.Click, Sub(s, e) If oTrayMenu IsNot Nothing Then oTrayMenu.RaiseAction(CStr(CType(s, Button).Tag), m_Packet)
