@@ -87,7 +87,7 @@ namespace addinNationalDirectories
 			{
 				return new dbResult("FAILURE", "DATAERROR", "Invalid address");
 			}
-			System.Diagnostics.Process.Start(address.AbsoluteUri);
+			if (Environment.OSVersion.Platform == PlatformID.Unix) System.Diagnostics.Process.Start("xdg-open", address.AbsoluteUri); else System.Diagnostics.Process.Start(address.AbsoluteUri);
 			return errSuccess;
 		}
 
@@ -488,6 +488,7 @@ namespace addinNationalDirectories
 
 		protected override void initialize()
 		{
+			if (m_config.get_Value("Proxy", "").ToString() != "") WebRequest.DefaultWebProxy = new WebProxy(m_config.get_Value("Proxy", "").ToString());
 		}
 
 		protected override void load()

@@ -8,7 +8,7 @@ using System.Xml;
 using System.Text;
 using System.Drawing;
 using System.Web;
-using ININ.Alliances.UniversalCollaboration;
+using HtmlDocument = HtmlAgilityPack.HtmlDocument;
 using HtmlAgilityPack;
 using addinNationalDirectories.Properties;
 
@@ -35,6 +35,8 @@ namespace addinNationalDirectories
 
         protected override UCClient.dbPacket getContactData(string id)
         {
+            string pop = m_config.get_Value("Locale", "en-UK").ToString();
+            id = pop.Substring(pop.IndexOf('-') + 1) + id; // the search's ids carry no country
             switch (id.Substring(0, 2).ToUpper())
             {
                 case "BE": return getContactDataBE(id.Substring(2));
@@ -188,7 +190,7 @@ namespace addinNationalDirectories
             {
                 return new UCClient.dbResult("FAILURE", "DATAERROR", string.Format("Not a web address: {0}", url));
             }
-            Process.Start(target.AbsoluteUri);
+            if (Environment.OSVersion.Platform == PlatformID.Unix) Process.Start("xdg-open", target.AbsoluteUri); else Process.Start(target.AbsoluteUri);
             return errSuccess;
         }
 
@@ -977,6 +979,7 @@ namespace addinNationalDirectories
 
         protected override void initialize()
         {
+            if (m_config.get_Value("Proxy", "").ToString() != "") WebRequest.DefaultWebProxy = new WebProxy(m_config.get_Value("Proxy", "").ToString());
         }
 
         protected override void load()
