@@ -81,10 +81,7 @@ namespace Galrelin.Base.Contacts
 			return call(delegate
 			{
 				dbPacket contact = getContactData(id);
-				if (contact == null) return new dbResult("FAILURE", "NODATA", "");
-				dbPacket packet = new dbPacket("Entities", "");
-				packet.Append(contact);
-				return new dbResult("SUCCESS", packet);
+				return contact == null ? new dbResult("FAILURE", "NODATA", "") : new dbResult("SUCCESS", contact);
 			});
 		}
 		public dbResult DoAction(String action, String id, dbPacket vars)
@@ -181,7 +178,7 @@ namespace Galrelin.Base.Contacts
 			}
 			catch (Exception ex)
 			{
-				AddLogRow(ex.Message);
+				AddLogRow(ex.ToString());
 				return new dbResult("FAILURE", "FAILURE", ex.Message);
 			}
 		}
