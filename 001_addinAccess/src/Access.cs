@@ -606,6 +606,11 @@ public class Access : ContactsBase
         ConnectionString += "Jet OLEDB:System Database='" + m_config.get_Value("MDW", "").ToString() + "';";
       }
     }
+    if (Type.GetType("Mono.Runtime") != null) // Mono has no OleDb: an OleDb object's finalizer would end the program
+    {
+      AddLogRow("Initialize failed: OleDb (Jet/ACE) is not implemented here");
+      return new dbResult("FAILURE", "NOTAVAILABLE", "OleDb (Jet/ACE) is not available here");
+    }
     odcDatabase = new OleDbConnection(ConnectionString);
     m_State = "CREATED";
     AddLogRow("Initialize succeeded");
