@@ -92,6 +92,8 @@ namespace Addins.Tests
 			ListView list = (ListView)book.Controls[0];
 			Assert.Equal(2, list.Items.Count);
 			Assert.Equal("National Directories", list.Items[0].SubItems[4].Text);
+			Assert.Equal("Anna Muster", list.Items[0].Text);
+			Assert.Equal("Zuerich", list.Items[0].SubItems[3].Text);
 		}
 	}
 }

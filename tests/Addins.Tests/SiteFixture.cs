@@ -13,6 +13,7 @@ namespace Addins.Tests
 	{
 		public readonly string Proxy;
 		private readonly Process process;
+		private readonly string path = Environment.GetEnvironmentVariable("PATH");
 
 		public SiteFixture()
 		{
@@ -42,6 +43,8 @@ namespace Addins.Tests
 		public void Dispose()
 		{
 			try { process.Kill(); } catch { }
+			Environment.SetEnvironmentVariable("PATH", path);
+			Environment.SetEnvironmentVariable("http_proxy", null);
 		}
 	}
 }
