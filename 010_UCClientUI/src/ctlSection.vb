@@ -16,7 +16,7 @@ Public Class ctlSection
 
     ''' <summary>Adds an item; bSelect opens its page at once.</summary>
     Public Function Add(ByVal sTag As String, ByVal sText As String, Optional ByVal bSelect As Boolean = False) As ctlItem
-        Dim oItem As New ctlItem With {.Tag = sTag, .Text = sText, .Width = Math.Max(ItemPanel.ClientSize.Width - 4, 120)}
+        Dim oItem As New ctlItem With {.Tag = sTag, .Text = sText, .Width = Math.Max(ItemPanel.ClientSize.Width - 4, 160)}
         ItemPanel.Controls.Add(oItem)
         RedrawSize()
         If bSelect Then oItem.PerformClick()
@@ -35,6 +35,8 @@ Public Class ctlItem
 
     ''' <summary>The first item made, the page the dialog opens on.</summary>
     Public Shared FirstItem As ctlItem = Nothing
+    ' the item marked, in any section
+    Private Shared m_Selected As ctlItem = Nothing
     Public ReadOnly Pic As New PictureBox With {.Location = New Point(2, 2), .Size = New Size(16, 16), .SizeMode = PictureBoxSizeMode.Zoom}
     Private ReadOnly lblText As New Label With {.Location = New Point(22, 3), .AutoSize = True}
 
@@ -63,12 +65,13 @@ Public Class ctlItem
 
     ''' <summary>Marks this item and opens its page in the dialog.</summary>
     Public Sub PerformClick()
-        If Parent IsNot Nothing Then
-            For Each oItem As Control In Parent.Controls
-                oItem.BackColor = If(oItem Is Me, SystemColors.Highlight, Color.Transparent)
-                oItem.ForeColor = If(oItem Is Me, SystemColors.HighlightText, SystemColors.ControlText)
-            Next
+        If m_Selected IsNot Nothing AndAlso Not m_Selected.IsDisposed Then
+            m_Selected.BackColor = Color.Transparent
+            m_Selected.ForeColor = SystemColors.ControlText
         End If
+        m_Selected = Me
+        BackColor = SystemColors.Highlight
+        ForeColor = SystemColors.HighlightText
         Dim oForm As frmConfig = TryCast(FindForm(), frmConfig)
         If oForm IsNot Nothing Then oForm.ItemClick(CStr(Tag), Me)
     End Sub

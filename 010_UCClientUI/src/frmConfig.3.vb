@@ -55,7 +55,7 @@ Partial Public Class frmConfig
                 Dim sBranding As String
                 Dim files As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
 
-                sRoot = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
+                sRoot = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
 
                 lProduct.Text = gAppDisplayName
                 lVersion.Text = CType(Resources.FileVersionInfo("").Value("Version", Nothing), String)
@@ -64,6 +64,7 @@ Partial Public Class frmConfig
                 lCopyright.Text = QT("Copyright", False, "", "") & " © 2011" & IIf(Len(sBranding) > 0, " - ", "") & sBranding
 
                 sRoot = Replace(sRoot, "file:\", "", , , CompareMethod.Text)
+                verGrid.Rows.Clear()
                 files = My.Computer.FileSystem.GetFiles(sRoot, FileIO.SearchOption.SearchTopLevelOnly, "*.dll", "*.exe")
                 For Each sFile In files
                     fInfo = Resources.FileVersionInfo(sFile)
@@ -261,7 +262,7 @@ sub_error:
         udp = New Net.Sockets.UdpClient
         Dim data As Byte() = System.Text.Encoding.Unicode.GetBytes("<packet><command>FindServer</command></packet>")
 
-        udp.Send(data, data.Length, "255.255.255.255", 21059)
+        udp.Send(data, data.Length, GetSetting("Machine\DiscoveryAddress", "127.0.0.1"), 21059)
         System.Threading.ThreadPool.QueueUserWorkItem(AddressOf Udp_Async)
 
 sub_exit:

@@ -119,7 +119,7 @@ SuppressError:
                     If xType Is Nothing Then
                         name = Mid(str, InStr(str, "addin", CompareMethod.Text) + 5)
                         name = Strings.Left(name, InStr(name & ".", ".") - 1)
-                        xApp = New dbPacket("App", "Name=" & name & ",Filename=" & Replace(str, My.Application.Info.DirectoryPath & "\", ""))
+                        xApp = New dbPacket("App", "Name=" & name & ",Filename=" & Replace(str, My.Application.Info.DirectoryPath & IO.Path.DirectorySeparatorChar, ""))
                         xApp.Value("Description") = name & " - not installed"
                         xApps.Append(xApp)
                         Continue For
@@ -134,7 +134,7 @@ SuppressError:
                             If Len(strInclude) > 3 AndAlso InStr(strInclude, "," & xT.Name & ",", CompareMethod.Text) = 0 Then Continue For
                             xAvail = CreateNetObjectFrom(str, xT.FullName)
                             If xAvail Is Nothing Then Continue For
-                            xApp = New dbPacket("App", "Name=" & xT.FullName & ",Filename=" & Replace(str, My.Application.Info.DirectoryPath & "\", ""))
+                            xApp = New dbPacket("App", "Name=" & xT.FullName & ",Filename=" & Replace(str, My.Application.Info.DirectoryPath & IO.Path.DirectorySeparatorChar, ""))
                             name = CStr(xAvail.GetProperty("Name"))
                             If Len(name) = 0 Then name = (xT.Name)
                             xApp.Value("Description") = name

@@ -1,5 +1,16 @@
-''' <summary>The settings dialog's controls. (Issue 8 lays them out.)</summary>
+''' <summary>The settings dialog's controls: the navigation at the left, the pages at the right,
+''' Delete, Save and Cancel at the bottom.</summary>
 Partial Class frmConfig
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then components.Dispose()
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
 
     Private Sub InitializeComponent()
         Me.btnClearHints = New System.Windows.Forms.Button
@@ -270,235 +281,237 @@ Partial Class frmConfig
         Me.Label106 = New System.Windows.Forms.Label
         Me.setAppTestShow = New System.Windows.Forms.Button
         Me.Label109 = New System.Windows.Forms.Label
-        Me.Controls.Add(Me.btnClearHints)
-        Me.Controls.Add(Me.btnClearRecent)
-        Me.Controls.Add(Me.Label37)
-        Me.Controls.Add(Me.cmbLanguage)
-        Me.Controls.Add(Me.Label38)
-        Me.Controls.Add(Me.cmbBranding)
-        Me.Controls.Add(Me.Label39)
-        Me.Controls.Add(Me.Panel5)
-        Me.Controls.Add(Me.lVersion)
-        Me.Controls.Add(Me.Label42)
-        Me.Controls.Add(Me.lProduct)
-        Me.Controls.Add(Me.verUrl)
-        Me.Controls.Add(Me.AboutLogo)
-        Me.Controls.Add(Me.lCopyright)
-        Me.Controls.Add(Me.pnlDevUC)
-        Me.Controls.Add(Me.pnldevOther)
-        Me.Controls.Add(Me.Panel6)
-        Me.Controls.Add(Me.Label43)
-        Me.Controls.Add(Me.TextBox1)
-        Me.Controls.Add(Me.Label44)
-        Me.Controls.Add(Me.Label45)
-        Me.Controls.Add(Me.Panel7)
-        Me.Controls.Add(Me.RadioButton1)
-        Me.Controls.Add(Me.RadioButton2)
-        Me.Controls.Add(Me.TableLayoutPanel2)
-        Me.Controls.Add(Me.Label46)
-        Me.Controls.Add(Me.TextBox2)
-        Me.Controls.Add(Me.Button2)
-        Me.Controls.Add(Me.TextBox7)
-        Me.Controls.Add(Me.Label55)
-        Me.Controls.Add(Me.Label54)
-        Me.Controls.Add(Me.TableLayoutPanel4)
-        Me.Controls.Add(Me.Label56)
-        Me.Controls.Add(Me.TextBox8)
-        Me.Controls.Add(Me.RadioButton7)
-        Me.Controls.Add(Me.RadioButton6)
-        Me.Controls.Add(Me.Panel10)
-        Me.Controls.Add(Me.pnlUserMode)
-        Me.Controls.Add(Me.cmbMode)
-        Me.Controls.Add(Me.lMode)
-        Me.Controls.Add(Me.pnlRecording)
-        Me.Controls.Add(Me.setRecExport)
-        Me.Controls.Add(Me.Label47)
-        Me.Controls.Add(Me.Label49)
-        Me.Controls.Add(Me.Label50)
-        Me.Controls.Add(Me.setRecResumeDelay)
-        Me.Controls.Add(Me.Label51)
-        Me.Controls.Add(Me.Label52)
-        Me.Controls.Add(Me.Label53)
-        Me.Controls.Add(Me.Label57)
-        Me.Controls.Add(Me.grdRecording)
-        Me.Controls.Add(Me.setRecImport)
-        Me.Controls.Add(Me.setRecEdit)
-        Me.Controls.Add(Me.setRecDelete)
-        Me.Controls.Add(Me.setRecAdd)
-        Me.Controls.Add(Me.setRecEnable)
-        Me.Controls.Add(Me.setRecMute)
-        Me.Controls.Add(Me.pnlEvents)
-        Me.Controls.Add(Me.setEventExport)
-        Me.Controls.Add(Me.Label48)
-        Me.Controls.Add(Me.Label62)
-        Me.Controls.Add(Me.Label63)
-        Me.Controls.Add(Me.grdEvents)
-        Me.Controls.Add(Me.setEventImport)
-        Me.Controls.Add(Me.setEventEdit)
-        Me.Controls.Add(Me.setEventDelete)
-        Me.Controls.Add(Me.setEventAdd)
-        Me.Controls.Add(Me.pnlSocial)
-        Me.Controls.Add(Me.Label61)
-        Me.Controls.Add(Me.grdSocial)
-        Me.Controls.Add(Me.setSocEdit)
-        Me.Controls.Add(Me.setSocDelete)
-        Me.Controls.Add(Me.setSocAdd)
-        Me.Controls.Add(Me.Label12)
-        Me.Controls.Add(Me.Label36)
-        Me.Controls.Add(Me.btnMessagePlay)
-        Me.Controls.Add(Me.btnMessageLoad)
-        Me.Controls.Add(Me.setMessageSound)
-        Me.Controls.Add(Me.Label58)
-        Me.Controls.Add(Me.setPreviewMsg)
-        Me.Controls.Add(Me.pnlNet35)
-        Me.Controls.Add(Me.Label59)
-        Me.Controls.Add(Me.Label60)
-        Me.Controls.Add(Me.pnlMessage1)
-        Me.Controls.Add(Me.pnlMessages1b)
-        Me.Controls.Add(Me.pnlOperator)
-        Me.Controls.Add(Me.setRingingExts)
-        Me.Controls.Add(Me.Label66)
-        Me.Controls.Add(Me.Label64)
-        Me.Controls.Add(Me.Label65)
-        Me.Controls.Add(Me.pnlMobility)
-        Me.Controls.Add(Me.Panel12)
-        Me.Controls.Add(Me.mobDevice)
-        Me.Controls.Add(Me.Label71)
-        Me.Controls.Add(Me.mobEnable)
-        Me.Controls.Add(Me.mobEnable2)
-        Me.Controls.Add(Me.Panel8)
-        Me.Controls.Add(Me.Label67)
-        Me.Controls.Add(Me.mobDevice2)
-        Me.Controls.Add(Me.Label68)
-        Me.Controls.Add(Me.Label69)
-        Me.Controls.Add(Me.setSoftphoneConfigure)
-        Me.Controls.Add(Me.setSoftphone)
-        Me.Controls.Add(Me.mobSoftphoneConfigure)
-        Me.Controls.Add(Me.mobSoftphone)
-        Me.Controls.Add(Me.Label70)
-        Me.Controls.Add(Me.Label72)
-        Me.Controls.Add(Me.setKbLayout)
-        Me.Controls.Add(Me.setKbActive)
-        Me.Controls.Add(Me.Label74)
-        Me.Controls.Add(Me.Label73)
-        Me.Controls.Add(Me.setAppTestSearch)
-        Me.Controls.Add(Me.setAppTestTel)
-        Me.Controls.Add(Me.Label112)
-        Me.Controls.Add(Me.PagePanel)
-        Me.Controls.Add(Me.picM)
-        Me.Controls.Add(Me.picR)
-        Me.Controls.Add(Me.picL)
-        Me.Controls.Add(Me.lblPageText)
-        Me.Controls.Add(Me.lblPagePic)
-        Me.Controls.Add(Me.TableLayoutPanel1)
-        Me.Controls.Add(Me.setSysStartup)
-        Me.Controls.Add(Me.Label14)
-        Me.Controls.Add(Me.Label15)
-        Me.Controls.Add(Me.grdDialing)
-        Me.Controls.Add(Me.verGrid)
-        Me.Controls.Add(Me.verCopy)
-        Me.Controls.Add(Me.Label16)
-        Me.Controls.Add(Me.logEnabled)
-        Me.Controls.Add(Me.logCopy)
-        Me.Controls.Add(Me.logGrid)
-        Me.Controls.Add(Me.setDeviceAddress)
-        Me.Controls.Add(Me.Label30)
-        Me.Controls.Add(Me.Panel1)
-        Me.Controls.Add(Me.Panel2)
-        Me.Controls.Add(Me.setOutboundAction)
-        Me.Controls.Add(Me.Label6)
-        Me.Controls.Add(Me.Label8)
-        Me.Controls.Add(Me.Label9)
-        Me.Controls.Add(Me.Label13)
-        Me.Controls.Add(Me.Label17)
-        Me.Controls.Add(Me.Label18)
-        Me.Controls.Add(Me.Label19)
-        Me.Controls.Add(Me.Label22)
-        Me.Controls.Add(Me.Label23)
-        Me.Controls.Add(Me.Label21)
-        Me.Controls.Add(Me.setDialTapi)
-        Me.Controls.Add(Me.Label1)
-        Me.Controls.Add(Me.setDialValidStart)
-        Me.Controls.Add(Me.Label2)
-        Me.Controls.Add(Me.setDialValidMax)
-        Me.Controls.Add(Me.Label3)
-        Me.Controls.Add(Me.setDialValidMin)
-        Me.Controls.Add(Me.btnCancel)
-        Me.Controls.Add(Me.btnSave)
-        Me.Controls.Add(Me.Label25)
-        Me.Controls.Add(Me.Label26)
-        Me.Controls.Add(Me.Label27)
-        Me.Controls.Add(Me.pnlCRMTest)
-        Me.Controls.Add(Me.pnlCRMOptions)
-        Me.Controls.Add(Me.setAppName)
-        Me.Controls.Add(Me.Label28)
-        Me.Controls.Add(Me.Label29)
-        Me.Controls.Add(Me.logDevices)
-        Me.Controls.Add(Me.Label31)
-        Me.Controls.Add(Me.btnDelete)
-        Me.Controls.Add(Me.setDialAppExport)
-        Me.Controls.Add(Me.setPreviewCall)
-        Me.Controls.Add(Me.Label34)
-        Me.Controls.Add(Me.Label35)
-        Me.Controls.Add(Me.btnClearHistory)
+        Me.components = New System.ComponentModel.Container()
+
+        ' the handlers tell the controls apart by their names (sender.name)
+        For Each oProperty As Reflection.PropertyInfo In GetType(frmConfig).GetProperties(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.DeclaredOnly)
+            If GetType(Control).IsAssignableFrom(oProperty.PropertyType) Then CType(oProperty.GetValue(Me, Nothing), Control).Name = oProperty.Name
+        Next
+
+        Me.SuspendLayout()
+        Me.ClientSize = New System.Drawing.Size(720, 520)
+        Me.MinimumSize = New System.Drawing.Size(640, 440)
+        Me.StartPosition = FormStartPosition.CenterScreen
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.ShowInTaskbar = False
+        Me.CancelButton = Me.btnCancel
+
+        ' Delete (an add-in's entry), Save and Cancel
+        Me.Panel4.SetBounds(0, 480, 720, 40)
+        Me.Panel4.Dock = DockStyle.Bottom
+        Place(Me.Panel4, Me.btnDelete, 10, 8, 90, "&Delete")
+        Place(Me.Panel4, Me.btnSave, 530, 8, 85, "&Save")
+        Place(Me.Panel4, Me.btnCancel, 625, 8, 85, "Cancel")
+        Me.btnSave.Anchor = AnchorStyles.Top Or AnchorStyles.Right
+        Me.btnCancel.Anchor = Me.btnSave.Anchor
+        Me.btnDelete.Visible = False
+
+        ' the navigation and the page with its heading
+        Me.SplitContainer1.SetBounds(0, 0, 720, 480)
+        Me.SplitContainer1.Dock = DockStyle.Fill
+        Me.SplitContainer1.FixedPanel = FixedPanel.Panel1
+        Me.SplitContainer1.SplitterDistance = 170
+        Me.NavPanel.Dock = DockStyle.Fill
+        Me.NavPanel.AutoScroll = True
+        Me.NavPanel.BackColor = SystemColors.Window
+        Me.SplitContainer1.Panel1.Controls.Add(Me.NavPanel)
+        Me.PagePanel.Dock = DockStyle.Fill
+        Me.SplitContainer1.Panel2.Controls.Add(Me.PagePanel)
+        Me.Panel3.Dock = DockStyle.Top
+        Me.Panel3.Height = 34
+        Place(Me.Panel3, Me.lblPagePic, 8, 9)
+        Me.lblPagePic.Size = New System.Drawing.Size(16, 16)
+        Me.lblPagePic.SizeMode = PictureBoxSizeMode.Zoom
+        Place(Me.Panel3, Me.lblPageText, 30, 9)
+        Me.lblPageText.Font = New System.Drawing.Font(Me.Font, System.Drawing.FontStyle.Bold)
+        Me.SplitContainer1.Panel2.Controls.Add(Me.Panel3)
+        For Each pnl As Panel In New Panel() {pnlTelephony, pnlMobility, pnlInterface, pnlDialing, pnlRecording, pnlSocial, pnlEvents, pnlCRM, pnlVersions, pnlLog}
+            pnl.Dock = DockStyle.Fill
+            pnl.AutoScroll = True
+            pnl.Visible = False
+            Me.PagePanel.Controls.Add(pnl)
+        Next
+
+        ' Telephony: the UC device (pnlDevUC; pnldevOther holds another device type's page)
+        Me.pnlDevUC.SetBounds(0, 0, 520, 305)
+        Me.pnldevOther.SetBounds(0, 0, 520, 305)
+        Me.pnlTelephony.Controls.Add(Me.pnlDevUC)
+        Me.pnlTelephony.Controls.Add(Me.pnldevOther)
+        Field(Me.pnlDevUC, Me.Label4, "Server:", Me.setServer, 8, 200)
+        Place(Me.pnlDevUC, Me.setServerDetect, 360, 7, 80, "De&tect")
+        Field(Me.pnlDevUC, Me.Label30, "Device:", Me.setDeviceAddress, 36, 120)
+        Field(Me.pnlDevUC, Me.Label66, "Ringing devices:", Me.setRingingExts, 64, 200)
+        Place(Me.pnlDevUC, Me.setSoftphone, 150, 93, 0, "Use the softphone")
+        Place(Me.pnlDevUC, Me.setSoftphoneConfigure, 360, 91, 80, "Configure...")
+        Me.setSoftphoneConfigure.Enabled = False
+        Field(Me.pnlDevUC, Me.Label11, "Log on:", Me.pnlUserMode, 122, 330)
+        Me.pnlUserMode.Height = 124
+        Place(Me.pnlUserMode, Me.setUserMode1, 0, 0, 0, "As the Windows user")
+        Place(Me.pnlUserMode, Me.setUserMode2, 0, 22, 0, "With a user name and password")
+        Place(Me.pnlUserMode, Me.setUserMode3, 0, 44, 0, "Without logging on")
+        Place(Me.pnlUserMode, Me.Label7, 20, 73, 0, "User name:")
+        Place(Me.pnlUserMode, Me.setUserName, 110, 70, 150)
+        Place(Me.pnlUserMode, Me.Label5, 20, 101, 0, "Password:")
+        Place(Me.pnlUserMode, Me.setUserPassword, 110, 98, 150)
+        Me.setUserPassword.UseSystemPasswordChar = True
+        Field(Me.pnlDevUC, Me.Label73, "Keyboard when active:", Me.setKbActive, 250, 200)
+        Field(Me.pnlDevUC, Me.Label74, "Keyboard layout:", Me.setKbLayout, 278, 200)
+        Place(Me.pnlTelephony, Me.Label20, 10, 313, 0, "Keep the devices for:")
+        Place(Me.pnlTelephony, Me.setDeviceMode1, 150, 311, 0, "This computer")
+        Place(Me.pnlTelephony, Me.setDeviceMode2, 290, 311, 0, "This user")
+        Field(Me.pnlTelephony, Me.lMode, "Licence:", Me.cmbMode, 338, 200)
+
+        ' Mobility: two more UC devices
+        Place(Me.pnlMobility, Me.mobEnable, 10, 10, 0, "Use a mobile device")
+        Field(Me.pnlMobility, Me.Label71, "    Device:", Me.mobDevice, 36, 150)
+        Place(Me.pnlMobility, Me.mobSoftphone, 150, 64, 0, "Softphone")
+        Place(Me.pnlMobility, Me.mobSoftphoneConfigure, 300, 61, 80, "Configure...")
+        Me.mobSoftphoneConfigure.Enabled = False
+        Place(Me.pnlMobility, Me.mobEnable2, 10, 100, 0, "Use a second mobile device")
+        Field(Me.pnlMobility, Me.Label68, "    Device:", Me.mobDevice2, 126, 150)
+
+        ' Interface
+        Field(Me.pnlInterface, Me.Label37, "Language:", Me.cmbLanguage, 8, 200)
+        Field(Me.pnlInterface, Me.Label38, "Visual style:", Me.cmbBranding, 36, 200)
+        Field(Me.pnlInterface, Me.Label32, "When a call rings:", Me.setRingingAction, 64, 200)
+        Field(Me.pnlInterface, Me.Label33, "When a call is answered:", Me.setAnswerAction, 92, 200)
+        Field(Me.pnlInterface, Me.Label6, "When I call out:", Me.setOutboundAction, 120, 200)
+        For Each cmb As ComboBox In New ComboBox() {cmbLanguage, cmbBranding, setRingingAction, setAnswerAction, setOutboundAction, setKbActive, setKbLayout, cmbMode, setAppType}
+            cmb.DropDownStyle = ComboBoxStyle.DropDownList
+        Next
+        Field(Me.pnlInterface, Me.Label40, "Ringing sound:", Me.setRingingSound, 154, 220)
+        Place(Me.pnlInterface, Me.btnRingingLoad, 375, 153, 65, "Load...")
+        Place(Me.pnlInterface, Me.btnRingingPlay, 445, 153, 55, "Play")
+        Field(Me.pnlInterface, Me.Label41, "Waiting sound:", Me.setWaitingSound, 182, 220)
+        Place(Me.pnlInterface, Me.btnWaitingLoad, 375, 181, 65, "Load...")
+        Place(Me.pnlInterface, Me.btnWaitingPlay, 445, 181, 55, "Play")
+        Field(Me.pnlInterface, Me.Label58, "Message sound:", Me.setMessageSound, 210, 220)
+        Place(Me.pnlInterface, Me.btnMessageLoad, 375, 209, 65, "Load...")
+        Place(Me.pnlInterface, Me.btnMessagePlay, 445, 209, 55, "Play")
+        Place(Me.pnlInterface, Me.setSoundMute, 150, 238, 0, "Mute the computer while on the phone")
+        Place(Me.pnlInterface, Me.setSysStartup, 10, 268, 0, "Start when I log on")
+        Place(Me.pnlInterface, Me.setPreviewCall, 10, 292, 0, "Preview calls")
+        Place(Me.pnlInterface, Me.setPreviewMsg, 10, 316, 0, "Preview messages")
+        Place(Me.pnlInterface, Me.btnClearHints, 10, 348, 120, "Clear hints")
+        Place(Me.pnlInterface, Me.btnClearRecent, 140, 348, 120, "Clear recent")
+        Place(Me.pnlInterface, Me.btnClearHistory, 270, 348, 150, "Clear contact cache")
+
+        ' Dialing: the ways of dialing and the text boxes of applications to dial from
+        Place(Me.pnlDialing, Me.setDialClipboard, 10, 8, 0, "Dial numbers copied to the clipboard")
+        Place(Me.pnlDialing, Me.setDialWebLink, 10, 32, 0, "Dial telephone links in web pages")
+        Place(Me.pnlDialing, Me.setDialTapi, 10, 56, 0, "Dial from TAPI applications")
+        Place(Me.pnlDialing, Me.setDialApp, 10, 80, 0, "Dial from these text boxes of applications:")
+        Grid(Me.pnlDialing, Me.grdDialing, 104, 150, New DataGridViewColumn() {DataGridViewImageColumn6, DataGridViewTextBoxColumn13, DataGridViewTextBoxColumn14, DataGridViewTextBoxColumn15, Column14}, "Type", "Application", "Form", "Text box")
+        ButtonRow(Me.pnlDialing, 260, setDialAppAdd, setDialAppEdit, setDialAppDelete, setDialAppImport, setDialAppExport)
+        Field(Me.pnlDialing, Me.Label3, "Fewest digits:", Me.setDialValidMin, 298, 60)
+        Field(Me.pnlDialing, Me.Label2, "Most digits:", Me.setDialValidMax, 326, 60)
+        Field(Me.pnlDialing, Me.Label1, "Numbers start with:", Me.setDialValidStart, 354, 200)
+
+        ' Recording: the applications that pause the recording
+        Place(Me.pnlRecording, Me.setRecEnable, 10, 8, 0, "Show the recording buttons")
+        Place(Me.pnlRecording, Me.setRecMute, 10, 32, 0, "Pause the recording while these applications are in front:")
+        Grid(Me.pnlRecording, Me.grdRecording, 58, 150, New DataGridViewColumn() {Column10, Column2, Column1, Column8, Column9}, "Type", "Application", "Form", "Title")
+        ButtonRow(Me.pnlRecording, 214, setRecAdd, setRecEdit, setRecDelete, setRecImport, setRecExport)
+        Field(Me.pnlRecording, Me.Label51, "Resume after (s):", Me.setRecResumeDelay, 252, 60)
+
+        ' Social networking accounts
+        Place(Me.pnlSocial, Me.Label61, 10, 8, 0, "Social networking accounts:")
+        Grid(Me.pnlSocial, Me.grdSocial, 30, 150, New DataGridViewColumn() {DataGridViewImageColumn8, DataGridViewTextBoxColumn19, DataGridViewTextBoxColumn20, DataGridViewTextBoxColumn21}, "Type", "User name", "State")
+        ButtonRow(Me.pnlSocial, 186, setSocAdd, setSocEdit, setSocDelete)
+
+        ' Events: applications run on call events
+        Place(Me.pnlEvents, Me.Label48, 10, 8, 0, "Applications to run on call events:")
+        Grid(Me.pnlEvents, Me.grdEvents, 30, 150, New DataGridViewColumn() {DataGridViewImageColumn7, DataGridViewTextBoxColumn16, DataGridViewTextBoxColumn18, DataGridViewTextBoxColumn17, Column13}, "Event", "Condition", "Application", "Parameters")
+        ButtonRow(Me.pnlEvents, 186, setEventAdd, setEventEdit, setEventDelete, setEventImport, setEventExport)
+
+        ' CRM: an add-in, its own pages (pnlCRMOptions) and a test search
+        Field(Me.pnlCRM, Me.Label107, "Type:", Me.setAppType, 8, 250)
+        Field(Me.pnlCRM, Me.Label28, "Name:", Me.setAppName, 36, 250)
+        Place(Me.pnlCRM, Me.setAppEnable, 410, 35, 90, "S&et")
+        Me.pnlCRMOptions.SetBounds(0, 66, 515, 0)
+        Me.pnlCRM.Controls.Add(Me.pnlCRMOptions)
+        Me.pnlCRMTest.SetBounds(0, 66, 515, 130)
+        Me.pnlCRMTest.Visible = False
+        Me.pnlCRM.Controls.Add(Me.pnlCRMTest)
+        Field(Me.pnlCRMTest, Me.Label112, "Test with a number:", Me.setAppTestTel, 8, 150)
+        Place(Me.pnlCRMTest, Me.setAppTestSearch, 310, 7, 90, "Sea&rch")
+        Me.setAppTestSearch.Enabled = False
+        Field(Me.pnlCRMTest, Me.Label106, "Found:", Me.setAppTestResult, 36, 350)
+        Me.setAppTestResult.Multiline = True
+        Me.setAppTestResult.ReadOnly = True
+        Me.setAppTestResult.ScrollBars = ScrollBars.Vertical
+        Me.setAppTestResult.Height = 60
+        Place(Me.pnlCRMTest, Me.setAppTestShow, 150, 100, 90, "S&how")
+        Me.setAppTestShow.Enabled = False
+
+        ' Versions: the product and the files beside it
+        Me.Panel5.SetBounds(0, 0, 520, 100)
+        Me.pnlVersions.Controls.Add(Me.Panel5)
+        Place(Me.Panel5, Me.AboutLogo, 10, 10)
+        Me.AboutLogo.Size = New System.Drawing.Size(64, 64)
+        Me.AboutLogo.SizeMode = PictureBoxSizeMode.Zoom
+        Place(Me.Panel5, Me.lProduct, 90, 10)
+        Me.lProduct.Font = Me.lblPageText.Font
+        Place(Me.Panel5, Me.lVersion, 90, 32)
+        Place(Me.Panel5, Me.verUrl, 90, 54)
+        Me.verUrl.AutoSize = True
+        Place(Me.Panel5, Me.lCopyright, 90, 76)
+        Grid(Me.pnlVersions, Me.verGrid, 104, 220, New DataGridViewColumn() {DataGridViewImageColumn1, DataGridViewTextBoxColumn1, DataGridViewTextBoxColumn2, DataGridViewTextBoxColumn3}, "File", "Version", "Date")
+        Place(Me.pnlVersions, Me.verCopy, 10, 330, 80, "&Copy")
+
+        ' Log: each account's state and its log
+        Place(Me.pnlLog, Me.logEnabled, 10, 8, 0, "Logging")
+        Grid(Me.pnlLog, Me.logDevices, 32, 100, New DataGridViewColumn() {DataGridViewImageColumn5, DataGridViewTextBoxColumn12, DataGridViewTextBoxColumn11, Column11}, "Account", "Type", "State")
+        Grid(Me.pnlLog, Me.logGrid, 138, 186, New DataGridViewColumn() {DataGridViewImageColumn3, DataGridViewTextBoxColumn7, DataGridViewTextBoxColumn8, DataGridViewTextBoxColumn9}, "Time", "Account", "Log")
+        Place(Me.pnlLog, Me.logCopy, 10, 330, 80, "&Copy")
+
         Me.Controls.Add(Me.SplitContainer1)
-        Me.Controls.Add(Me.NavPanel)
-        Me.Controls.Add(Me.pnlTelephony)
-        Me.Controls.Add(Me.pnlInterface)
-        Me.Controls.Add(Me.pnlDialing)
-        Me.Controls.Add(Me.pnlCRM)
-        Me.Controls.Add(Me.pnlVersions)
-        Me.Controls.Add(Me.pnlLog)
         Me.Controls.Add(Me.Panel4)
-        Me.Controls.Add(Me.Panel3)
-        Me.Controls.Add(Me.setDialAppImport)
-        Me.Controls.Add(Me.setDialAppEdit)
-        Me.Controls.Add(Me.setDialAppDelete)
-        Me.Controls.Add(Me.setDialAppAdd)
-        Me.Controls.Add(Me.setDeviceMode2)
-        Me.Controls.Add(Me.setDeviceMode1)
-        Me.Controls.Add(Me.Label20)
-        Me.Controls.Add(Me.setAnswerAction)
-        Me.Controls.Add(Me.Label33)
-        Me.Controls.Add(Me.setRingingAction)
-        Me.Controls.Add(Me.Label32)
-        Me.Controls.Add(Me.btnWaitingPlay)
-        Me.Controls.Add(Me.btnRingingPlay)
-        Me.Controls.Add(Me.setSoundMute)
-        Me.Controls.Add(Me.btnWaitingLoad)
-        Me.Controls.Add(Me.setWaitingSound)
-        Me.Controls.Add(Me.Label41)
-        Me.Controls.Add(Me.btnRingingLoad)
-        Me.Controls.Add(Me.setRingingSound)
-        Me.Controls.Add(Me.Label40)
-        Me.Controls.Add(Me.setDialWebLink)
-        Me.Controls.Add(Me.setDialApp)
-        Me.Controls.Add(Me.setDialClipboard)
-        Me.Controls.Add(Me.setServerDetect)
-        Me.Controls.Add(Me.setServer)
-        Me.Controls.Add(Me.Label4)
-        Me.Controls.Add(Me.Label5)
-        Me.Controls.Add(Me.setUserPassword)
-        Me.Controls.Add(Me.Label7)
-        Me.Controls.Add(Me.setUserName)
-        Me.Controls.Add(Me.Label10)
-        Me.Controls.Add(Me.setUserMode3)
-        Me.Controls.Add(Me.setUserMode2)
-        Me.Controls.Add(Me.setUserMode1)
-        Me.Controls.Add(Me.Label11)
-        Me.Controls.Add(Me.setAppEnable)
-        Me.Controls.Add(Me.Label107)
-        Me.Controls.Add(Me.setAppType)
-        Me.Controls.Add(Me.setAppTestResult)
-        Me.Controls.Add(Me.Label106)
-        Me.Controls.Add(Me.setAppTestShow)
-        Me.Controls.Add(Me.Label109)
+        Me.ResumeLayout(False)
     End Sub
 
-    ''' <summary>Shows the dialog on the settings and returns them, changed, when it is saved.</summary>
-    Public Function AttemptConfigure(ByVal sPage As String, ByVal xConfig As dbPacket) As dbResult
-        m_Config = xConfig.Clone()
-        ShowDialog()
-        Return m_Result
-    End Function
+    ''' <summary>Puts a control on its parent at x, y, with a width (0: its own) and a text.</summary>
+    Private Sub Place(ByVal oParent As Control, ByVal oControl As Control, ByVal x As Integer, ByVal y As Integer, Optional ByVal iWidth As Integer = 0, Optional ByVal sText As String = Nothing)
+        oControl.Location = New System.Drawing.Point(x, y)
+        If iWidth > 0 Then oControl.Width = iWidth
+        If sText IsNot Nothing Then oControl.Text = sText
+        If TypeOf oControl Is Label OrElse TypeOf oControl Is CheckBox OrElse TypeOf oControl Is RadioButton Then oControl.AutoSize = True
+        oParent.Controls.Add(oControl)
+    End Sub
+
+    ''' <summary>A field with its label at the left.</summary>
+    Private Sub Field(ByVal oParent As Control, ByVal oLabel As Label, ByVal sLabel As String, ByVal oControl As Control, ByVal y As Integer, ByVal iWidth As Integer)
+        Place(oParent, oLabel, 10, y + 3, 0, sLabel)
+        Place(oParent, oControl, 150, y, iWidth)
+    End Sub
+
+    ''' <summary>A read-only list of rows: a picture column, then the headed text columns.</summary>
+    Private Sub Grid(ByVal oParent As Control, ByVal oGrid As DataGridView, ByVal y As Integer, ByVal iHeight As Integer, ByVal oColumns() As DataGridViewColumn, ByVal ParamArray sHeadings() As String)
+        Place(oParent, oGrid, 10, y, 500)
+        oGrid.Height = iHeight
+        oGrid.AllowUserToAddRows = False
+        oGrid.AllowUserToDeleteRows = False
+        oGrid.ReadOnly = True
+        oGrid.RowHeadersVisible = False
+        oGrid.SelectionMode = DataGridViewSelectionMode.FullRowSelect
+        oGrid.MultiSelect = False
+        oGrid.BackgroundColor = SystemColors.Window
+        oGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
+        oColumns(0).AutoSizeMode = DataGridViewAutoSizeColumnMode.None
+        oColumns(0).Width = 24
+        For i As Integer = 1 To oColumns.Length - 1
+            oColumns(i).HeaderText = sHeadings(i - 1)
+        Next
+        oGrid.Columns.AddRange(oColumns)
+    End Sub
+
+    ''' <summary>The buttons under a list: Add, Edit, Delete, Import, Export.</summary>
+    Private Sub ButtonRow(ByVal oParent As Control, ByVal y As Integer, ByVal ParamArray oButtons() As Button)
+        Dim sTexts() As String = {"&Add...", "&Edit...", "&Delete", "&Import...", "E&xport..."}
+        For i As Integer = 0 To oButtons.Length - 1
+            Place(oParent, oButtons(i), 10 + i * 85, y, 80, sTexts(i))
+            oButtons(i).Enabled = (i = 0 OrElse i = 3)
+        Next
+    End Sub
 End Class
