@@ -139,13 +139,13 @@ DealError:
 
         ' A language change needs a restart, so the process ends here and the steps below never
         ' run.
-        basConnect.DoAction("Quit", Nothing)
+        gfrmSplash.Invoke(Sub() basConnect.DoAction("Quit", Nothing))
         End
       End If
 
       If bChangedConfig = True Then
-        gTrayMenu.TrayIcon.ShowBalloonTip(5000, gAppDisplayName, QT("Applying new settings"), System.Windows.Forms.ToolTipIcon.Info)
-        UCClientUI.UCClientUi.Reinitialize(xConfig)
+        gfrmSplash.Invoke(Sub() gTrayMenu.TrayIcon.ShowBalloonTip(5000, gAppDisplayName, QT("Applying new settings"), System.Windows.Forms.ToolTipIcon.Info))
+        gfrmSplash.Invoke(New Action(Of dbPacket)(AddressOf UCClientUI.UCClientUi.Reinitialize), xConfig)
       End If
     End If
 

@@ -226,6 +226,7 @@ Error_Handler:
             If sFile = "" Then Return
             If Not m_Players.ContainsKey(eType) Then m_Players(eType) = New Media.SoundPlayer()
             m_Players(eType).SoundLocation = sFile
+            m_Players(eType).Load()
             m_Players(eType).Play()
         Catch ex As Exception
             sErr = ex.Message
@@ -256,7 +257,7 @@ Error_Handler:
         Resume Next
     End Sub
 
-    ''' <summary>Drops the cached contacts last seen before the date.</summary>
+    ''' <summary>Drops the cached contacts last seen since the date.</summary>
     Public Sub ContactCacheClear(ByVal sDate As String)
         On Error GoTo Error_Handler
         SyncLock m_Players
@@ -264,7 +265,7 @@ Error_Handler:
             Dim xCache As dbPacket = StringToPacket(File.ReadAllText(ContactCacheFile()))
             If xCache Is Nothing Then Exit Sub
             For Each xContact As dbPacket In xCache.SubPackets
-                If CDate(xContact.Value("LastSeen", Date.MinValue)) >= CDate(sDate) Then Continue For
+                If CDate(xContact.Value("LastSeen", Date.MinValue)) < CDate(sDate) Then Continue For
                 xContact.RemoveFromParent()
             Next
             File.WriteAllText(ContactCacheFile(), xCache.OuterXml)
