@@ -4,6 +4,8 @@ Imports System.IO
 ''' version details of a program file.</summary>
 Public Module Resources
 
+    Private ReadOnly m_IconPictures As New Dictionary(Of String, Bitmap)
+
     Public Function GetPicture(ByVal sName As String) As Image
         Return libBranding.GetBrandingImage(sName)
     End Function
@@ -13,7 +15,14 @@ Public Module Resources
         Try
             Dim oObject As Object = My.Resources.ResourceManager.GetObject(sName)
             If TypeOf oObject Is Icon Then Return CType(oObject, Icon)
-            Dim oImage As Bitmap = CType(If(TypeOf oObject Is Bitmap, oObject, GetPicture(sName)), Bitmap)
+            Dim oImage As Bitmap = Nothing
+            ' under Mono an icon shares its picture: the picture is kept while the program runs
+            SyncLock m_IconPictures
+                If Not m_IconPictures.TryGetValue(sName, oImage) Then
+                    oImage = CType(If(TypeOf oObject Is Bitmap, oObject, GetPicture(sName)), Bitmap)
+                    If oImage IsNot Nothing Then m_IconPictures(sName) = oImage
+                End If
+            End SyncLock
             If oImage Is Nothing Then Return Nothing
             Return Icon.FromHandle(oImage.GetHicon())
         Catch ex As Exception
