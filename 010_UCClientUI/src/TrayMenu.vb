@@ -580,7 +580,7 @@ HandleError:
 
         Select Case UCase$(Packet.Value("Event"))
             Case "CONNECTIONUPDATE"
-                If PreviewCalls = False Then Exit Sub
+                If PreviewCalls = False OrElse Common.IsFalse(Common.GetSetting("User\Interface\Preview", "1")) Then Exit Sub
                 UpdatePreview(Packet.Id, "CONNECTION", Packet)
 
             Case "CONNECTIONREMOVE"
