@@ -7,6 +7,8 @@ Partial Class frmConfig
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         Try
             If disposing AndAlso components IsNot Nothing Then components.Dispose()
+            ' the add-in that Test search loaded goes with the dialog
+            If disposing AndAlso devTest IsNot Nothing Then devTest.Unload()
         Finally
             MyBase.Dispose(disposing)
         End Try

@@ -1,7 +1,7 @@
 ''' <summary>The settings dialog's jobs, each through its controls as Connect opens it, on settings
 ''' with a UC device (201) on the stand-in and one rule in each list.</summary>
 Public Class SettingsTests
-    Implements IClassFixture(Of ServerFixture)
+    Implements IClassFixture(Of ServerFixture), IDisposable
 
     Private ReadOnly m_Server As ServerFixture
     Private ReadOnly m_Folder As String = Path.Combine(Path.GetTempPath(), "settings-tests-" & GetGuid(False))
@@ -11,6 +11,11 @@ Public Class SettingsTests
         ' the file dialogs start in the current folder
         Directory.CreateDirectory(m_Folder)
         Environment.CurrentDirectory = m_Folder
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.CurrentDirectory = Path.GetTempPath()
+        Directory.Delete(m_Folder, True)
     End Sub
 
     Private Function Settings(Optional ByVal sMode As String = "CRM") As dbPacket
