@@ -7,7 +7,7 @@ Imports UCClient.Interfaces
 ''' that has them; a contact id "deviceId:contactId" to that device. The accounts' events come out as
 ''' its own. A new call's number is looked up in the contact accounts: a contact found is kept under
 ''' Call\CallerContact\Data\Device&lt;id&gt; (or CalledContact) and the call is raised again with
-''' UpdatedDeviceId and the EventAction flags set on it so far.</summary>
+''' UpdatedDeviceId and the EventAction flags set on it so far. Events are raised one at a time.</summary>
 Public Class Device
     Implements IDevice, IDeviceTelephony, IDeviceMessaging, IDevicePeers
 
@@ -19,6 +19,7 @@ Public Class Device
     Private ReadOnly m_Owner As New Dictionary(Of String, IDeviceTelephony)
     Private ReadOnly m_Extra As New Dictionary(Of String, dbPacket)
     Private m_DialDeviceId As String = ""
+    Private ReadOnly m_RaiseLock As New Object
     Private m_Id As String = "Device"
     Private m_Disabled As Boolean
 
@@ -115,7 +116,9 @@ Public Class Device
                 m_Extra.Remove(sId)
             End SyncLock
         End If
-        RaiseEvent DeviceEvent(xPacket)
+        SyncLock m_RaiseLock
+            RaiseEvent DeviceEvent(xPacket)
+        End SyncLock
     End Sub
 
     ''' <summary>Searches the contact accounts for the other party's number; the first contact each
@@ -135,7 +138,9 @@ Public Class Device
             If xUpdate Is Nothing OrElse Not xUpdate.Valid() Then Return
             xUpdate.Value("Event") = "CONNECTIONUPDATE"
             xUpdate.Value("UpdatedDeviceId") = oContacts.Id
-            RaiseEvent DeviceEvent(xUpdate)
+            SyncLock m_RaiseLock
+                RaiseEvent DeviceEvent(xUpdate)
+            End SyncLock
         Next
     End Sub
 

@@ -38,13 +38,17 @@ Public Class ProgramFixture
     End Function
 
     ''' <summary>Unloads the devices, lets the events under way reach the windows and takes the tray
-    ''' icons away, as Quit does before it ends the program.</summary>
+    ''' and the windows away, as ending the program does, so that no finalizer is left to do it.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         ClientApp.gDevice.Unload()
         UCClientUI.UCClientUi.gSession.Close()
         Wait(Function() False, 1)
+        basConnect.gTrayMenu.TrayIcon.ContextMenuStrip.Dispose()
         basConnect.gTrayMenu.TrayIcon.Dispose()
         basConnect.gTrayMenu.MessageIcon.Dispose()
+        For Each oForm As Form In Application.OpenForms.Cast(Of Form)().Reverse().ToList()
+            oForm.Dispose()
+        Next
         Check.Close()
         Server.Dispose()
     End Sub
