@@ -1214,7 +1214,7 @@ L1:
                     oAtt = oAtts.Item(iPass)
                     If UCase(oAtt.DisplayName) = "CONTACTPHOTO" Or _
                             InStr(".jpg,.png,.bmp", Right("xxx" & oAtt.DisplayName, 4), vbTextCompare) Then
-                        Dim sFile As String = System.Environment.GetFolderPath(Environment.SpecialFolder.InternetCache) & "\" & GetGuid(False) & ".bmp"
+                        Dim sFile As String = IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.InternetCache), GetGuid(False) & ".bmp")
                         oAtt.SaveAsFile(sFile)
                         GetPicture = sFile
                     End If

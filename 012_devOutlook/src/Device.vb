@@ -66,7 +66,7 @@ L0:
             gIs64 = "64"
         End If
         If CheckClient() = False Then Return New UCClient.dbResult("FAILURE", "NOSESSION")
-        m_Config = Config
+        InitializeBase(Config)
         Return New UCClient.dbResult(m_DeviceSrv.Initialize(Config.OuterXml))
 
         Exit Function
@@ -549,7 +549,7 @@ L0:
         If m_DeviceSrv Is Nothing Then
             If m_Process IsNot Nothing AndAlso m_Process.HasExited Then m_Process = Nothing
             If m_Process Is Nothing Then
-                m_Process = Process.Start(My.Application.Info.DirectoryPath & "\devOutlookSrv" & gIs64 & ".exe", Command())
+                m_Process = Process.Start(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Device).Assembly.Location), "devOutlookSrv" & gIs64 & ".exe"), Command())
                 System.Threading.Thread.Sleep(2000)
             End If
             m_Process.WaitForInputIdle(4000)
