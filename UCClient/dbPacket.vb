@@ -125,8 +125,10 @@ Public Class dbPacket
         End Set
     End Property
 
+    ''' <summary>The value at the path; p(path, True) is the sub-packet there, made when absent.</summary>
     Default Public Property Item(ByVal sPath As String, Optional ByVal oDefault As Object = "") As Object
         Get
+            If TypeOf oDefault Is Boolean AndAlso CBool(oDefault) Then Return SubPacket(sPath, True)
             Return Value(sPath, oDefault)
         End Get
         Set(ByVal value As Object)

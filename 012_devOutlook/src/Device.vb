@@ -201,7 +201,8 @@ L0:
 
         If IsTrue(m_Config.Value("NewMethod", "1")) Then
             Select Case UCase(sAction)
-                Case "CREATEAPPOINTMENT" : CreateAppointment(xValues.Value("Date", Now))
+                Case "CREATEAPPOINTMENT", "CREATE APPOINTMENT" : CreateAppointment(xValues.Value("Date", Now))
+                Case "CREATE MAIL MESSAGE", "NEW CONTACT", "NEWCONTACT" : If CheckClient() Then Return New UCClient.dbResult(m_DeviceSrv.DoAction(sAction, sContactId, If(xValues Is Nothing, Nothing, xValues.OuterXml)))
                 Case Else : ShowContact(sContactId)
             End Select
             Return New UCClient.dbResult("SUCCESS")
