@@ -32,6 +32,27 @@ Public Class ContactTests
         End Using
     End Sub
 
+    ''' <summary>A call rings on the UC device: the program's device looks the caller up in Outlook and raises the
+    ''' call again with the contact (Call\CallerContact\Data\DeviceOUTLOOK, UpdatedDeviceId).</summary>
+    <Fact()>
+    Public Sub Ring_CallerFoundInOutlook()
+        Using oServer As New ServerFixture(), d As New OutlookDevice()
+            Dim oUC As IDevice = CType(CreateNetObjectFrom(Path.Combine(OutlookDevice.Root, "bin", "devUC.dll"), "devUC.Device"), IDevice)
+            oUC.SetProperty("Translation", New Translation())
+            Assert.True(oUC.Initialize(New dbPacket("Configuration", "Server=" & oServer.Server & ",Device=201,Id=MAIN201")).Success)
+            Assert.True(oUC.Load().Success)
+            Dim oAll As New UCClient.Device()
+            oAll.AddAccount(oUC)
+            oAll.AddAccount(d.Device)
+            Dim xFound As dbPacket = Nothing
+            AddHandler oAll.DeviceEvent, Sub(x) If CStr(x.Value("UpdatedDeviceId")) = "OUTLOOK" Then xFound = x
+            Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" ring --port {1} --device 201 --from 0123456789", Path.Combine(OutlookDevice.Root, "stubs", "UCServer", "bin", "UCServer.exe"), oServer.Port)) With {.UseShellExecute = False}).WaitForExit()
+            Assert.True(OutlookDevice.Wait(Function() xFound IsNot Nothing), "no contact on the call")
+            Assert.Equal(Carol, CStr(xFound.Value("Call\CallerContact\Data\DeviceOUTLOOK\Id")))
+            oUC.Unload()
+        End Using
+    End Sub
+
     <Fact()>
     Public Sub Cache_ReturnsEveryContactThenEof()
         Using d As New OutlookDevice()
