@@ -79,12 +79,12 @@ namespace interop.outlookmodel
     public class RDOSession
     {
         public bool LoggedOn { get; private set; }
-        public string ProfileName { get; private set; }
+        string m_Profile;
 
-        public void Logon(object ProfileName = null, object Password = null, object ShowDialog = null, object NewSession = null, object ParentWindowHandle = null, object NoMail = null)
+        public void Logon(object ProfileName = null, object Password = null, object ShowDialog = null, object NewSession = null)
         {
             string s = Convert.ToString(ProfileName);
-            foreach (string p in Profiles) if (string.Equals(p, s, StringComparison.OrdinalIgnoreCase)) { LoggedOn = true; this.ProfileName = p; return; }
+            foreach (string p in Profiles) if (string.Equals(p, s, StringComparison.OrdinalIgnoreCase)) { LoggedOn = true; m_Profile = p; return; }
             throw new COMException("Profile not found: " + s);
         }
 
@@ -107,7 +107,7 @@ namespace interop.outlookmodel
             get
             {
                 if (!LoggedOn) throw new COMException("Not logged on");
-                return (XmlElement)Data.Doc.SelectSingleNode("/Outlook/Profile[@Name='" + ProfileName + "']");
+                return (XmlElement)Data.Doc.SelectSingleNode("/Outlook/Profile[@Name='" + m_Profile + "']");
             }
         }
 
@@ -117,10 +117,10 @@ namespace interop.outlookmodel
             return e == null ? null : new RDOFolder(e);
         }
 
-        public RDOMail GetMessageFromID(string EntryID, object EntryIDStore = null, object Flags = null) { return Data.Wrap(Data.Find(EntryID)); }
+        public RDOMail GetMessageFromID(string EntryID) { return Data.Wrap(Data.Find(EntryID)); }
 
         /// <summary>Outlook Namespace's name that the server calls late-bound on its RDO session.</summary>
-        public object GetItemFromID(string EntryID, object EntryIDStore = null) { return Data.Wrap(Data.Find(EntryID)); }
+        public object GetItemFromID(string EntryID) { return Data.Wrap(Data.Find(EntryID)); }
     }
 
     public class RDOSessionClass : RDOSession { }
@@ -223,13 +223,13 @@ namespace interop.outlookmodel
         public RDOAttachments Attachments { get { return new RDOAttachments(this); } }
         public RDORecipients Recipients { get { return new RDORecipients(this); } }
 
-        public void Save()
+        internal void Save()
         {
             lock (Data.Lock) { if (e.ParentNode == null) folder.AppendChild(e); Data.Save(); }
         }
 
         /// <summary>Opens the item's window (on its own thread) and notes it in the data file's log.</summary>
-        public void Display(object Modal = null)
+        public void Display()
         {
             string title = Title;
             Data.Log("Display " + MessageClass + " " + EntryID + " " + title);
@@ -360,15 +360,14 @@ namespace interop.outlookmodel
             m.e.AppendChild(r);
             return new RDORecipient(r);
         }
-        public bool ResolveAll(object ShowDialog = null, object ParentWndHandle = null) { return true; }
+        public bool ResolveAll() { return true; }
     }
 
     public class RDORecipient
     {
         readonly XmlElement e;
         internal RDORecipient(XmlElement e) { this.e = e; }
-        public string Name { get { return e.GetAttribute("Name"); } }
-        public bool Resolve(object ShowDialog = null, object ParentWndHandle = null) { return true; }
+        public bool Resolve() { return true; }
     }
 
     /// <summary>Outlook.Application: the Namespace that devOutlook's ShowContact and CreateAppointment use late-bound.</summary>
@@ -382,7 +381,7 @@ namespace interop.outlookmodel
     {
         readonly RDOSession s = new RDOSession();
         public void Logon(object Profile = null, object Password = null, object ShowDialog = null, object NewSession = null) { s.Logon(Profile); }
-        public object GetItemFromID(string EntryID, object EntryIDStore = null) { return s.GetItemFromID(EntryID); }
+        public object GetItemFromID(string EntryID) { return s.GetItemFromID(EntryID); }
         public RDOFolder GetDefaultFolder(int FolderType) { return s.GetDefaultFolder((rdoDefaultFolders)FolderType); }
     }
 }
