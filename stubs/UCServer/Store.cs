@@ -466,13 +466,18 @@ namespace UCServer
         {
             IOrderedEnumerable<XElement> q = null;
             var cmp = Comparer<string>.Create(CompareValues);
+            bool firstDesc = false;
             foreach (var (path, el) in X.Leaves(sorts))
             {
                 bool desc = el.Value.Trim().StartsWith("D", StringComparison.OrdinalIgnoreCase);
                 Func<XElement, string> key = r => Resolve(r, path)?.Value ?? "";
+                if (q == null) firstDesc = desc;
                 q = q == null ? (desc ? rows.OrderByDescending(key, cmp) : rows.OrderBy(key, cmp))
                               : (desc ? q.ThenByDescending(key, cmp) : q.ThenBy(key, cmp));
             }
+            // Rows equal on every sort field keep the order they were made in, newest first when
+            // the first field is sorted descending.
+            if (q != null) q = firstDesc ? q.ThenByDescending(r => rows.IndexOf(r)) : q.ThenBy(r => rows.IndexOf(r));
             return q?.ToList() ?? rows;
         }
 
