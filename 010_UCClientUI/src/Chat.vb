@@ -23,6 +23,7 @@ Public Class Chat
     Private WithEvents txtMessage As New TextBox With {.Dock = DockStyle.Fill, .Multiline = True}
     Private WithEvents btnSend As New Button With {.Dock = DockStyle.Right, .Width = 70}
     Private m_ThreadId As String = ""
+    Private ReadOnly m_SendLock As New Object
     Private m_PendingId As String = ""
     Private m_Name As String = ""
 
@@ -73,8 +74,11 @@ Error_Handler:
         Dim xMessage As New dbPacket("Message")
         xMessage.Value("Text") = txtMessage.Text
         xMessage.Value("ThreadMessageId") = m_ThreadId
-        Dim Result As dbResult = CType(m_Device, IDeviceMessaging).SendMessage(Trim(txtTo.Text), xMessage)
-        If Result.Pending Then m_PendingId = Result.Value("PendingId")
+        Dim Result As dbResult
+        SyncLock m_SendLock
+            Result = CType(m_Device, IDeviceMessaging).SendMessage(Trim(txtTo.Text), xMessage)
+            If Result.Pending Then m_PendingId = Result.Value("PendingId")
+        End SyncLock
         If Result.Success Or Result.Pending Then
             txtHistory.AppendText(QT("Me") & ": " & txtMessage.Text & vbCrLf)
             txtMessage.Clear()
@@ -106,9 +110,12 @@ Error_Handler:
         RaiseEvent DestinationChanged(If(m_Name = "", oDestination.Address, m_Name & " (" & oDestination.Address & ")"), New MessageDestination() {oDestination})
     End Sub
 
-    ''' <summary>A new thread's id is the id of its first message, which the server's answer gives.</summary>
+    ''' <summary>A new thread's id is the id of its first message, which the server's answer gives.
+    ''' The server's answer can come before Send has kept its PendingId: the lock makes it wait.</summary>
     Private Sub m_Device_PendingEvent(ByVal Result As dbResult) Handles m_Device.PendingEvent
-        If m_PendingId <> "" And Result.Value("PendingId") = m_PendingId Then SetThread(Result.Value("Id"))
+        SyncLock m_SendLock
+            If m_PendingId <> "" And Result.Value("PendingId") = m_PendingId Then SetThread(Result.Value("Id"))
+        End SyncLock
     End Sub
 
     Private Sub m_Device_DeviceEvent(ByVal xPacket As dbPacket) Handles m_Device.DeviceEvent
