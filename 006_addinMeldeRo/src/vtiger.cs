@@ -1,4 +1,3 @@
-using ADAXINT;
 using System;
 using System.Diagnostics;
 using System.Linq;
