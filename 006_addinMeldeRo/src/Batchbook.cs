@@ -284,7 +284,7 @@ namespace addinMeldeRo
 
         protected override dbPacket getContactData(string id)
         {
-            XmlDocument doc = doRequest(@"/service/records/#" + id + ".xml");
+            XmlDocument doc = doRequest(@"/service/records/" + id + ".xml");
             return getContactForCache(doc.SelectSingleNode("record"));
         }
 

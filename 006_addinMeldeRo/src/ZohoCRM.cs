@@ -60,7 +60,7 @@ namespace addinMeldeRo
                 if ((cacheEntries != null) && (cachePage > 1) && ((cachePage % 200) == 1))
                 {
                     response = getResponse(string.Format(
-                        @"https://crm.zoho.com/crm/private/xml/{0}/getRecords?newFormat=1&authtoken={1}&scope=crmapi&selectColumns=All&fromIndex={2}&toIndex={3}",
+                        m_config.get_Value("URL", "https://crm.zoho.com") + @"/crm/private/xml/{0}/getRecords?newFormat=1&authtoken={1}&scope=crmapi&selectColumns=All&fromIndex={2}&toIndex={3}",
                         cacheModule, m_config.get_Value("AuthToken", "").ToString(), cachePage, cachePage + 199), false);
                     cachePage += 200;
                 }
@@ -74,7 +74,7 @@ namespace addinMeldeRo
                     cachePage = 1;
 
                     response = getResponse(string.Format(
-                        @"https://crm.zoho.com/crm/private/xml/{0}/getRecords?newFormat=1&authtoken={1}&scope=crmapi&selectColumns=All&fromIndex={2}&toIndex={3}", 
+                        m_config.get_Value("URL", "https://crm.zoho.com") + @"/crm/private/xml/{0}/getRecords?newFormat=1&authtoken={1}&scope=crmapi&selectColumns=All&fromIndex={2}&toIndex={3}", 
                         cacheModule, m_config.get_Value("AuthToken", "").ToString(), cachePage, cachePage + 199), false);
                     cachePage += 200;
                 }
@@ -224,7 +224,7 @@ namespace addinMeldeRo
             string who = vars.get_Value("Who", "").ToString();
             string where = vars.get_Value("Where", "").ToString();
             string what = vars.get_Value("What", "").ToString();
-            string tel = cleanTel(vars.get_Value("Telephone", null).ToString());
+            string tel = cleanTel(vars.get_Value("Telephone", "").ToString());
             // Prepare Tel for query by adding asterisks around every digit.
             if (tel != "")
             {
@@ -261,7 +261,7 @@ namespace addinMeldeRo
                         break;
                 }
                 response = getResponse(string.Format(
-                    @"https://crm.zoho.com/crm/private/xml/{0}{1}/getSearchRecords?authtoken={2}&scope=crmapi&{3}", 
+                    m_config.get_Value("URL", "https://crm.zoho.com") + @"/crm/private/xml/{0}{1}/getSearchRecords?authtoken={2}&scope=crmapi&{3}", 
                     module.Name.Substring(0, 1).ToUpper(), module.Name.Substring(1).ToLower(), 
                     m_config.get_Value("AuthToken", "").ToString(), q), false);
                 foreach (XmlElement record in response.SelectNodes("response/result/*/row"))
@@ -481,7 +481,7 @@ namespace addinMeldeRo
                     break;
             }
 
-            string url = string.Format("http://crm.zoho.com/crm/ShowEntityInfo.do?id={0}&module={1}&isload=true", id.Substring(1), entityType);
+            string url = string.Format(m_config.get_Value("URL", "http://crm.zoho.com") + "/crm/ShowEntityInfo.do?id={0}&module={1}&isload=true", id.Substring(1), entityType);
             System.Diagnostics.Process.Start(url);
             return errSuccess;
         }

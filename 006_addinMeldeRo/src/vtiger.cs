@@ -105,7 +105,7 @@ namespace addinMeldeRo
         {
             dbPacket ret = new dbPacket("Entity");
             string id = JSONval(json, "id", "");
-            ret.set_Value("Id", null, type[0] + id.Substring(id.IndexOf('x') + 1));
+            ret.set_Value("Id", null, type[0] + id);
             switch (type.ToLower())
             {
                 case "accounts":
@@ -219,7 +219,7 @@ namespace addinMeldeRo
             string who = cleanText(vars.get_Value("Who", "").ToString());
             string where = cleanText(vars.get_Value("Where", "").ToString());
             string what = cleanText(vars.get_Value("What", "").ToString());
-            string tel = cleanTel(vars.get_Value("Telephone", null).ToString());
+            string tel = cleanTel(vars.get_Value("Telephone", "").ToString());
             if (tel != "")
             {
                 if (tel.Length > 4 && tel[0] == '0') { tel = tel.Substring(1); };
@@ -456,7 +456,7 @@ namespace addinMeldeRo
         {
             dbPacket ret = new dbPacket("Entity");
             string id = JSONval(json, "id", "");
-            ret.set_Value("Id", null, module + id.Substring(id.IndexOf("x") + 1));
+            ret.set_Value("Id", null, module + id);
             switch (module)
             {
                 case 'C':
@@ -564,7 +564,7 @@ namespace addinMeldeRo
             string url = m_config.get_Value("URL", "").ToString();
             if (!url.EndsWith("/")) { url += "/"; };
             AddLogRow("Showing contact " + url + ", " + crmModule + ", " + id.Substring(1), true);
-            Process.Start(string.Format("{0}index.php?module={1}&action=DetailView&record={2}", url, crmModule, id.Substring(1)));
+            Process.Start(string.Format("{0}index.php?module={1}&action=DetailView&record={2}", url, crmModule, id.Substring(id.IndexOf('x') + 1)));
             return errSuccess;
         }
     }
