@@ -397,7 +397,7 @@ namespace addinMeldeRo
 
         protected override dbResult actShowContact(string id)
         {
-            System.Diagnostics.Process.Start(m_config.get_Value("URL", "") + "/contacts/show/" + id);
+            if (Environment.OSVersion.Platform == PlatformID.Unix) System.Diagnostics.Process.Start("xdg-open", m_config.get_Value("URL", "") + "/contacts/show/" + id); else System.Diagnostics.Process.Start(m_config.get_Value("URL", "") + "/contacts/show/" + id);
             return errSuccess;
         }
     }

@@ -34,6 +34,7 @@ namespace addinMeldeRo
             HttpWebResponse response = (HttpWebResponse)req.GetResponse();
             XmlDocument result = new XmlDocument();
             result.Load(response.GetResponseStream());
+            response.Close();
 
             XmlNode nod = result.SelectSingleNode(entity + "/avatar-url");
             if (nod == null || nod.InnerText == "")
@@ -111,6 +112,7 @@ namespace addinMeldeRo
                         HttpWebResponse response = (HttpWebResponse)req.GetResponse();
                         cacheRecords = new XmlDocument();
                         cacheRecords.Load(response.GetResponseStream());
+                        response.Close();
                         if (cacheRecords.SelectSingleNode(cacheEntity) == null || cacheRecords.SelectSingleNode(cacheEntity).ChildNodes.Count == 0)
                             cacheRecords = null;
                     }
@@ -133,6 +135,7 @@ namespace addinMeldeRo
                         HttpWebResponse response = (HttpWebResponse)req.GetResponse();
                         cacheRecords = new XmlDocument();
                         cacheRecords.Load(response.GetResponseStream());
+                        response.Close();
                         if (cacheRecords.SelectSingleNode(cacheEntity) == null || cacheRecords.SelectSingleNode(cacheEntity).ChildNodes.Count == 0)
                             cacheRecords = null;
                     }
@@ -214,6 +217,7 @@ namespace addinMeldeRo
                     result2 = new XmlDocument();
                  
                     result2.Load(response.GetResponseStream());
+                    response.Close();
 
                     root = result2.SelectSingleNode(string.Format("/{0}", packet.Name.ToLower()));
                     if (root == null)
@@ -301,6 +305,7 @@ namespace addinMeldeRo
             response = (HttpWebResponse)req.GetResponse();
             XmlDocument result = new XmlDocument();
             result.Load(response.GetResponseStream());
+            response.Close();
             
             return getContactForCache(result.SelectSingleNode(entity));
         }
@@ -379,7 +384,7 @@ namespace addinMeldeRo
                     entity = "people";
 
                 url = string.Format("{0}/{1}/{2}", this.m_config.get_Value("URL", "").ToString(), entity, id.Substring(id.IndexOf(':') + 1));
-                System.Diagnostics.Process.Start(url);
+                if (Environment.OSVersion.Platform == PlatformID.Unix) System.Diagnostics.Process.Start("xdg-open", url); else System.Diagnostics.Process.Start(url);
                 return errSuccess;
             }
             catch (Exception ex)

@@ -608,6 +608,7 @@ namespace addinMeldeRo
                 AddLogRow("Using IE because exception while getting default browser: " + ex.Message);
             }
 
+            if (Environment.OSVersion.Platform == PlatformID.Unix) all = "xdg-open";
             System.Diagnostics.Process.Start(all, "\"" + url.Replace("\"", "%22") + "\"");
 
             return errSuccess;

@@ -482,7 +482,7 @@ namespace addinMeldeRo
             }
 
             string url = string.Format(m_config.get_Value("URL", "http://crm.zoho.com") + "/crm/ShowEntityInfo.do?id={0}&module={1}&isload=true", id.Substring(1), entityType);
-            System.Diagnostics.Process.Start(url);
+            if (Environment.OSVersion.Platform == PlatformID.Unix) System.Diagnostics.Process.Start("xdg-open", url); else System.Diagnostics.Process.Start(url);
             return errSuccess;
         }
     }

@@ -564,7 +564,7 @@ namespace addinMeldeRo
             string url = m_config.get_Value("URL", "").ToString();
             if (!url.EndsWith("/")) { url += "/"; };
             AddLogRow("Showing contact " + url + ", " + crmModule + ", " + id.Substring(1), true);
-            Process.Start(string.Format("{0}index.php?module={1}&action=DetailView&record={2}", url, crmModule, id.Substring(id.IndexOf('x') + 1)));
+            if (Environment.OSVersion.Platform == PlatformID.Unix) Process.Start("xdg-open", string.Format("{0}index.php?module={1}&action=DetailView&record={2}", url, crmModule, id.Substring(id.IndexOf('x') + 1))); else Process.Start(string.Format("{0}index.php?module={1}&action=DetailView&record={2}", url, crmModule, id.Substring(id.IndexOf('x') + 1)));
             return errSuccess;
         }
     }

@@ -72,6 +72,7 @@ namespace CRMSite
 
 		static void Answer(HttpListenerContext c, int status, string type, byte[] body)
 		{
+			c.Response.KeepAlive = false;
 			c.Response.StatusCode = status;
 			c.Response.ContentType = type;
 			c.Response.ContentLength64 = body.Length;

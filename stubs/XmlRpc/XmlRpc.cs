@@ -44,6 +44,11 @@ namespace CookComputing.XmlRpc
 		public XmlRpcFaultException(int code, string text) : base("Server returned a fault exception: [" + text + "]") { FaultCode = code; FaultString = text; }
 	}
 
+	public class XmlRpcTypeMismatchException : Exception
+	{
+		public XmlRpcTypeMismatchException(string text) : base(text) { }
+	}
+
 	public static class XmlRpcProxyGen
 	{
 		public static T Create<T>()
@@ -161,7 +166,7 @@ namespace CookComputing.XmlRpc
 					for (int i = 0; i < src.Length; i++) a.SetValue(Convert(src[i], type.GetElementType()), i);
 					return a;
 				}
-				return System.Convert.ChangeType(v, type, CultureInfo.InvariantCulture);
+				throw new XmlRpcTypeMismatchException("response contains " + v.GetType().Name + " value where " + type.Name + " expected");
 			}
 		}
 	}

@@ -1,0 +1,55 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Threading;
+
+namespace Melde.Tests
+{
+	/// <summary>Starts the stand-in web CRM site (stubs/CRMSite) on a free loopback port; its
+	/// xdg-open (the browser ShowContact starts) go on the PATH and fetch the page shown.</summary>
+	public class CRMSiteFixture : IDisposable
+	{
+		public readonly string Url;
+		private readonly Process process;
+		private readonly string path = Environment.GetEnvironmentVariable("PATH");
+
+		public CRMSiteFixture()
+		{
+			TcpListener l = new TcpListener(IPAddress.Loopback, 0);
+			l.Start();
+			int port = ((IPEndPoint)l.LocalEndpoint).Port;
+			l.Stop();
+			string bin = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "stubs", "CRMSite", "bin"));
+			process = Process.Start(new ProcessStartInfo("mono", string.Format("\"{0}\" --quiet --port {1}", Path.Combine(bin, "CRMSite.exe"), port)) { UseShellExecute = false });
+			Url = "http://127.0.0.1:" + port;
+			Environment.SetEnvironmentVariable("PATH", bin + ":" + path);
+			for (DateTime end = DateTime.Now.AddSeconds(20); ; Thread.Sleep(200))
+			{
+				try { new TcpClient("127.0.0.1", port).Close(); break; }
+				catch { if (DateTime.Now > end) throw; }
+			}
+		}
+
+		/// <summary>The addresses the site was asked for so far, one a line.</summary>
+		public string Log()
+		{
+			return new WebClient().DownloadString(Url + "/log");
+		}
+
+		/// <summary>Waits until the site was asked for an address that holds the text.</summary>
+		public bool Asked(string text)
+		{
+			for (DateTime end = DateTime.Now.AddSeconds(10); DateTime.Now < end; Thread.Sleep(200))
+				if (Log().Contains(text)) return true;
+			return false;
+		}
+
+		public void Dispose()
+		{
+			try { process.Kill(); } catch { }
+			Environment.SetEnvironmentVariable("PATH", path);
+		}
+	}
+}
