@@ -232,7 +232,8 @@ namespace CRMSite
 					.Select(l => new { Field = l.Groups[1].Value, Like = new Regex("^" + Regex.Escape(l.Groups[2].Value).Replace("%", ".*") + "$", RegexOptions.IgnoreCase) }).ToList()).ToList();
 				recs = recs.Where(e => and.All(or => or.Any(l => l.Like.IsMatch((string)e.Attribute(l.Field) ?? ""))));
 			}
-			if (m.Groups[3].Success) recs = recs.Skip(int.Parse(m.Groups[3].Value)).Take(int.Parse(m.Groups[4].Value));
+			// vtiger answers at most 100 rows a query
+			recs = m.Groups[3].Success ? recs.Skip(int.Parse(m.Groups[3].Value)).Take(Math.Min(100, int.Parse(m.Groups[4].Value))) : recs.Take(100);
 			ok("[" + string.Join(",", recs.Select(Json)) + "]");
 		}
 

@@ -37,15 +37,19 @@ namespace CookComputing.XmlRpc
 
 	public class XmlRpcStruct : Hashtable { }
 
+	[Serializable]
 	public class XmlRpcFaultException : Exception
 	{
+		protected XmlRpcFaultException(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context) : base(info, context) { }
 		public readonly int FaultCode;
 		public readonly string FaultString;
 		public XmlRpcFaultException(int code, string text) : base("Server returned a fault exception: [" + text + "]") { FaultCode = code; FaultString = text; }
 	}
 
+	[Serializable]
 	public class XmlRpcTypeMismatchException : Exception
 	{
+		protected XmlRpcTypeMismatchException(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context) : base(info, context) { }
 		public XmlRpcTypeMismatchException(string text) : base(text) { }
 	}
 

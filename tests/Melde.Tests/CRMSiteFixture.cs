@@ -14,6 +14,7 @@ namespace Melde.Tests
 		public readonly string Url;
 		private readonly Process process;
 		private readonly string path = Environment.GetEnvironmentVariable("PATH");
+		private readonly string browserLog = Path.GetTempFileName();
 
 		public CRMSiteFixture()
 		{
@@ -24,7 +25,10 @@ namespace Melde.Tests
 			string bin = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "stubs", "CRMSite", "bin"));
 			process = Process.Start(new ProcessStartInfo("mono", string.Format("\"{0}\" --quiet --port {1}", Path.Combine(bin, "CRMSite.exe"), port)) { UseShellExecute = false });
 			Url = "http://127.0.0.1:" + port;
+			// the CRMs are separate hosts, the stand-in one: as many connections to it as to all of them
+			ServicePointManager.DefaultConnectionLimit = 20;
 			Environment.SetEnvironmentVariable("PATH", bin + ":" + path);
+			Environment.SetEnvironmentVariable("BROWSER_LOG", browserLog);
 			for (DateTime end = DateTime.Now.AddSeconds(20); ; Thread.Sleep(200))
 			{
 				try { new TcpClient("127.0.0.1", port).Close(); break; }
@@ -38,11 +42,17 @@ namespace Melde.Tests
 			return new WebClient().DownloadString(Url + "/log");
 		}
 
-		/// <summary>Waits until the site was asked for an address that holds the text.</summary>
+		/// <summary>The addresses the stand-in browser was given so far, one a line.</summary>
+		public string Shown()
+		{
+			return File.ReadAllText(browserLog);
+		}
+
+		/// <summary>Waits until the browser was given an address that holds the text.</summary>
 		public bool Asked(string text)
 		{
 			for (DateTime end = DateTime.Now.AddSeconds(10); DateTime.Now < end; Thread.Sleep(200))
-				if (Log().Contains(text)) return true;
+				if (Shown().Contains(text)) return true;
 			return false;
 		}
 
@@ -50,6 +60,8 @@ namespace Melde.Tests
 		{
 			try { process.Kill(); } catch { }
 			Environment.SetEnvironmentVariable("PATH", path);
+			Environment.SetEnvironmentVariable("BROWSER_LOG", null);
+			File.Delete(browserLog);
 		}
 	}
 }

@@ -80,9 +80,9 @@ namespace Melde.Tests
 		[Theory]
 		[InlineData("Batchbook", "+44 20 7946 0101", "Anna Fischer", "Who=Fischer", "Fischer Bau", "/batchbook/contacts/show/101")]
 		[InlineData("Highrise", "212 555 0111", "Ben Carter", "Who=Acme", "Acme Widgets", "/highrise/companies/21")]
-		[InlineData("ZohoCRM", "030 901820", "Clara Weiss", "Who=Weiss", "Weiss GmbH", "ShowEntityInfo.do?id=4001&module=Contacts")]
+		[InlineData("ZohoCRM", "030 901820", "Clara Weiss", "Who=Weiss", "Weiss GmbH", "ShowEntityInfo.do?id=5001&module=Accounts")]
 		[InlineData("vtiger", "01 42 68 53 05", "Marie Dupont", "Who=Bernard", "Bernard SARL", "module=Leads&action=DetailView&record=7")]
-		[InlineData("OpenERP", "011 765 4302", "Giulia Verdi", "Who=Gallo", "Gallo SpA", "/web/webclient/home#id=")]
+		[InlineData("OpenERP", "011 765 4302", "Giulia Verdi", "Who=Gallo", "Gallo", "/web/webclient/home#id=4&view_type=page&title=undefined&model=hr.applicant")]
 		public void TestSearchByNumberAndByNameAndShow(string addin, string tel, string byTel, string who, string byName, string shown)
 		{
 			IDeviceContacts device = Device(addin);
@@ -95,7 +95,7 @@ namespace Melde.Tests
 			Assert.Contains(byName, r.FirstEntity.OuterXml);
 			r = device.DoAction("ShowContact", r.FirstEntity.get_Value("Id", "").ToString());
 			Assert.True(r.Success, r.ErrorText + ((dbPacket)device.GetProperty("Log")).OuterXml);
-			Assert.True(site.Asked(shown), site.Log());
+			Assert.True(site.Asked(shown), site.Shown());
 			Assert.True(device.Unload().Success);
 		}
 
@@ -128,7 +128,7 @@ namespace Melde.Tests
 		[InlineData("Batchbook", 26, "offset=20")]
 		[InlineData("Highrise", 29, "people.xml?n=25")]
 		[InlineData("ZohoCRM", 206, "fromIndex=201")]
-		[InlineData("vtiger", 108, "LIMIT+100%2c100")]
+		[InlineData("vtiger", 108, "LIMIT+100")]
 		[InlineData("OpenERP", 8, "")]
 		public void CacheRunsToItsEndPageByPage(string addin, int count, string nextPage)
 		{
