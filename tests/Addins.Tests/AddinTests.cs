@@ -26,6 +26,7 @@ namespace Addins.Tests
 			Assert.Contains("Microsoft Access", names);
 			Assert.Contains("National Directories", names);
 			Assert.Contains("Google Places", names);
+			Assert.Contains("Batchbook", names);
 		}
 
 		/// <summary>Each page named in ConfigurationControls, given the settings, gives them back.</summary>

@@ -117,6 +117,41 @@ namespace Melde.Tests
 			Assert.Equal(picture, image != null);
 		}
 
+		[Theory]
+		[InlineData("Batchbook", "Who=Fischer", "Fischer Bau", "London")]
+		[InlineData("Highrise", "Who=Carter", "Carter Ltd", "New York")]
+		[InlineData("ZohoCRM", "Who=Weiss", "Weiss GmbH", "Berlin")]
+		[InlineData("vtiger", "Who=Dupont", "Dupont SA", "Paris")]
+		[InlineData("OpenERP", "Who=Rossi", "Rossi Srl", "Milano")]
+		public void AddressBookFindsTheContacts(string addin, string who, string name, string town)
+		{
+			IDeviceContacts device = Device(addin);
+			Assert.True(device.Load().Success);
+			UCClientUI.Contacts book = new UCClientUI.Contacts();
+			book.Initialize(device, new dbPacket("Filter", who + ",MaxRows=10"));
+			ListView list = (ListView)book.Controls[0];
+			Assert.NotEmpty(list.Items);
+			Assert.Equal(name, list.Items[0].Text);
+			Assert.Equal(town, list.Items[0].SubItems[3].Text);
+			Assert.Equal(device.GetProperty("Name"), list.Items[0].SubItems[4].Text);
+		}
+
+		[Theory]
+		[InlineData("Batchbook", "+44 7700 900101", "Anna Fischer")]
+		[InlineData("Highrise", "+1 917 555 0112", "Ben Carter")]
+		[InlineData("ZohoCRM", "030 901820", "Clara Weiss")]
+		[InlineData("vtiger", "06 12 34 56 78", "Marie Dupont")]
+		[InlineData("OpenERP", "+39 333 123 4501", "Rossi Srl")]
+		public void AnInboundCallersNumberIsLookedUp(string addin, string tel, string caller)
+		{
+			// the search the device makes for a new call's other party (UCClient Device.LookUpContact)
+			IDeviceContacts device = Device(addin);
+			Assert.True(device.Load().Success);
+			dbResult r = device.Search("CONTACT", new dbPacket("Filter", "Telephone=" + tel + ",MaxRows=1"));
+			Assert.True(r.Success, r.ErrorText);
+			Assert.Contains(caller, r.FirstEntity.OuterXml);
+		}
+
 		[Fact]
 		public void ZohoGivesNoContactData()
 		{
