@@ -101,7 +101,7 @@ Public Class dbPacket
     Public Property Value(ByVal sPath As String, Optional ByVal oDefault As Object = "") As Object
         Get
             Dim oElement As XmlElement = FindElement(sPath)
-            If oElement Is Nothing Then Return oDefault
+            If oElement Is Nothing Then Return If(oDefault, "")
             Return ConvertTo(oElement.InnerText, oDefault)
         End Get
         Set(ByVal value As Object)

@@ -2,8 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Text;
 using UCClient;
-using Act.Framework.Interfaces;
-using Act.Framework;
 using System.Drawing;
 using System.Data.Odbc;
 using System.Windows.Forms;
@@ -266,7 +264,7 @@ namespace addinCRM
 
                 AddLogRow(url,true);
 
-                Process.Start(url);
+                if (Environment.OSVersion.Platform == PlatformID.Unix) Process.Start("xdg-open", url); else Process.Start(url);
                 return errSuccess;
             }
 

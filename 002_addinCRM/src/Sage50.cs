@@ -205,34 +205,34 @@ namespace addinCRM
                 Microsoft.Win32.RegistryKey rk = rkOdbc.CreateSubKey("addinCRM.Sage50");
                 if (rk != null)
                 {
-                    rk.SetValue("DataPathname", m_config.Value("DataPath", "").ToString());
-                    rk.SetValue("Driver", m_config.Value("Driver", "").ToString());
+                    rk.SetValue("DataPathname", m_config.get_Value("DataPath", "").ToString());
+                    rk.SetValue("Driver", m_config.get_Value("Driver", "").ToString());
                     rk.Close();
                 }
                 rkOdbc.Close();
             }
-            string pswd = Helper.DecryptAES(m_config.Value("EncryptedPassword", "").ToString(), "Sage50");
+            string pswd = Helper.DecryptAES(m_config.get_Value("EncryptedPassword", "").ToString(), "Sage50");
             if (pswd == "")
             {
-                pswd=m_config.Value("Password","").ToString();
+                pswd=m_config.get_Value("Password","").ToString();
             }
-            odbcConn = new OdbcConnection(string.Format("DSN=addinCRM.Sage50;Uid={0};Pwd={1}", m_config.Value("User", "").ToString(), pswd));
+            odbcConn = new OdbcConnection(string.Format("DSN=addinCRM.Sage50;Uid={0};Pwd={1}", m_config.get_Value("User", "").ToString(), pswd));
         }
 
         protected override dbResult find(dbPacket vars)
         {
             dbPacket re = null;
-            int maxrows = int.Parse(vars.Value("MaxRows", 1).ToString());
+            int maxrows = int.Parse(vars.get_Value("MaxRows", 1).ToString());
             int currentrows = 0;
             if (maxrows > 200)
             {
                 maxrows = 200;
             }
-            string Who = vars.Value("Who", null).ToString().Replace("'", "''");
-            string Where = vars.Value("Where", null).ToString().Replace("'", "''");
-            string What = vars.Value("What", null).ToString().Replace("'", "''");
+            string Who = vars.get_Value("Who", null).ToString().Replace("'", "''");
+            string Where = vars.get_Value("Where", null).ToString().Replace("'", "''");
+            string What = vars.get_Value("What", null).ToString().Replace("'", "''");
             string tels = "";
-            string Telephone = vars.Value("Telephone", "").ToString();
+            string Telephone = vars.get_Value("Telephone", "").ToString();
             for (int j = 0; j < Telephone.Length; j++)
             {
                 char s = Telephone[j];
@@ -273,11 +273,11 @@ namespace addinCRM
                     System.Text.StringBuilder sb = new System.Text.StringBuilder();
                     sb.AppendFormat("select top {0} ACCOUNT_REF, NAME, ADDRESS_3, CONTACT_NAME, TELEPHONE, TELEPHONE_2, DEL_ADDRESS_3, DEL_TELEPHONE, E_MAIL from ", maxrows-currentrows);
                     OdbcCommand rec1 = odbcConn.CreateCommand();
-                    if (j==0 && m_config.SubPacket("ledgers",false).SubPacket("Purchase",false).Valid())
+                    if (j==0 && m_config.get_SubPacket("ledgers",false).get_SubPacket("Purchase",false).Valid())
                     {
                         sb.Append("PURCHASE_LEDGER where ");
                     }
-                    if (j == 1 && m_config.SubPacket("ledgers", false).SubPacket("Sales", false).Valid())
+                    if (j == 1 && m_config.get_SubPacket("ledgers", false).get_SubPacket("Sales", false).Valid())
                     {
                         sb.Append("SALES_LEDGER where ");
                     }
@@ -363,22 +363,22 @@ namespace addinCRM
         private dbPacket getContactForSearch(OdbcDataReader rec, string entity)
         {
             dbPacket ctc = new dbPacket("contact");
-            ctc.Value("Id", null, entity[0] + ":" + Convert.ToString(rec["ACCOUNT_REF"]));
+            ctc.set_Value("Id", null, entity[0] + ":" + Convert.ToString(rec["ACCOUNT_REF"]));
 
-            ctc.Value("ContactType", null, "Company");
-            ctc.Value("CompanyName", null, Convert.ToString(rec["NAME"]));
-            ctc.Value("ContactName", null, Convert.ToString(rec["CONTACT_NAME"]));
-            ctc.Value("Email", null, Convert.ToString(rec["E_MAIL"]));
+            ctc.set_Value("ContactType", null, "Company");
+            ctc.set_Value("CompanyName", null, Convert.ToString(rec["NAME"]));
+            ctc.set_Value("ContactName", null, Convert.ToString(rec["CONTACT_NAME"]));
+            ctc.set_Value("Email", null, Convert.ToString(rec["E_MAIL"]));
 
-            dbPacket tele = ctc.SubPacket("Telephone", true);
-            tele.Value("Main", null, Convert.ToString(rec["TELEPHONE"]));
-            tele.Value("Alternative", null, Convert.ToString(rec["TELEPHONE_2"]));
-            tele.Value("Deliveries", null, Convert.ToString(rec["DEL_TELEPHONE"]));
+            dbPacket tele = ctc.get_SubPacket("Telephone", true);
+            tele.set_Value("Main", null, Convert.ToString(rec["TELEPHONE"]));
+            tele.set_Value("Alternative", null, Convert.ToString(rec["TELEPHONE_2"]));
+            tele.set_Value("Deliveries", null, Convert.ToString(rec["DEL_TELEPHONE"]));
 
-            dbPacket address = ctc.SubPacket("Address", true);
-            address = address.SubPacket("Business", true);
+            dbPacket address = ctc.get_SubPacket("Address", true);
+            address = address.get_SubPacket("Business", true);
 
-            address.Value("Town", null, Convert.ToString(rec["ADDRESS_3"]));
+            address.set_Value("Town", null, Convert.ToString(rec["ADDRESS_3"]));
             return ctc;
         }
 
@@ -496,7 +496,7 @@ namespace addinCRM
 
         protected override void cacheStart()
         {
-            cacheEntities = m_config.SubPacket("ledgers",false).Clone("");
+            cacheEntities = m_config.get_SubPacket("ledgers",false).Clone("");
             cacheEntity = null;
         }
 
@@ -515,35 +515,35 @@ namespace addinCRM
         private dbPacket getContactForCache(OdbcDataReader rec, string ledger)
         {
             dbPacket ctc = new dbPacket("contact");
-            ctc.Value("Id", null, ledger[0] + ":" + Convert.ToString(rec["ACCOUNT_REF"]));
-            ctc.Value("ContactName", null, Convert.ToString(rec["CONTACT_NAME"]));
-            ctc.Value("CompanyName", null, Convert.ToString(rec["NAME"]));
-            ctc.Value("ContactType", null, "Company");
-            ctc.Value("Email", null, Convert.ToString(rec["E_MAIL"]));
-            ctc.Value("Website", null, Convert.ToString(rec["WEB_ADDRESS"]));
-            ctc.Value("Department", null, Convert.ToString(rec["DEPT_NAME"]));
+            ctc.set_Value("Id", null, ledger[0] + ":" + Convert.ToString(rec["ACCOUNT_REF"]));
+            ctc.set_Value("ContactName", null, Convert.ToString(rec["CONTACT_NAME"]));
+            ctc.set_Value("CompanyName", null, Convert.ToString(rec["NAME"]));
+            ctc.set_Value("ContactType", null, "Company");
+            ctc.set_Value("Email", null, Convert.ToString(rec["E_MAIL"]));
+            ctc.set_Value("Website", null, Convert.ToString(rec["WEB_ADDRESS"]));
+            ctc.set_Value("Department", null, Convert.ToString(rec["DEPT_NAME"]));
 
-            dbPacket tele = ctc.SubPacket("Telephone", true);
-            tele.Value("Main", null, Convert.ToString(rec["TELEPHONE"]));
-            tele.Value("Alternative", null, Convert.ToString(rec["TELEPHONE_2"]));
-            tele.Value("Deliveries", null, Convert.ToString(rec["DEL_TELEPHONE"]));
+            dbPacket tele = ctc.get_SubPacket("Telephone", true);
+            tele.set_Value("Main", null, Convert.ToString(rec["TELEPHONE"]));
+            tele.set_Value("Alternative", null, Convert.ToString(rec["TELEPHONE_2"]));
+            tele.set_Value("Deliveries", null, Convert.ToString(rec["DEL_TELEPHONE"]));
 
-            dbPacket address = ctc.SubPacket("Address", true);
-            dbPacket breakup = address.SubPacket("Main", true);
+            dbPacket address = ctc.get_SubPacket("Address", true);
+            dbPacket breakup = address.get_SubPacket("Main", true);
 
-            breakup.Value("Street", null, Convert.ToString(rec["ADDRESS_1"]));
-            breakup.Value("Street2", null, Convert.ToString(rec["ADDRESS_2"]));
-            breakup.Value("Town", null, Convert.ToString(rec["ADDRESS_3"]));
-            breakup.Value("State", null, Convert.ToString(rec["ADDRESS_4"]));
-            breakup.Value("PostalCode", null, Convert.ToString(rec["ADDRESS_5"]));
+            breakup.set_Value("Street", null, Convert.ToString(rec["ADDRESS_1"]));
+            breakup.set_Value("Street2", null, Convert.ToString(rec["ADDRESS_2"]));
+            breakup.set_Value("Town", null, Convert.ToString(rec["ADDRESS_3"]));
+            breakup.set_Value("State", null, Convert.ToString(rec["ADDRESS_4"]));
+            breakup.set_Value("PostalCode", null, Convert.ToString(rec["ADDRESS_5"]));
 
-            breakup = address.SubPacket("Deliveries", true);
+            breakup = address.get_SubPacket("Deliveries", true);
 
-            breakup.Value("Street", null, Convert.ToString(rec["DEL_ADDRESS_1"]));
-            breakup.Value("Street2", null, Convert.ToString(rec["DEL_ADDRESS_2"]));
-            breakup.Value("Town", null, Convert.ToString(rec["DEL_ADDRESS_3"]));
-            breakup.Value("State", null, Convert.ToString(rec["DEL_ADDRESS_4"]));
-            breakup.Value("PostalCode", null, Convert.ToString(rec["DEL_ADDRESS_5"]));
+            breakup.set_Value("Street", null, Convert.ToString(rec["DEL_ADDRESS_1"]));
+            breakup.set_Value("Street2", null, Convert.ToString(rec["DEL_ADDRESS_2"]));
+            breakup.set_Value("Town", null, Convert.ToString(rec["DEL_ADDRESS_3"]));
+            breakup.set_Value("State", null, Convert.ToString(rec["DEL_ADDRESS_4"]));
+            breakup.set_Value("PostalCode", null, Convert.ToString(rec["DEL_ADDRESS_5"]));
             return ctc;
         }
     }

@@ -143,7 +143,7 @@ namespace addinCRM
 
         protected override object getProperty(string prop)
         {
-            return null;
+            return prop.ToLower() == "frmcfgsalesbase" ? new cfgSalesBase() : null;
         }
 
         private string getRegistryDbPath()
@@ -162,12 +162,12 @@ namespace addinCRM
 
         protected override System.Drawing.Image icon16
         {
-            get { return addinCRM.Properties.Resources.sales16.ToBitmap(); }
+            get { return addinCRM.Properties.Resources.SalesBase16.ToBitmap(); }
         }
 
         protected override System.Drawing.Image icon32
         {
-            get { return addinCRM.Properties.Resources.sales32.ToBitmap(); }
+            get { return addinCRM.Properties.Resources.SalesBase32.ToBitmap(); }
         }
 
         protected override string name
@@ -228,7 +228,7 @@ namespace addinCRM
         protected override void load()
         {
             string rd = getRegistryDbPath();
-            string cs = m_config.Value("Path", null).ToString();
+            string cs = m_config.get_Value("Path", null).ToString();
             int mode = 4 | 1 | 8 | 16;
             if (cs == "<p>")
             {
@@ -248,6 +248,7 @@ namespace addinCRM
                 cs = rd;
             }
                 
+            if (Type.GetType("Mono.Runtime") != null) throw new NotSupportedException("OleDb (Jet) is not available here"); // an OleDb object's finalizer would end the program
             oleDb = new OleDbConnection(string.Format("Provider=Microsoft.Jet.OLEDB.4.0;Mode={1};Data Source={0}", cs, mode));
             oleDb.Open();
         }
@@ -273,7 +274,7 @@ namespace addinCRM
         {
             StringBuilder tableNames = new StringBuilder();
             List<string> tables = new List<string>();
-            foreach(dbPacket p in m_config.SubPacket("entities",false).SubPackets)
+            foreach(dbPacket p in m_config.get_SubPacket("entities",false).SubPackets)
             {
                 if (p.Name == "Companies")
                 {
@@ -299,12 +300,12 @@ namespace addinCRM
             {
                 queryText = queryText + "(" + tableNames.Remove(0, 1).ToString() + ")";
             }
-            int maxrows = int.Parse(vars.Value("MaxRows", 1).ToString());
+            int maxrows = int.Parse(vars.get_Value("MaxRows", 1).ToString());
             if (maxrows > 200)
             {
                 maxrows = 200;
             }
-            string Telephone = vars.Value("Telephone", "").ToString();
+            string Telephone = vars.get_Value("Telephone", "").ToString();
             string tels = "";
             for (int j = 0; j < Telephone.Length; j++)
             {
@@ -315,9 +316,9 @@ namespace addinCRM
                 }
             }
      
-            string Who = vars.Value("Who", null).ToString().Replace("'", "''");
-            string Where = vars.Value("Where", null).ToString().Replace("'", "''");
-            string What = vars.Value("What", null).ToString().Replace("'", "''");
+            string Who = vars.get_Value("Who", null).ToString().Replace("'", "''");
+            string Where = vars.get_Value("Where", null).ToString().Replace("'", "''");
+            string What = vars.get_Value("What", null).ToString().Replace("'", "''");
             if (Who != "")
             {
                 Who = "%" + Who + "%";
@@ -355,7 +356,7 @@ namespace addinCRM
                 queryText = queryText.Substring(0, queryText.Length - 4);
             }
 
-            string orderBy = getOrderBy(vars.Value("OrderBy", "[S].[Code]").ToString(), tables);
+            string orderBy = getOrderBy(vars.get_Value("OrderBy", "[S].[Code]").ToString(), tables);
             if (orderBy == null)
             {
                 return new dbResult("FAILURE", "DATAERROR", "Invalid sort order");
@@ -605,78 +606,78 @@ namespace addinCRM
             switch (ctype)
             {
                 case 'F':
-                    ctc.Value("ContactType", null, "Person");
+                    ctc.set_Value("ContactType", null, "Person");
                     il = rec["TxtSurname"] + ", " + rec["TxtFirstName"];
-                    ctc.Value("ContactName", null, il);
-                    ctc.Value("CompanyName", null, rec["TxtCompany"].ToString());
-                    ctc.Value("Id", null, "F:" + rec["Code"].ToString());
+                    ctc.set_Value("ContactName", null, il);
+                    ctc.set_Value("CompanyName", null, rec["TxtCompany"].ToString());
+                    ctc.set_Value("Id", null, "F:" + rec["Code"].ToString());
                     break;
                 case 'O':
-                    ctc.Value("ContactType", null, "Company");
-                    ctc.Value("CompanyName", null, rec["TxtCompany"].ToString());
+                    ctc.set_Value("ContactType", null, "Company");
+                    ctc.set_Value("CompanyName", null, rec["TxtCompany"].ToString());
                     il = rec["TxtSurname"].ToString();
                     if (rec["TxtFirstName"].ToString() != "")
                     {
                         il = il + ", " + rec["TxtFirstName"];
                     }
-                    ctc.Value("ContactName", null, il);
-                    ctc.Value("Id", null, "O:" + rec["Code"].ToString());
+                    ctc.set_Value("ContactName", null, il);
+                    ctc.set_Value("Id", null, "O:" + rec["Code"].ToString());
                     break;
                 default:
-                    ctc.Value("ContactType", null, "Company");
-                    ctc.Value("CompanyName", null, rec["TxtCompany"].ToString());
-                    ctc.Value("ContactName", null, rec["TxtSurname"].ToString());
-                    ctc.Value("Id", null, "S:" + rec["Code"].ToString());
+                    ctc.set_Value("ContactType", null, "Company");
+                    ctc.set_Value("CompanyName", null, rec["TxtCompany"].ToString());
+                    ctc.set_Value("ContactName", null, rec["TxtSurname"].ToString());
+                    ctc.set_Value("Id", null, "S:" + rec["Code"].ToString());
                     break;
             }
-            ctc.Value("Website", null, rec["TxtWebSiteURL"].ToString());
-            ctc.Value("Email", null, rec["TxtEmail"].ToString());
-            ctc.Value("Department", null, rec["Txt61"].ToString());
-            ctc.Value("Industry", null, rec["SubIndustry"].ToString());
-            ctc.Value("Title", null, rec["TxtTitle"].ToString());
-            ctc.Value("Owner", null, rec["SalesPerson"].ToString());
-            dbPacket tele = ctc.SubPacket("Telephone", true);
-            tele.Value("Main", null, t.TxtPhone);
-            tele.Value("Fax", null, t.TxtFax);
-            tele.Value("Mobile", null, t.TxtMobile);
-            tele.Value("Direct", null, t.TxtDirectPhone);
-            tele.Value("Home", null, t.TxtHomePhone);
-            dbPacket address = ctc.SubPacket("Address", true);
+            ctc.set_Value("Website", null, rec["TxtWebSiteURL"].ToString());
+            ctc.set_Value("Email", null, rec["TxtEmail"].ToString());
+            ctc.set_Value("Department", null, rec["Txt61"].ToString());
+            ctc.set_Value("Industry", null, rec["SubIndustry"].ToString());
+            ctc.set_Value("Title", null, rec["TxtTitle"].ToString());
+            ctc.set_Value("Owner", null, rec["SalesPerson"].ToString());
+            dbPacket tele = ctc.get_SubPacket("Telephone", true);
+            tele.set_Value("Main", null, t.TxtPhone);
+            tele.set_Value("Fax", null, t.TxtFax);
+            tele.set_Value("Mobile", null, t.TxtMobile);
+            tele.set_Value("Direct", null, t.TxtDirectPhone);
+            tele.set_Value("Home", null, t.TxtHomePhone);
+            dbPacket address = ctc.get_SubPacket("Address", true);
             dbPacket breakup;
             switch (ctype)
             {
                 case 'F':
-                    breakup = address.SubPacket("Business", true);
-                    breakup.Value("Street", null, rec["TxtOtherAddress"].ToString());
-                    breakup.Value("Town", null, rec["Txt62"].ToString());
-                    breakup.Value("State", null, rec["Txt63"].ToString());
-                    breakup.Value("PostalCode", null, rec["TxtPostCode"].ToString());
-                    breakup = address.SubPacket("Home", true);
-                    breakup.Value("Street", null, rec["TxtAddress"].ToString());
-                    breakup.Value("Street2", null, rec["TxtAddress2"].ToString());
-                    breakup.Value("Town", null, rec["TxtSuburb"].ToString());
-                    breakup.Value("State", null, rec["TxtState"].ToString());
-                    breakup.Value("PostalCode", null, rec["Zip"].ToString());
+                    breakup = address.get_SubPacket("Business", true);
+                    breakup.set_Value("Street", null, rec["TxtOtherAddress"].ToString());
+                    breakup.set_Value("Town", null, rec["Txt62"].ToString());
+                    breakup.set_Value("State", null, rec["Txt63"].ToString());
+                    breakup.set_Value("PostalCode", null, rec["TxtPostCode"].ToString());
+                    breakup = address.get_SubPacket("Home", true);
+                    breakup.set_Value("Street", null, rec["TxtAddress"].ToString());
+                    breakup.set_Value("Street2", null, rec["TxtAddress2"].ToString());
+                    breakup.set_Value("Town", null, rec["TxtSuburb"].ToString());
+                    breakup.set_Value("State", null, rec["TxtState"].ToString());
+                    breakup.set_Value("PostalCode", null, rec["Zip"].ToString());
                     break;
                 default:
-                    breakup = address.SubPacket("Main", true);
-                    breakup.Value("Street", null, rec["TxtAddress"].ToString());
-                    breakup.Value("Street2", null, rec["TxtAddress2"].ToString());
-                    breakup.Value("Town", null, rec["TxtSuburb"].ToString());
-                    breakup.Value("State", null, rec["TxtState"].ToString());
-                    breakup.Value("PostalCode", null, rec["TxtPostCode"].ToString());
-                    breakup = address.SubPacket("Deliveries", true);
-                    breakup.Value("Street", null, rec["Txt24"].ToString());
-                    breakup.Value("Street2", null, rec["Txt25"].ToString());
-                    breakup.Value("Town", null, rec["Txt26"].ToString());
-                    breakup.Value("State", null, rec["Txt27"].ToString());
-                    breakup.Value("PostalCode", null, rec["Txt28"].ToString());
-                    breakup = address.SubPacket("Billing", true);
-                    breakup.Value("Street", null, rec["Txt29"].ToString());
-                    breakup.Value("Street2", null, rec["Txt30"].ToString());
-                    breakup.Value("Town", null, rec["Txt31"].ToString());
-                    breakup.Value("State", null, rec["Txt32"].ToString());
-                    breakup.Value("PostalCode", null, rec["Txt33"].ToString());
+                    breakup = address.get_SubPacket("Main", true);
+                    breakup.set_Value("Street", null, rec["TxtAddress"].ToString());
+                    breakup.set_Value("Street2", null, rec["TxtAddress2"].ToString());
+                    breakup.set_Value("Town", null, rec["TxtSuburb"].ToString());
+                    breakup.set_Value("State", null, rec["TxtState"].ToString());
+                    breakup.set_Value("PostalCode", null, rec["TxtPostCode"].ToString());
+                    breakup = address.get_SubPacket("Deliveries", true);
+                    breakup.set_Value("Street", null, rec["Txt24"].ToString());
+                    breakup.set_Value("Street2", null, rec["Txt25"].ToString());
+                    breakup.set_Value("Town", null, rec["Txt26"].ToString());
+                    breakup.set_Value("State", null, rec["Txt27"].ToString());
+                    breakup.set_Value("PostalCode", null, rec["Txt28"].ToString());
+                    breakup = address.get_SubPacket("Billing", true);
+                    breakup.set_Value("Street", null, rec["Txt29"].ToString());
+                    breakup.set_Value("Street2", null, rec["Txt30"].ToString());
+                    breakup.set_Value("Town", null, rec["Txt31"].ToString());
+                    breakup.set_Value("State", null, rec["Txt32"].ToString());
+                    breakup.set_Value("PostalCode", null, rec["Txt33"].ToString());
                     break;
             }
             return ctc;
@@ -709,12 +710,12 @@ namespace addinCRM
                     case "Individual":
                         QueryText = "select * from [F]";
                         break;
-                    case "Other":
+                    case "Contacts":
                         QueryText = "select * from [O]";
                         break;
                     default:
                         QueryText = "select * from [S]";
-                        if (cacheEntity != null)
+                        if (cacheEntity.SubPackets.Count > 0)
                         {
                             QueryText = QueryText + " where [Status] IN (";
                             string comma = "";
@@ -742,12 +743,12 @@ namespace addinCRM
                 AddLogRow("CacheRecord failed because cache object is closed");
                 return new dbResult("FAILURE", "WRONGSTATE", "Cache object is not open. Try CacheStart again.");
             }
-            return new dbResult("SUCCESS", getContact( (cacheEntity.Name == "Individual" ) ? 'F' : (cacheEntity.Name =="Other" ? 'O' : 'S'), oleCache));
+            return new dbResult("SUCCESS", getContact( (cacheEntity.Name == "Individual" ) ? 'F' : (cacheEntity.Name =="Contacts" ? 'O' : 'S'), oleCache));
         }
 
         protected override void cacheStart()
         {
-            cacheEntities = m_config.SubPacket("statuses", false).Clone("");
+            cacheEntities = m_config.get_SubPacket("entities", false).Clone("");
             cacheEntity = null;
         }
 

@@ -105,7 +105,7 @@ namespace addinCRM
 		{
 			odcDatabase = new System.Data.OleDb.OleDbConnection(
 				string.Format("Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0};Mode=1",
-				m_config.get("Path", "")));
+				m_config.get_Value("Path", "")));
 		}
 
 		protected override void unload()
@@ -142,7 +142,7 @@ namespace addinCRM
 			//
 			//copy entities (destroy on read) - real list is cached
 			//
-			cacheEntities = m_config.get("entities", false).Clone();
+			cacheEntities = m_config.get_SubPacket("entities", false).Clone();
 			cacheEntity = null;
 			cacheRecs = null;
 

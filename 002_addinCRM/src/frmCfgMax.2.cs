@@ -12,12 +12,13 @@ namespace addinCRM
             set
             {
                 _config = value;
+                UpdateData(false);
             }
             get
             {
-                _config.data.SetValue("Companies",ckbCompanies.Checked);
-                _config.data.SetValue("Contacts",ckbContacts.Checked);
-                _config.data.SetValue("Individuals",ckbIndividuals.Checked);
+                _config.set_SubPacket("types\\Companies", false, ckbCompanies.Checked ? new UCClient.dbPacket("Companies") : null);
+                _config.set_SubPacket("types\\Contacts", false, ckbContacts.Checked ? new UCClient.dbPacket("Contacts") : null);
+                _config.set_SubPacket("types\\Individuals", false, ckbIndividuals.Checked ? new UCClient.dbPacket("Individuals") : null);
                 return _config;
             }
         }
@@ -31,15 +32,15 @@ namespace addinCRM
         {
             if (bSaveandValidate)
             {
-                _config.data.SetValue("Companies", ckbCompanies.Checked);
-                _config.data.SetValue("Contacts", ckbContacts.Checked);
-                _config.data.SetValue("Individuals", ckbIndividuals.Checked);
+                _config.set_SubPacket("types\\Companies", false, ckbCompanies.Checked ? new UCClient.dbPacket("Companies") : null);
+                _config.set_SubPacket("types\\Contacts", false, ckbContacts.Checked ? new UCClient.dbPacket("Contacts") : null);
+                _config.set_SubPacket("types\\Individuals", false, ckbIndividuals.Checked ? new UCClient.dbPacket("Individuals") : null);
             }
             else
             {
-                ckbCompanies.Checked = ((string)_config.data.GetValue("Companies")).ToLower() == "true";
-                ckbContacts.Checked = ((string)_config.data.GetValue("Contacts")).ToLower() == "true";
-                ckbIndividuals.Checked = ((string)_config.data.GetValue("Individuals")).ToLower() == "true";
+                ckbCompanies.Checked = _config.get_SubPacket("types\\Companies", false).Valid();
+                ckbContacts.Checked = _config.get_SubPacket("types\\Contacts", false).Valid();
+                ckbIndividuals.Checked = _config.get_SubPacket("types\\Individuals", false).Valid();
             }
         }
     }

@@ -21,7 +21,7 @@ namespace addinCRM
             get
             {
                 dbPacket outpacket = new dbPacket("config");
-                outpacket.Value("Path", null, tbPath.Text);
+                outpacket.set_Value("Path", null, tbPath.Text);
                 dbPacket entities = new dbPacket("entities", "");
                 foreach (string s in clbEntities.CheckedItems)
                 {
@@ -34,8 +34,8 @@ namespace addinCRM
             {
                 if (value != null && value.Valid())
                 {
-                    tbPath.Text = value.Value("Path", "").ToString();
-                    foreach (dbPacket Entity in value.SubPacket("entities", false).SubPackets)
+                    tbPath.Text = value.get_Value("Path", "").ToString();
+                    foreach (dbPacket Entity in value.get_SubPacket("entities", false).SubPackets)
                     {
                         if (clbEntities.Items.Contains(Entity.Name))
                         {
@@ -80,6 +80,7 @@ namespace addinCRM
         {
             try
             {
+                if (Type.GetType("Mono.Runtime") != null) throw new NotSupportedException("OleDb (Jet) is not available here"); // an OleDb object's finalizer would end the program
                 System.Data.OleDb.OleDbConnection oleDb = new System.Data.OleDb.OleDbConnection(string.Format("Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0};Mode=1", tbPath.Text));
                 oleDb.Open();
                 System.Data.OleDb.OleDbCommand oc = new System.Data.OleDb.OleDbCommand("SELECT Count(*) FROM Companies", oleDb);

@@ -41,6 +41,41 @@ namespace Galrelin.Base.Contacts
 			return hWnd != 0;
 		}
 
+		public static bool SetForegroundWindow(IntPtr hWnd)
+		{
+			return hWnd != IntPtr.Zero;
+		}
+
+		public static void BringToFront(int hWnd)
+		{
+		}
+
+		/// <summary>The top window whose title and class match: none on the X display here.</summary>
+		public static IntPtr FindWindowRegex(string titleRx, string classRx, IntPtr parent)
+		{
+			return IntPtr.Zero;
+		}
+
+		[Flags] public enum EFileAccess : uint { GenericWrite = 0x40000000 }
+		[Flags] public enum EFileShare : uint { Read = 1 }
+		public enum ECreationDisposition : uint { OpenExisting = 3 }
+		[Flags] public enum EFileAttributes : uint { Normal = 0x80 }
+
+		/// <summary>kernel32's CreateFile of a named pipe: no Windows pipe here, the handle is invalid.</summary>
+		public static Microsoft.Win32.SafeHandles.SafeFileHandle CreateFile(string name, EFileAccess access, EFileShare share, IntPtr security, ECreationDisposition disposition, EFileAttributes attributes, IntPtr template)
+		{
+			return new Microsoft.Win32.SafeHandles.SafeFileHandle(new IntPtr(-1), true);
+		}
+
+		public static class ClsLookupAccountName
+		{
+			/// <summary>The logon's security id as Windows names it; here the user's name.</summary>
+			public static string GetLogonId()
+			{
+				return Environment.UserName;
+			}
+		}
+
 		private static RijndaelManaged aes(string key)
 		{
 			RijndaelManaged rm = new RijndaelManaged();
