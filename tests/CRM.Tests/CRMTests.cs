@@ -162,5 +162,24 @@ namespace CRM.Tests
 			GC.Collect();
 			GC.WaitForPendingFinalizers();
 		}
+
+		[Fact]
+		public void AddressBookShowsTheCRMsContacts()
+		{
+			UCClientUI.Contacts book = new UCClientUI.Contacts();
+			book.Initialize(Loaded(new addinCRM.Maximizer(), Maximizer()), new dbPacket("Filter", "Who=doe,MaxRows=5"));
+			ListView list = (ListView)book.Controls[0];
+			Assert.Equal(1, list.Items.Count);
+			Assert.Equal("Acme Tools Ltd", list.Items[0].Text);
+			Assert.Equal("07700900123", list.Items[0].SubItems[2].Text);
+			Assert.Equal("Manchester", list.Items[0].SubItems[3].Text);
+			Assert.Equal("Maximizer", list.Items[0].SubItems[4].Text);
+		}
+
+		[Fact]
+		public void AValueMissingWithNoDefaultReadsEmpty()
+		{
+			Assert.Equal("", new dbPacket("Filter", "Telephone=0123").get_Value("Who", null));
+		}
 	}
 }
