@@ -155,6 +155,14 @@ namespace CRM.Tests
 			so.Initialize(Config("DSN=addinCRM.NAV,Username=crm", "SuperOffice", "crmpass", "entities", "Companies", "Contacts"));
 			so.Load();
 			Assert.False(so.Search("CONTACT", new dbPacket("Filter", "Who=Cannon,MaxRows=1")).Success);
+			IDeviceContacts sage = new addinCRM.Sage50();
+			sage.Initialize(Config("DataPath=/tmp/ACCDATA,Driver=Sage Line 50 v17,User=manager", "Sage50", "x", "ledgers", "Sales"));
+			Assert.False(sage.Load().Success);
+			Assert.False(sage.Search("CONTACT", new dbPacket("Filter", "Telephone=0123456,MaxRows=1")).Success);
+			IDeviceContacts nav = Loaded(new addinCRM.NAV(), Config("DBType=1,DSN=addinCRM.NAV,Shared=1,User=crm", "ENCRYPTION_KEY_PLACEHOLDER", "crmpass", "entities", "Contacts"));
+			Assert.True(nav.CacheStart("CONTACT").Success);
+			Assert.False(nav.CacheRecord().Success);
+			nav.CacheStop();
 			IDeviceContacts sales = new addinCRM.Sales();
 			sales.Initialize(Config("Path=/tmp/sales.mdb", "x", "", "entities", "Companies"));
 			Assert.False(sales.Load().Success);
