@@ -56,6 +56,19 @@ namespace Galrelin.Base.Contacts
 			return IntPtr.Zero;
 		}
 
+		/// <summary>Type.GetTypeFromProgID, which Mono lacks: without COM, the managed class that carries the
+		/// ProgId in an Interop.*.dll beside the add-ins (a stand-in from stubs/); null when none does.</summary>
+		public static Type GetTypeFromProgID(string progId)
+		{
+			try { return Type.GetTypeFromProgID(progId); }
+			catch (NotImplementedException) { }
+			foreach (string file in Directory.GetFiles(Path.GetDirectoryName(typeof(Helper).Assembly.Location), "Interop.*.dll"))
+				foreach (Type t in System.Reflection.Assembly.LoadFrom(file).GetExportedTypes())
+					foreach (System.Runtime.InteropServices.ProgIdAttribute a in t.GetCustomAttributes(typeof(System.Runtime.InteropServices.ProgIdAttribute), false))
+						if (string.Equals(a.Value, progId, StringComparison.OrdinalIgnoreCase)) return t;
+			return null;
+		}
+
 		[Flags] public enum EFileAccess : uint { GenericWrite = 0x40000000 }
 		[Flags] public enum EFileShare : uint { Read = 1 }
 		public enum ECreationDisposition : uint { OpenExisting = 3 }
