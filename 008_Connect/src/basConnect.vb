@@ -166,6 +166,12 @@ ErrorHandler:
             Case "SETTINGS"
                 ' Configuration runs on its own STA thread, which Windows Forms needs, so the tray
                 ' thread is not blocked.
+                ' Under Mono a form on a second thread hangs when it scrolls (the tray's thread reads its X
+                ' events), so there the dialog runs on the tray's thread.
+                If Type.GetType("Mono.Runtime") IsNot Nothing Then
+                    gfrmSplash.BeginInvoke(New Action(Of Object)(AddressOf ClientApp.Async_Configure), New Object() {Nothing})
+                    Exit Select
+                End If
                 Dim thrd1 As New System.Threading.Thread(AddressOf ClientApp.Async_Configure)
                 thrd1.SetApartmentState(Threading.ApartmentState.STA)
                 thrd1.Start()

@@ -97,6 +97,8 @@ Error_Handler:
             Dim xConfig As dbPacket = xDevice.Clone("Configuration")
             If xConfig.Value("Id") = "" Then xConfig.Value("Id") = xDevice.Name
             If xConfig.Value("Server") = "" Then xConfig.Value("Server") = sServer
+            ' each device is registered by its id: the add-ins take theirs from here
+            oDevice.Id = CStr(xConfig.Value("Id"))
             oDevice.Initialize(xConfig)
             AccountManagementGlobal.Register(oDevice)
             gDevice.AddAccount(oDevice)

@@ -174,8 +174,16 @@ namespace CRM.Tests
 		[Fact]
 		public void AddressBookShowsTheCRMsContacts()
 		{
+			// the program loads each add-in of its settings as an account, by the device's id
+			dbPacket settings = new dbPacket("Configuration");
+			dbPacket devices = settings.get_SubPacket("Machine\\Devices", true);
+			devices.Append(Maximizer().Clone("CRM1"));
+			devices.Append(Config("DBType=1,DSN=addinCRM.NAV,Shared=1,User=crm", "ENCRYPTION_KEY_PLACEHOLDER", "crmpass", "entities", "Contacts").Clone("CRM2"));
+			devices.set_Value("CRM1\\ShortName", null, "addinCRM.Maximizer");
+			devices.set_Value("CRM2\\ShortName", null, "addinCRM.NAV");
+			UCClientUI.UCClientUi.Initialize("CRM tests", "CRM", settings, false);
 			UCClientUI.Contacts book = new UCClientUI.Contacts();
-			book.Initialize(Loaded(new addinCRM.Maximizer(), Maximizer()), new dbPacket("Filter", "Who=doe,MaxRows=5"));
+			book.Initialize(null, new dbPacket("Filter", "Who=doe,MaxRows=5"));
 			ListView list = (ListView)book.Controls[0];
 			Assert.Equal(1, list.Items.Count);
 			Assert.Equal("Acme Tools Ltd", list.Items[0].Text);
