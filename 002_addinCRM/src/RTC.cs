@@ -49,7 +49,7 @@ namespace addinCRM
 				return new dbResult ("FAILURE", "UNDERLYING", "No ID to show");
 			}
 
-			string myPath = System.IO.Path.Combine (Environment.GetFolderPath (Environment.SpecialFolder.ProgramFiles), @"Real Time\Link System\RTCCTI.exe");
+			string myPath = System.IO.Path.Combine (Environment.GetFolderPath (Environment.SpecialFolder.ProgramFiles), "Real Time", "Link System", "RTCCTI.exe");
 			if (!System.IO.File.Exists (myPath))
 			{
 				AddLogRow("Cannot show contact, file does not exist: " + myPath);
