@@ -73,12 +73,12 @@ namespace CRM.Tests
 		[Fact]
 		public void RTCFindsTheCustomerOfANumberUnderItsDDI()
 		{
-			dbResult r = Loaded("01134960100").Search("CONTACT", new dbPacket("Filter", "Telephone=0113 496 0555,MaxRows=1"));
+			dbResult r = Loaded("01134960100").Search("CONTACT", new dbPacket("Filter", "Telephone=0113 496 0611,MaxRows=1"));
 			Assert.True(r.Success, r.OuterXml);
 			dbPacket customer = r.Packet.SubPackets[0].SubPackets[0];
 			Assert.Equal("Northgate Plumbing Ltd", customer.get_Value("CompanyName", ""));
-			Assert.Equal("01134960555", customer.get_Value("Id", ""));
-			r = Loaded("01134960200").Search("CONTACT", new dbPacket("Filter", "Telephone=01134960555,MaxRows=1"));
+			Assert.Equal("01134960611", customer.get_Value("Id", ""));
+			r = Loaded("01134960200").Search("CONTACT", new dbPacket("Filter", "Telephone=01134960611,MaxRows=1"));
 			Assert.Contains("Headingley Lettings", r.Packet.OuterXml);
 		}
 
@@ -117,11 +117,11 @@ namespace CRM.Tests
 			Environment.SetEnvironmentVariable("CRMINTEROP_LOG", log);
 			string cwd = Environment.CurrentDirectory;
 			Environment.CurrentDirectory = Path.Combine(DbFixture.Root, "bin");	// Program Files is "" under Mono: RTCCTI.exe is looked for from here
-			dbResult shown = rtc.DoAction("ShowContact", "01134960555");
+			dbResult shown = rtc.DoAction("ShowContact", "01134960611");
 			Environment.CurrentDirectory = cwd;
 			Assert.True(shown.Success, shown.OuterXml);
 			for (DateTime end = DateTime.Now.AddSeconds(10); !File.Exists(log) && DateTime.Now < end; System.Threading.Thread.Sleep(200)) { }
-			Assert.Equal("RTCCTI 01134960100 01134960555", File.ReadAllText(log).Trim());
+			Assert.Equal("RTCCTI 01134960100 01134960611", File.ReadAllText(log).Trim());
 			Timer close = new Timer { Interval = 500 };
 			close.Tick += (s, e) => { foreach (Form f in Application.OpenForms) f.Close(); };
 			close.Start();
