@@ -123,7 +123,7 @@ namespace CRM.Tests
 			for (DateTime end = DateTime.Now.AddSeconds(10); !File.Exists(log) && DateTime.Now < end; System.Threading.Thread.Sleep(200)) { }
 			Assert.Equal("RTCCTI 01134960100 01134960611", File.ReadAllText(log).Trim());
 			Timer close = new Timer { Interval = 500 };
-			close.Tick += (s, e) => { foreach (Form f in Application.OpenForms) f.Close(); };
+			close.Tick += (s, e) => { foreach (Form f in new System.Collections.ArrayList(Application.OpenForms)) if (f.Text == "RealTime Communications") f.Close(); };
 			close.Start();
 			Assert.Equal("FAILURE", rtc.DoAction("ShowContact", "#").Status);
 			close.Stop();
