@@ -69,25 +69,37 @@ Public Module Win32
         Try
             SyncLock m_Lock
                 If Display() = IntPtr.Zero Then Return 0
-                Return FindIn(XDefaultRootWindow(m_Display), sTitle).ToInt64()
+                Return FindIn(XDefaultRootWindow(m_Display), Function(s) s = sTitle).ToInt64()
             End SyncLock
         Catch ex As Exception
             Return 0
         End Try
     End Function
 
-    Private Function FindIn(ByVal hWindow As IntPtr, ByVal sTitle As String) As IntPtr
+    ''' <summary>The first window whose title matches the regular expression; 0 when none.</summary>
+    Public Function FindWindowRegex(ByVal sTitlePattern As String) As Long
+        Try
+            SyncLock m_Lock
+                If Display() = IntPtr.Zero Then Return 0
+                Return FindIn(XDefaultRootWindow(m_Display), Function(s) Text.RegularExpressions.Regex.IsMatch(s, sTitlePattern)).ToInt64()
+            End SyncLock
+        Catch ex As Exception
+            Return 0
+        End Try
+    End Function
+
+    Private Function FindIn(ByVal hWindow As IntPtr, ByVal fTitle As Func(Of String, Boolean)) As IntPtr
         Dim pName As IntPtr
         If XFetchName(m_Display, hWindow, pName) <> 0 AndAlso pName <> IntPtr.Zero Then
             Dim sName As String = Marshal.PtrToStringAnsi(pName)
             XFree(pName)
-            If sName = sTitle Then Return hWindow
+            If fTitle(sName) Then Return hWindow
         End If
         Dim hRoot, hParent, pChildren As IntPtr, iCount As Integer
         If XQueryTree(m_Display, hWindow, hRoot, hParent, pChildren, iCount) = 0 Then Return IntPtr.Zero
         Try
             For i As Integer = 0 To iCount - 1
-                Dim hFound As IntPtr = FindIn(Marshal.ReadIntPtr(pChildren, i * IntPtr.Size), sTitle)
+                Dim hFound As IntPtr = FindIn(Marshal.ReadIntPtr(pChildren, i * IntPtr.Size), fTitle)
                 If hFound <> IntPtr.Zero Then Return hFound
             Next
         Finally

@@ -50,10 +50,12 @@ namespace Galrelin.Base.Contacts
 		{
 		}
 
-		/// <summary>The top window whose title and class match: none on the X display here.</summary>
+		/// <summary>The window whose title matches, on the X display (UCClient.Win32); X windows have no
+		/// Windows class, so a class pattern finds none.</summary>
 		public static IntPtr FindWindowRegex(string titleRx, string classRx, IntPtr parent)
 		{
-			return IntPtr.Zero;
+			if (!string.IsNullOrEmpty(classRx)) return IntPtr.Zero;
+			return new IntPtr(UCClient.Win32.FindWindowRegex(titleRx));
 		}
 
 		/// <summary>Type.GetTypeFromProgID, which Mono lacks: without COM, the managed class that carries the
