@@ -19,7 +19,7 @@ namespace CRM.Tests
 
 		private static dbPacket Config(string password)
 		{
-			dbPacket cfg = new dbPacket("Configuration", "Server=127.0.0.1,User=office");
+			dbPacket cfg = new dbPacket("Configuration", "Id=CRM1,Server=127.0.0.1,User=office");
 			cfg.set_Value("School", null, "Greenfield Primary");
 			cfg.set_Value("EncryptedPassword", null, Galrelin.Base.Contacts.Helper.EncryptAES(Encoding.UTF8.GetBytes(password), "SIMS"));
 			cfg.get_SubPacket("entities", true).AppendValues("Agencies");
@@ -108,9 +108,9 @@ namespace CRM.Tests
 		}
 
 		[Fact]
-		public void ShowPopsTheRecordInTheSIMSWindow()
+		public void ShowPopsTheRecordInTheSIMSWindowAndAnInboundCallerIsShown()
 		{
-			IDeviceContacts sims = new addinCRM.SIMS();
+			IDeviceContacts sims = Loaded();
 			Assert.Equal("NOTREADY", sims.DoAction("ShowContact", "P2").ErrorCode);
 			string log = Path.Combine(Path.GetTempPath(), "PopSIMS-" + Guid.NewGuid().ToString("N") + ".log");
 			Environment.SetEnvironmentVariable("POPSIMS_LOG", log);
@@ -121,8 +121,16 @@ namespace CRM.Tests
 				dbResult shown = sims.DoAction("ShowContact", "P2");
 				Assert.True(shown.Success, shown.OuterXml);
 				Assert.True(Within(20, () => File.Exists(log) && File.ReadAllText(log).Contains("show P2 Daniel Okafor in ")));
+				// the program's lookup of a new call's number, then Show through the device id it keeps (UCClient.Device)
+				dbResult found = sims.Search("CONTACT", new dbPacket("Filter", "Telephone=07700900456,MaxRows=1"));
+				Assert.Contains("Sarah Clarkson", found.FirstEntity.OuterXml);
+				Device program = new Device();
+				program.AddAccount(sims);
+				Assert.Equal("CRM1", sims.Id);
+				Assert.True(program.DoAction("ShowContact", sims.Id + ":" + found.FirstEntity.Id).Success);
+				Assert.True(Within(20, () => File.ReadAllText(log).Contains("show P3 Sarah Clarkson in ")));
 			}
-			finally { window.Kill(); }
+			finally { window.Kill(); sims.Unload(); }
 		}
 
 		[Fact]
