@@ -163,7 +163,7 @@ namespace addinCRM
             iRecC = null;
             iRecC2 = null;
 
-            this.tlbiRec = Type.GetTypeFromProgID("IRecCOM2.iRecC");
+            this.tlbiRec = Helper.GetTypeFromProgID("IRecCOM2.iRecC");
         }
 
         string lastId = "0";

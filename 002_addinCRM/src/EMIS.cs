@@ -1,6 +1,5 @@
 using System;
 using System.Linq;
-using Act.Framework;
 using UCClient;
 using System.Drawing;
 using System.Windows.Forms;
@@ -431,6 +430,10 @@ namespace addinCRM
                 internal string Error;
                 internal Outcomes.SwapPatient Outcome;
             }
+            internal struct GetPatientSequenceResult
+            {
+                internal Outcomes.GetPatientSequence Outcome;
+            }
             #endregion
 
             internal string sessionID = null;
@@ -461,9 +464,9 @@ namespace addinCRM
                         {
                             Type t;
                             if (applicationType == AppTypes.Web)
-                                t = Type.GetTypeFromProgID("EM_PACC.PatientAccessEMISWebV3_2");
+                                t = Helper.GetTypeFromProgID("EM_PACC.PatientAccessEMISWebV3_2");
                             else
-                                t = Type.GetTypeFromProgID("EM_PACC.PatientAccess");
+                                t = Helper.GetTypeFromProgID("EM_PACC.PatientAccess");
                             ret = Activator.CreateInstance(t);
                         }
                         catch (Exception) { }
@@ -479,9 +482,9 @@ namespace addinCRM
                 {
                     Type t;
                     if (applicationType == AppTypes.Web)
-                        t = Type.GetTypeFromProgID("EM_PACC.PatientAccessEMISWebV3_2");
+                        t = Helper.GetTypeFromProgID("EM_PACC.PatientAccessEMISWebV3_2");
                     else
-                        t = Type.GetTypeFromProgID("EM_PACC.PatientAccess");
+                        t = Helper.GetTypeFromProgID("EM_PACC.PatientAccess");
                     ret = Activator.CreateInstance(t);
                 }
 

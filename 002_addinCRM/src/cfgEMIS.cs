@@ -36,7 +36,7 @@ namespace addinCRM
 		public dbPacket GetValues()
 		{
 			dbPacket cfg = new dbPacket("xml");
-			cfg.Append(Config);
+			foreach (dbPacket value in Config.SubPackets) cfg.Append(value);
 
 			return cfg;
 		}

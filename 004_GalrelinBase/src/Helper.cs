@@ -56,6 +56,25 @@ namespace Galrelin.Base.Contacts
 			return IntPtr.Zero;
 		}
 
+		public const int WM_KEYDOWN = 0x100;
+		public const int WM_KEYUP = 0x101;
+
+		/// <summary>The top window of the class and title: none on the X display here.</summary>
+		public static IntPtr FindWindow(string className, string title)
+		{
+			return IntPtr.Zero;
+		}
+
+		public static bool PostMessage(IntPtr hWnd, int msg, IntPtr wParam, IntPtr lParam)
+		{
+			return hWnd != IntPtr.Zero;
+		}
+
+		/// <summary>Types the keys ("{112}" a key code) into the window: none here.</summary>
+		public static void SendDosKeys(IntPtr hWnd, string keys, bool shift, bool ctrl, bool alt, bool wait)
+		{
+		}
+
 		/// <summary>Type.GetTypeFromProgID, which Mono lacks: without COM, the managed class that carries the
 		/// ProgId in an Interop.*.dll beside the add-ins (a stand-in from stubs/); null when none does.</summary>
 		public static Type GetTypeFromProgID(string progId)
