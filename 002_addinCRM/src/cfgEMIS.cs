@@ -28,8 +28,7 @@ namespace addinCRM
 			if (cfg == null || !cfg.Valid())
 				Config = null;
 			else {
-				Config = cfg.get_SubPacket("addinconfig", false);
-				if (Config.OuterXml == "") Config = cfg;
+				Config = cfg.get_SubPacket("addinconfig", false).OuterXml == "" ? cfg : cfg.get_SubPacket("addinconfig", false);
 			}
 		}
 
