@@ -28,15 +28,14 @@ namespace addinCRM
 			if (cfg == null || !cfg.Valid())
 				Config = null;
 			else {
-				Config = cfg.get_SubPacket("addinconfig", false);
-				if (Config.OuterXml == "") Config = cfg;
+				Config = cfg.get_SubPacket("addinconfig", false).OuterXml == "" ? cfg : cfg.get_SubPacket("addinconfig", false);
 			}
 		}
 
 		public dbPacket GetValues()
 		{
 			dbPacket cfg = new dbPacket("xml");
-			cfg.Append(Config);
+			foreach (dbPacket value in Config.SubPackets) cfg.Append(value);
 
 			return cfg;
 		}
