@@ -234,7 +234,7 @@ namespace addinCRM
             retpkt.set_Value("Id", null, nd.UniversalID);
 
 
-            foreach (dbPacket fld in m_config.get_SubPackets("field"))
+            foreach (dbPacket fld in m_config.get_SubPacket("addinconfig", false).get_SubPackets("field"))
             {
                 try
                 {
@@ -293,7 +293,7 @@ namespace addinCRM
         protected override void cacheStart()
         {
             ndCacheRec = null;
-            ndcCacheRecs = ndNotes.Search("Form = " + m_config.get_Value("Form", "").ToString(), null, 0);
+            ndcCacheRecs = ndNotes.Search("Form = \"" + m_config.get_Value("Form", "").ToString() + "\"", null, 0);
         }
 
         protected override void cacheStop()
@@ -307,7 +307,7 @@ namespace addinCRM
             try
             {
                 //late binding
-                Type NotesUIWorkspaceClass = Type.GetTypeFromProgID("Notes.NotesUIWorkspace");
+                Type NotesUIWorkspaceClass = Helper.GetTypeFromProgID("Notes.NotesUIWorkspace");
                 object nuiCur = Activator.CreateInstance(NotesUIWorkspaceClass);
 
                 if (nuiCur == null)
@@ -459,6 +459,9 @@ namespace addinCRM
             {
                 AddLogRow("Load failed. Database is not open.");
             }
+            m_Form = m_config.get_Value("Form", "").ToString();
+            NotesForm nfForm = ndNotes.GetForm(m_Form);
+            if (nfForm != null) m_FieldList = Array.ConvertAll((object[])nfForm.Fields, Convert.ToString);
         }
 
         protected override void load()
@@ -550,7 +553,7 @@ namespace addinCRM
                 if (who != "")
                 {
                     sOnlineSelect += "(@Contains(";
-                    foreach (dbPacket fld in m_config.get_SubPackets("field"))
+                    foreach (dbPacket fld in m_config.get_SubPacket("addinconfig", false).get_SubPackets("field"))
                     {
                         if (fld.InnerText != "")
                         {
@@ -576,7 +579,7 @@ namespace addinCRM
                 if (telTyped != "")
                 {
                     sOnlineSelect += "(@Matches(";
-                    foreach (dbPacket fld in m_config.get_SubPackets("field"))
+                    foreach (dbPacket fld in m_config.get_SubPacket("addinconfig", false).get_SubPackets("field"))
                     {
                         if (fld.InnerText != "" && fld.get_Attribute("type", "").ToString() == "Phone number")
                         {
@@ -593,7 +596,7 @@ namespace addinCRM
                 if (where != "")
                 {
                     sOnlineSelect += "(@Contains(";
-                    foreach (dbPacket fld in m_config.get_SubPackets("field"))
+                    foreach (dbPacket fld in m_config.get_SubPacket("addinconfig", false).get_SubPackets("field"))
                     {
                         if (fld.InnerText != "" && fld.get_Attribute("type", "").ToString() == "Address")
                         {
