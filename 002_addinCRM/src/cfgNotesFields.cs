@@ -34,7 +34,7 @@ namespace addinCRM
             {
                 var p = new UCClient.dbPacket();
                 for (int i = 0; i < packets.Count; i++)
-                    p.Merge(packets[i], false);
+                    p.Merge(packets[i], true);
                 Config = p;
             }
         }
