@@ -22,7 +22,7 @@ namespace Domino
 	}
 
 	/// <summary>A session under one ID of the data file; only this machine's databases (server empty,
-	/// 127.0.0.1 or localhost) are reached.</summary>
+	/// 127.0.0.1 or localhost, with any port) are reached.</summary>
 	public class NotesSessionClass : NotesSession
 	{
 		private XmlElement m_Data;
@@ -62,7 +62,8 @@ namespace Domino
 		public NotesDatabase GetDatabase(string server, string dbfile, bool createOnFail)
 		{
 			if (m_Data == null) throw new COMException("Notes error: the session is not initialized");
-			if (!(server == "" || server == "127.0.0.1" || string.Equals(server, "localhost", StringComparison.OrdinalIgnoreCase)))
+			string host = server.Split(':')[0];
+			if (!(host == "" || host == "127.0.0.1" || string.Equals(host, "localhost", StringComparison.OrdinalIgnoreCase)))
 				throw new COMException("Notes error: server " + server + " cannot be reached (only this machine)");
 			XmlElement db = m_Data.SelectNodes("Database").Cast<XmlElement>().FirstOrDefault(e => string.Equals(e.GetAttribute("name"), dbfile, StringComparison.OrdinalIgnoreCase));
 			return new NotesDatabase(dbfile, db);
