@@ -234,7 +234,7 @@ namespace addinCRM
             retpkt.set_Value("Id", null, nd.UniversalID);
 
 
-            foreach (dbPacket fld in m_config.get_SubPacket("addinconfig", false).get_SubPackets("field"))
+            foreach (dbPacket fld in m_config.get_SubPackets("field"))
             {
                 try
                 {
@@ -553,7 +553,7 @@ namespace addinCRM
                 if (who != "")
                 {
                     sOnlineSelect += "(@Contains(";
-                    foreach (dbPacket fld in m_config.get_SubPacket("addinconfig", false).get_SubPackets("field"))
+                    foreach (dbPacket fld in m_config.get_SubPackets("field"))
                     {
                         if (fld.InnerText != "")
                         {
@@ -579,7 +579,7 @@ namespace addinCRM
                 if (telTyped != "")
                 {
                     sOnlineSelect += "(@Matches(";
-                    foreach (dbPacket fld in m_config.get_SubPacket("addinconfig", false).get_SubPackets("field"))
+                    foreach (dbPacket fld in m_config.get_SubPackets("field"))
                     {
                         if (fld.InnerText != "" && fld.get_Attribute("type", "").ToString() == "Phone number")
                         {
@@ -596,7 +596,7 @@ namespace addinCRM
                 if (where != "")
                 {
                     sOnlineSelect += "(@Contains(";
-                    foreach (dbPacket fld in m_config.get_SubPacket("addinconfig", false).get_SubPackets("field"))
+                    foreach (dbPacket fld in m_config.get_SubPackets("field"))
                     {
                         if (fld.InnerText != "" && fld.get_Attribute("type", "").ToString() == "Address")
                         {

@@ -34,7 +34,7 @@ namespace addinCRM
             {
                 var p = new UCClient.dbPacket();
                 for (int i = 0; i < packets.Count; i++)
-                    p.Merge(packets[i], true);
+                    p.Merge(packets[i], false);
                 Config = p;
             }
         }
@@ -42,7 +42,7 @@ namespace addinCRM
         public UCClient.dbPacket GetValues()
         {
             var p = new UCClient.dbPacket("xml");
-            p.Append(Config);
+            foreach (UCClient.dbPacket f in Config.SubPackets) p.Append(f);
             return p;
         }
 

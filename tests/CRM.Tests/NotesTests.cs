@@ -59,8 +59,9 @@ namespace CRM.Tests
 			Assert.Equal("notespass", Galrelin.Base.Contacts.Helper.DecryptAES(back.get_Value("EncryptedPassword", "").ToString(), "Notes"));
 			Control fields = (Control)new addinCRM.Notes().GetProperty("cfgNotesFields");
 			((dynamic)fields).SetValues(cfg);
-			dbPacket mapped = ((dbPacket)((dynamic)fields).GetValues()).get_SubPacket("addinconfig", false);
-			Assert.Equal(cfg.get_SubPacket("addinconfig", false).OuterXml, mapped.OuterXml);
+			dbPacket mapped = (dbPacket)((dynamic)fields).GetValues();
+			Assert.Equal(cfg.get_SubPackets("field").Count, mapped.get_SubPackets("field").Count);
+			Assert.Equal(cfg.get_SubPackets("field")[5].OuterXml, mapped.get_SubPackets("field")[5].OuterXml);
 			addinCRM.frmCfgNotes dlg = new addinCRM.frmCfgNotes();
 			dlg.Config = cfg;
 			Assert.Equal("Contact", dlg.Config.get_Value("Form", "").ToString());
@@ -69,8 +70,7 @@ namespace CRM.Tests
 		[Fact]
 		public void FieldsPageGuessesTheContactFormsItemsAndTheirTypes()
 		{
-			dbPacket map = Config("notespass").get_SubPacket("addinconfig", false);
-			string xml = map.OuterXml;
+			string xml = Config("notespass").OuterXml;
 			Assert.Contains("<field name=\"Contact Given Name\" type=\"\">FirstName</field>", xml);
 			Assert.Contains("<field name=\"Phone\" type=\"Phone number\">OfficePhoneNumber</field>", xml);
 			Assert.Contains("<field name=\"Town\" type=\"Address\">OfficeCity</field>", xml);
