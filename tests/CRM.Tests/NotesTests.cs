@@ -10,7 +10,9 @@ namespace CRM.Tests
 {
 	/// <summary>The Notes add-in's jobs as the host runs them, against the Domino stand-in (stubs/Domino,
 	/// its names.nsf in Domino.xml): pages, search by number, name, place and words, contact data, the
-	/// cache to its end, Show in the client's workspace, and a wrong password.</summary>
+	/// cache to its end, Show in the client's workspace, and a wrong password. In the CRM tests' collection,
+	/// as Show's log ($CRMINTEROP_LOG) is the process's.</summary>
+	[Collection("CRMDb")]
 	public class NotesTests
 	{
 		private const string Ada = "8F3A1C2B4D5E6F708192A3B4C5D6E7F1";
