@@ -157,13 +157,13 @@ namespace Domino
 			m_Documents = FTSearchIn(query, maxDocs).m_Documents;
 		}
 
-		/// <summary>A query is a phrase in quotes ("" a quote in it); it is found as whole words, in any case.</summary>
+		/// <summary>A query is a phrase in quotes ("" a quote in it); it is found as whole words, in any case; an empty one finds nothing.</summary>
 		internal NotesDocumentCollection FTSearchIn(string query, int maxDocs)
 		{
 			string phrase = query.Trim();
 			if (phrase.Length >= 2 && phrase[0] == '"' && phrase[phrase.Length - 1] == '"') phrase = phrase.Substring(1, phrase.Length - 2).Replace("\"\"", "\"");
 			Regex words = new Regex(@"(?<!\w)" + Regex.Escape(phrase) + @"(?!\w)", RegexOptions.IgnoreCase);
-			IEnumerable<NotesDocument> found = m_Documents.Where(d => d.ItemNames.Any(n => d.Item(n).Any(v => words.IsMatch(v))));
+			IEnumerable<NotesDocument> found = m_Documents.Where(d => phrase != "" && d.ItemNames.Any(n => d.Item(n).Any(v => words.IsMatch(v))));
 			return new NotesDocumentCollection(maxDocs > 0 ? found.Take(maxDocs) : found);
 		}
 	}
