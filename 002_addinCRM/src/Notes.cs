@@ -293,7 +293,7 @@ namespace addinCRM
         protected override void cacheStart()
         {
             ndCacheRec = null;
-            ndcCacheRecs = ndNotes.Search("Form = " + m_config.get_Value("Form", "").ToString(), null, 0);
+            ndcCacheRecs = ndNotes.Search("Form = \"" + m_config.get_Value("Form", "").ToString() + "\"", null, 0);
         }
 
         protected override void cacheStop()
@@ -307,7 +307,7 @@ namespace addinCRM
             try
             {
                 //late binding
-                Type NotesUIWorkspaceClass = Type.GetTypeFromProgID("Notes.NotesUIWorkspace");
+                Type NotesUIWorkspaceClass = Helper.GetTypeFromProgID("Notes.NotesUIWorkspace");
                 object nuiCur = Activator.CreateInstance(NotesUIWorkspaceClass);
 
                 if (nuiCur == null)
@@ -459,6 +459,9 @@ namespace addinCRM
             {
                 AddLogRow("Load failed. Database is not open.");
             }
+            m_Form = m_config.get_Value("Form", "").ToString();
+            NotesForm nfForm = ndNotes.GetForm(m_Form);
+            if (nfForm != null) m_FieldList = Array.ConvertAll((object[])nfForm.Fields, Convert.ToString);
         }
 
         protected override void load()

@@ -42,7 +42,7 @@ namespace addinCRM
         public UCClient.dbPacket GetValues()
         {
             var p = new UCClient.dbPacket("xml");
-            p.Append(Config);
+            foreach (UCClient.dbPacket f in Config.SubPackets) p.Append(f);
             return p;
         }
 
