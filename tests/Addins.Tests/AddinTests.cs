@@ -20,7 +20,7 @@ namespace Addins.Tests
 			List<string> names = new List<string>();
 			string bin = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "bin"));
 			foreach (string file in Directory.GetFiles(bin, "addin*.dll"))
-				foreach (Type t in Assembly.LoadFile(file).GetExportedTypes())
+				foreach (Type t in Assembly.LoadFrom(file).GetExportedTypes())
 					if (t.GetInterface("IDeviceContacts", true) != null && t.Name.ToUpper() != "CONTACTSBASE" && !t.Name.StartsWith("_"))
 						names.Add((string)((IDeviceContacts)Activator.CreateInstance(t)).GetProperty("Name"));
 			Assert.Contains("Microsoft Access", names);
