@@ -33,6 +33,6 @@ Public Class frmTray
     End Sub
 
     Private Sub State_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
-        If m_TrayMenu IsNot Nothing AndAlso m_TrayMenu.TrayIcon.ContextMenuStrip IsNot Nothing Then m_TrayMenu.TrayIcon.ContextMenuStrip.Show(Me, e.Location)
+        If m_TrayMenu IsNot Nothing Then m_TrayMenu.mnuTray.Show(Me, e.Location)
     End Sub
 End Class
