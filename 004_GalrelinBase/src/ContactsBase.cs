@@ -54,6 +54,7 @@ namespace Galrelin.Base.Contacts
 		public dbResult Initialize(dbPacket config)
 		{
 			m_config = config;
+			m_Id = config.get_Value("Id", "").ToString();
 			return call(delegate { initialize(); return errSuccess; });
 		}
 		public dbResult Load()
