@@ -16,17 +16,20 @@ namespace addinCRM
 	{
 		private TextBox txtUCField = new TextBox { Location = new Point(110, 8), Width = 200 };
 		private ComboBox cmbField = new ComboBox { Location = new Point(110, 36), Width = 200 };
-		private TextBox txtType = new TextBox { Location = new Point(110, 64), Width = 200 };
+		protected ComboBox cmbType = new ComboBox { Location = new Point(110, 64), Width = 200 };
 		private string m_UCField;
 
-		public frmFMField()
+		public frmFMField() : this("View field") { }
+
+		/// <summary>The dialog with the label of the mapped field (frmNotesField maps a form's items).</summary>
+		protected frmFMField(string fieldLabel)
 		{
 			Text = "Field";
 			ClientSize = new Size(320, 128);
 			Controls.Add(new Label { Text = "Contact field", Location = new Point(4, 10), Width = 100 });
-			Controls.Add(new Label { Text = "View field", Location = new Point(4, 38), Width = 100 });
+			Controls.Add(new Label { Text = fieldLabel, Location = new Point(4, 38), Width = 100 });
 			Controls.Add(new Label { Text = "Type", Location = new Point(4, 66), Width = 100 });
-			Controls.AddRange(new Control[] { txtUCField, cmbField, txtType });
+			Controls.AddRange(new Control[] { txtUCField, cmbField, cmbType });
 			Button ok = new Button { Text = "OK", DialogResult = DialogResult.OK, Location = new Point(150, 96) };
 			Button cancel = new Button { Text = "Cancel", DialogResult = DialogResult.Cancel, Location = new Point(235, 96) };
 			Controls.Add(ok);
@@ -43,7 +46,7 @@ namespace addinCRM
 			m_UCField = ucField;
 			txtUCField.Text = ucFieldTranslated;
 			txtUCField.ReadOnly = !newField;
-			txtType.Text = mappedType;
+			cmbType.Text = mappedType;
 			cmbField.Text = mappedField;
 			return ShowDialog(owner);
 		}
@@ -51,7 +54,7 @@ namespace addinCRM
 		public string UCField { get { return txtUCField.ReadOnly ? m_UCField : txtUCField.Text; } }
 		public string UCFieldTranslated { get { return txtUCField.Text; } }
 		public string MappedField { get { return cmbField.Text; } }
-		public string MappedType { get { return txtType.Text; } }
+		public string MappedType { get { return cmbType.Text; } }
 
 		public object MappedDataType
 		{

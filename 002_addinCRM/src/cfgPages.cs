@@ -168,12 +168,17 @@ namespace addinCRM
 	/// <summary>An add-in's own settings dialog: its page with OK and Cancel.</summary>
 	public class frmCfgPage : Form
 	{
-		private cfgPage page;
+		private System.Func<dbPacket> getValues;
+		private System.Action<dbPacket> setValues;
 		private dbPacket m_Config;
 
-		public frmCfgPage(string title, cfgPage page)
+		public frmCfgPage(string title, cfgPage page) : this(title, page, page.GetValues, page.SetValues) { }
+
+		/// <summary>The dialog around any page with GetValues and SetValues (cfgEMIS).</summary>
+		protected frmCfgPage(string title, Control page, System.Func<dbPacket> getValues, System.Action<dbPacket> setValues)
 		{
-			this.page = page;
+			this.getValues = getValues;
+			this.setValues = setValues;
 			Text = title;
 			page.Width = 370;
 			Controls.Add(page);
@@ -191,13 +196,13 @@ namespace addinCRM
 		{
 			get
 			{
-				foreach (dbPacket value in page.GetValues().SubPackets) m_Config.set_SubPacket(value.Name, false, value);
+				foreach (dbPacket value in getValues().SubPackets) m_Config.set_SubPacket(value.Name, false, value);
 				return m_Config;
 			}
 			set
 			{
 				m_Config = value ?? new dbPacket("Configuration", "");
-				page.SetValues(m_Config);
+				setValues(m_Config);
 			}
 		}
 	}
