@@ -24,7 +24,7 @@ using System.Xml.Linq;
 
 namespace CRMSite
 {
-	static class Program
+	static partial class Program
 	{
 		const string Png = "iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAYAAAAfFcSJAAAADUlEQVR42mNk+M9QDwADhgGAWjR9awAAAABJRU5ErkJggg==";
 		static XElement data;
