@@ -280,7 +280,7 @@ namespace addinMeldeRo
             try
             {
                 showOakCardParams p = (showOakCardParams)parameters;
-                Type tg = Type.GetTypeFromProgID("PopListCOM.Poplist");
+                Type tg = Helper.GetTypeFromProgID("PopListCOM.Poplist");
                 if (tg == null)
                 {
                     AddLogRow("PopListCOM object is not registered");
