@@ -180,7 +180,7 @@ namespace addinMeldeRo
                         cdata.set_Value("AssignedUser", null, rec.name_value_list[0].value);
                         cdata.set_Value("Department", null, rec.name_value_list[6].value);
                         cdata.set_Value("Email", null, rec.name_value_list[12].value);
-                        cdata.set_Value("Email", null, rec.name_value_list[13].value);
+                        cdata.set_Value("Email2", null, rec.name_value_list[13].value);
                         cdata.set_Value("Module", null, rec.module_name);
                         break;
                     }
@@ -216,7 +216,7 @@ namespace addinMeldeRo
                         cdata.set_Value("Description", null, rec.name_value_list[2].value);
                         cdata.set_Value("Department", null, rec.name_value_list[6].value);
                         cdata.set_Value("Email", null, rec.name_value_list[12].value);
-                        cdata.set_Value("Email", null, rec.name_value_list[13].value);
+                        cdata.set_Value("Email2", null, rec.name_value_list[13].value);
                         cdata.set_Value("AssignedUser", null, rec.name_value_list[0].value);
                         cdata.set_Value("Status", null, rec.name_value_list[24].value);
                         cdata.set_Value("Module", null, rec.module_name);
@@ -598,9 +598,9 @@ namespace addinMeldeRo
                                         name = "";
                                         ContactType = "Company";
                                         CompanyName = rec.name_value_list[0].value;
-                                        tele.set_Value("Office", null, rec.name_value_list[1].value);
-                                        tele.set_Value("Alt", null, rec.name_value_list[2].value);
-                                        Town = rec.name_value_list[3].value;
+                                        tele.set_Value("Office", null, rec.name_value_list[2].value);
+                                        tele.set_Value("Alt", null, rec.name_value_list[3].value);
+                                        Town = rec.name_value_list[1].value;
                                         cdata.set_Value("Email", null, rec.name_value_list[4].value);
                                         break;
                                 }
@@ -709,7 +709,7 @@ namespace addinMeldeRo
             url += "&record=" + id.Substring(id.IndexOf(':') + 1);
             url = m_config.get_Value("url").ToString() + url;
             
-            System.Diagnostics.Process.Start(url);
+            if (Environment.OSVersion.Platform == PlatformID.Unix) System.Diagnostics.Process.Start("xdg-open", url); else System.Diagnostics.Process.Start(url);
             return new dbResult("SUCCESS", "", "");
         }
 

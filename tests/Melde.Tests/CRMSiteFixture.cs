@@ -5,6 +5,9 @@ using System.Net;
 using System.Net.Sockets;
 using System.Threading;
 
+// the fixtures set PATH and BROWSER_LOG for the whole process: one test class at a time
+[assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
+
 namespace Melde.Tests
 {
 	/// <summary>Starts the stand-in web CRM site (stubs/CRMSite) on a free loopback port; its
