@@ -10,6 +10,7 @@
 //      retrieve, logout  (compact JSON)
 //   /openerp/xmlrpc/common login|logout, /openerp/xmlrpc/object execute(db, uid, pwd, model, search|read, ..)  (XML-RPC)
 //   /xrm/{org}/XRMServices/2011/Organization.svc/web Execute(WhoAmI), RetrieveMultiple, Retrieve; Basic DOMAIN\user  (CRM 2011 SOAP, XRM.cs)
+//   /sugar/soap.php login (md5), logout, get_entry_list (query, offset, max_results), get_entry  (SOAP RPC/encoded, Sugar.cs)
 // Records with copies="n" stand for n records, "{n}" in their text replaced by 1..n.
 //   mono CRMSite.exe --port 21184 [--data data.xml] [--quiet]      GET /log lists the paths asked so far.
 using System;
@@ -106,6 +107,7 @@ namespace CRMSite
 				case "vtiger": Vtiger(c, seg, q); break;
 				case "openerp": OpenERP(c, seg); break;
 				case "xrm": XRM(c, seg); break;
+				case "sugar": Sugar(c); break;
 				case "image": Answer(c, 200, "image/png", Convert.FromBase64String(Png)); break;
 				default: Answer(c, 404, "text/plain", "not found"); break;
 			}
