@@ -1609,11 +1609,11 @@ namespace addinMeldeRo
             string sFields = "";
             if (Pre71)
             {
-                sFields = "*";
+                sFields = "phon_companyid, phon_personid, phon_countrycode, phon_areacode, phon_number";
             }
             else
             {
-                sFields = "phon_companyid, phon_personid, phon_countrycode, phon_areacode, phon_number";
+                sFields = "*";
             }
             string sWhere = "(COALESCE(phon_countrycode,N'')+COALESCE(phon_areacode,N'')+COALESCE(phon_number,N'')) LIKE '" + sTel + "'";
             AddLogRow(string.Format("Querying phone table for: {0}", sWhere), true);
