@@ -279,7 +279,7 @@ namespace addinMeldeRo
                         break;
                 }
                 step = "browsing";
-                System.Diagnostics.Process.Start(url);
+                if (Environment.OSVersion.Platform == PlatformID.Unix) System.Diagnostics.Process.Start("xdg-open", url); else System.Diagnostics.Process.Start(url);
 
                 step = "returning success";
                 result = errSuccess;
