@@ -279,7 +279,7 @@ namespace addinMeldeRo
                         break;
                 }
                 step = "browsing";
-                System.Diagnostics.Process.Start(url);
+                if (Environment.OSVersion.Platform == PlatformID.Unix) System.Diagnostics.Process.Start("xdg-open", url); else System.Diagnostics.Process.Start(url);
 
                 step = "returning success";
                 result = errSuccess;
@@ -1609,11 +1609,11 @@ namespace addinMeldeRo
             string sFields = "";
             if (Pre71)
             {
-                sFields = "*";
+                sFields = "phon_companyid, phon_personid, phon_countrycode, phon_areacode, phon_number";
             }
             else
             {
-                sFields = "phon_companyid, phon_personid, phon_countrycode, phon_areacode, phon_number";
+                sFields = "*";
             }
             string sWhere = "(COALESCE(phon_countrycode,N'')+COALESCE(phon_areacode,N'')+COALESCE(phon_number,N'')) LIKE '" + sTel + "'";
             AddLogRow(string.Format("Querying phone table for: {0}", sWhere), true);
