@@ -17,7 +17,7 @@ namespace CRMSite
 	static partial class Program
 	{
 		const int SagePage = 5;
-		static readonly XNamespace SoapNs = "http://schemas.xmlsoap.org/soap/envelope/", SageNs = "http://tempuri.org/", Xsi = "http://www.w3.org/2001/XMLSchema-instance";
+		static readonly XNamespace SoapNs = "http://schemas.xmlsoap.org/soap/envelope/", SageNs = "http://tempuri.org/";
 		class SageSession { public Queue<XElement> Query = new Queue<XElement>(), Record = new Queue<XElement>(); }
 		static Dictionary<string, SageSession> sageSessions = new Dictionary<string, SageSession>();
 
