@@ -151,7 +151,7 @@ namespace addinMeldeRo
         protected override dbResult actShowContact(string id)
         {
             String url = buildURL(id);
-            System.Diagnostics.Process.Start(url);
+            if (Environment.OSVersion.Platform == PlatformID.Unix) System.Diagnostics.Process.Start("xdg-open", url); else System.Diagnostics.Process.Start(url);
             return errSuccess;
         }
 
@@ -161,7 +161,7 @@ namespace addinMeldeRo
             String optxt = "";
             try
             {
-                string url = "https://login.salesforce.com/services/Soap/u/26.0";
+                string url = m_config.get_Value("LoginURL", "https://login.salesforce.com") + "/services/Soap/u/26.0";
 
                 string username = m_config.get_Value("user", "").ToString();
 
@@ -859,7 +859,7 @@ namespace addinMeldeRo
             Int32 ind = this.getFieldIndex(obj.type, name);
             if (ind != -1)
             {
-                XmlElement el = obj.Any[ind];
+                XmlElement el = Array.Find(obj.Any, e => e.LocalName == name);
                 if (el != null)
                 {
                     return el.InnerText;
@@ -1032,6 +1032,11 @@ namespace addinMeldeRo
             Contacts = 1,
             Leads = 2
         }
+
+        // The wanted fields' places in a record's Any (SFObject.WantedFields)
+        internal enum FAccount { Id, Name, Phone, BillingCity }
+        internal enum FContact { Id, Salutation, Name, Account, Phone, MobilePhone, MailingCity, Email }
+        internal enum FLead { Id, Salutation, Name, Company, Phone, City, Email }
 
         private class SFObject
         {
