@@ -10,6 +10,7 @@ namespace Melde.Tests
 {
 	/// <summary>The SalesForce add-in as the host calls it (its dialog and page, Initialize, Load, Search,
 	/// GetContactData, Cache*, DoAction) against the stand-in partner SOAP service (stubs/CRMSite/SalesForce.cs).</summary>
+	[Collection("CRMSite")] // one class at a time: the fixture sets PATH and BROWSER_LOG for the whole process
 	public class SalesForceTests : IClassFixture<CRMSiteFixture>
 	{
 		private readonly CRMSiteFixture site;
