@@ -12,6 +12,7 @@
 //   /xrm/{org}/XRMServices/2011/Organization.svc/web Execute(WhoAmI), RetrieveMultiple, Retrieve; Basic DOMAIN\user  (CRM 2011 SOAP, XRM.cs)
 //   /sugar/soap.php login (md5), logout, get_entry_list (query, offset, max_results), get_entry  (SOAP RPC/encoded, Sugar.cs)
 //   /sage/{install}/eware.dll/WebServices/SOAP logon, query/next, queryrecord/nextqueryrecord, queryidnodate, queryentity, ..  (SOAP; Sage.cs)
+//   /salesforce/services/Soap/u/26.0[/org] login, describeSObject(s), query, queryMore, search, retrieve, logout (SOAP, SalesForce.cs)
 // Records with copies="n" stand for n records, "{n}" in their text replaced by 1..n.
 //   mono CRMSite.exe --port 21184 [--data data.xml] [--quiet]      GET /log lists the paths asked so far.
 using System;
@@ -110,6 +111,7 @@ namespace CRMSite
 				case "xrm": XRM(c, seg); break;
 				case "sugar": Sugar(c); break;
 				case "sage": Sage(c, seg); break;
+				case "salesforce": SalesForce(c, seg); break;
 				case "image": Answer(c, 200, "image/png", Convert.FromBase64String(Png)); break;
 				default: Answer(c, 404, "text/plain", "not found"); break;
 			}
