@@ -2766,9 +2766,9 @@ namespace addinMeldeRo
                 query.PageInfo.Count = iLimit;
 
                 // Get the entities in a page loop
+                CRM3SDK.BusinessEntityCollection response;
                 do
                 {
-                    CRM3SDK.BusinessEntityCollection response;
                     try
                     {
                         response = this.svc3.RetrieveMultiple(query);
@@ -2898,9 +2898,9 @@ namespace addinMeldeRo
                 query.PageInfo.Count = iLimit;
 
                 // Get the entities in a page loop
+                CRM4SDK.BusinessEntityCollection response;
                 do
                 {
-                    CRM4SDK.BusinessEntityCollection response;
                     try
                     {
                         AddLogRow(string.Format("Running query on {0}", query.EntityName), true);

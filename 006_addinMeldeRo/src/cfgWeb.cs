@@ -37,7 +37,7 @@ namespace addinMeldeRo
 			ContactsBase.trans.TranslateComponent(this);
 		}
 
-		public void SetValues(dbPacket data)
+		public virtual void SetValues(dbPacket data)
 		{
 			for (int i = 0; i < fields.Length; i++)
 			{
@@ -48,7 +48,7 @@ namespace addinMeldeRo
 			foreach (CheckBox check in checks) check.Checked = types != null && types.HasSubPacket(check.Text);
 		}
 
-		public dbPacket GetValues()
+		public virtual dbPacket GetValues()
 		{
 			dbPacket values = new dbPacket("xml", "");
 			for (int i = 0; i < fields.Length; i++)
