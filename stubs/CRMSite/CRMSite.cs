@@ -9,6 +9,7 @@
 //   /vtiger/webservice.php getchallenge, login (POST, md5(token+accesskey)), query (SELECT .. FROM m WHERE f LIKE '..' OR .. LIMIT a,n),
 //      retrieve, logout  (compact JSON)
 //   /openerp/xmlrpc/common login|logout, /openerp/xmlrpc/object execute(db, uid, pwd, model, search|read, ..)  (XML-RPC)
+//   /MSCRMServices/2006/CrmService.asmx, /MSCRMServices/2007/{AD|SPLA/}CrmDiscoveryService.asmx|CrmService.asmx  (Dynamics CRM 3/4 SOAP, MSCRM.cs)
 // Records with copies="n" stand for n records, "{n}" in their text replaced by 1..n.
 //   mono CRMSite.exe --port 21184 [--data data.xml] [--quiet]      GET /log lists the paths asked so far.
 using System;
@@ -104,6 +105,7 @@ namespace CRMSite
 				case "zoho": Zoho(c, seg, q); break;
 				case "vtiger": Vtiger(c, seg, q); break;
 				case "openerp": OpenERP(c, seg); break;
+				case "MSCRMServices": MSCRM(c, seg); break;
 				case "image": Answer(c, 200, "image/png", Convert.FromBase64String(Png)); break;
 				default: Answer(c, 404, "text/plain", "not found"); break;
 			}

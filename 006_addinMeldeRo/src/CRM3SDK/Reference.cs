@@ -15,6 +15,7 @@ namespace addinMeldeRo.CRM3SDK {
         
         /// <remarks/>
         [SoapDocumentMethodAttribute(Ns.WS + "/Execute", RequestNamespace=Ns.WS, ResponseNamespace=Ns.WS, Use=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle=SoapParameterStyle.Wrapped)]
+        [return: XmlElement("Response")]
         public Response Execute(Request Request) {
             object[] results = this.Invoke("Execute", new object[] {
                         Request});

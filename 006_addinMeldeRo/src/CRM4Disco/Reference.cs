@@ -16,6 +16,7 @@ namespace addinMeldeRo.CRM4Disco {
         
         /// <remarks/>
         [SoapDocumentMethodAttribute(Ns.Disco + "/Execute", RequestNamespace=Ns.Disco, ResponseNamespace=Ns.Disco, Use=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle=SoapParameterStyle.Wrapped)]
+        [return: XmlElement("Response")]
         public Response Execute(Request Request) {
             object[] results = this.Invoke("Execute", new object[] {
                         Request});

@@ -19,6 +19,7 @@ namespace addinMeldeRo.CRM4SDK {
         /// <remarks/>
         [SoapHeaderAttribute("CrmAuthenticationTokenValue")]
         [SoapDocumentMethodAttribute(Ns.WS + "/Execute", RequestNamespace=Ns.WS, ResponseNamespace=Ns.WS, Use=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle=SoapParameterStyle.Wrapped)]
+        [return: XmlElement("Response")]
         public Response Execute(Request Request) {
             object[] results = this.Invoke("Execute", new object[] {
                         Request});
