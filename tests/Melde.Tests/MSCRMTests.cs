@@ -9,6 +9,7 @@ namespace Melde.Tests
 {
 	/// <summary>Microsoft Dynamics CRM 3 and 4 (on-premise AD and IFD/SPLA) as the host calls the add-in,
 	/// against the stand-in CRM services of stubs/CRMSite (MSCRM.cs).</summary>
+	[Collection("CRMSite")]
 	public class MSCRMTests : IClassFixture<CRMSiteFixture>
 	{
 		private readonly CRMSiteFixture site;

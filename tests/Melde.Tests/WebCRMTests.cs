@@ -13,6 +13,7 @@ namespace Melde.Tests
 	/// <summary>Batchbook, Highrise, ZohoCRM, vtiger and OpenERP as the host calls them (settings
 	/// dialog and page, Initialize, Load, Search, GetContactData, GetPicture, Cache*, DoAction),
 	/// against the stand-in web CRM site.</summary>
+	[Collection("CRMSite")] // the site's fixture sets PATH and BROWSER_LOG for the process: one class at a time
 	public class WebCRMTests : IClassFixture<CRMSiteFixture>
 	{
 		private readonly CRMSiteFixture site;
