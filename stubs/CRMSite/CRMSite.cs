@@ -13,6 +13,7 @@
 //   /sugar/soap.php login (md5), logout, get_entry_list (query, offset, max_results), get_entry  (SOAP RPC/encoded, Sugar.cs)
 //   /sage/{install}/eware.dll/WebServices/SOAP logon, query/next, queryrecord/nextqueryrecord, queryidnodate, queryentity, ..  (SOAP; Sage.cs)
 //   /salesforce/services/Soap/u/26.0[/org] login, describeSObject(s), query, queryMore, search, retrieve, logout (SOAP, SalesForce.cs)
+//   /MSCRMServices/2006/CrmService.asmx, /MSCRMServices/2007/{AD|SPLA/}CrmDiscoveryService.asmx|CrmService.asmx  (Dynamics CRM 3/4 SOAP, MSCRM.cs)
 // Records with copies="n" stand for n records, "{n}" in their text replaced by 1..n.
 //   mono CRMSite.exe --port 21184 [--data data.xml] [--quiet]      GET /log lists the paths asked so far.
 using System;
@@ -112,6 +113,7 @@ namespace CRMSite
 				case "sugar": Sugar(c); break;
 				case "sage": Sage(c, seg); break;
 				case "salesforce": SalesForce(c, seg); break;
+				case "MSCRMServices": MSCRM(c, seg); break;
 				case "image": Answer(c, 200, "image/png", Convert.FromBase64String(Png)); break;
 				default: Answer(c, 404, "text/plain", "not found"); break;
 			}
