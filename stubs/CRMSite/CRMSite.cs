@@ -32,6 +32,7 @@ namespace CRMSite
 	static partial class Program
 	{
 		const string Png = "iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAYAAAAfFcSJAAAADUlEQVR42mNk+M9QDwADhgGAWjR9awAAAABJRU5ErkJggg==";
+		static readonly XNamespace Soap = "http://schemas.xmlsoap.org/soap/envelope/", Xsi = "http://www.w3.org/2001/XMLSchema-instance";
 		static XElement data;
 		static List<string> log = new List<string>();
 		static string challenge = "", session = "";

@@ -20,7 +20,6 @@ namespace CRMSite
 	static partial class Program
 	{
 		static readonly HashSet<string> crmTickets = new HashSet<string>();
-		static readonly XNamespace xsi = "http://www.w3.org/2001/XMLSchema-instance";
 
 		static void MSCRM(HttpListenerContext c, string[] seg)
 		{
@@ -30,7 +29,7 @@ namespace CRMSite
 			string service = string.Join("/", seg.Skip(1));
 			XElement env = XElement.Parse(new StreamReader(c.Request.InputStream).ReadToEnd());
 			XElement reqEl = env.Descendants().FirstOrDefault(e => e.Name.LocalName == "Request");
-			string reqType = reqEl == null ? "" : (string)reqEl.Attribute(xsi + "type") ?? "";
+			string reqType = reqEl == null ? "" : (string)reqEl.Attribute(Xsi + "type") ?? "";
 			reqType = reqType.Substring(reqType.IndexOf(':') + 1);
 			foreach (XElement e in env.DescendantsAndSelf())
 			{
@@ -62,7 +61,7 @@ namespace CRMSite
 			XElement answer;
 			if (op.Name == "Execute")
 			{
-				XElement res = new XElement("Response", new XAttribute(xsi + "type", reqType.Replace("Request", "Response")));
+				XElement res = new XElement("Response", new XAttribute(Xsi + "type", reqType.Replace("Request", "Response")));
 				if (reqType == "RetrieveOrganizationsRequest")
 					res.Add(new XElement("OrganizationDetails", new XElement("OrganizationDetail",
 						new XElement("OrganizationName", org), new XElement("FriendlyName", (string)crm.Attribute("friendly")), new XElement("OrganizationVersion", (string)crm.Attribute("version")),
@@ -111,7 +110,7 @@ namespace CRMSite
 
 		static XElement MsEntity(string name, XElement rec)
 		{
-			return new XElement(name, new XAttribute(xsi + "type", rec.Name.LocalName), rec.Elements().Select(f => new XElement(f.Name.LocalName, f.Attributes(), f.Value)));
+			return new XElement(name, new XAttribute(Xsi + "type", rec.Name.LocalName), rec.Elements().Select(f => new XElement(f.Name.LocalName, f.Attributes(), f.Value)));
 		}
 
 		static bool MsMatch(XElement rec, XElement filter)
@@ -125,16 +124,15 @@ namespace CRMSite
 
 		static void MsFault(HttpListenerContext c, string code, string text)
 		{
-			MsSoap(c, 500, new XElement(XName.Get("Fault", "http://schemas.xmlsoap.org/soap/envelope/"), new XElement("faultcode", "soap:Server"),
+			MsSoap(c, 500, new XElement(Soap + "Fault", new XElement("faultcode", "soap:Server"),
 				new XElement("faultstring", "Server was unable to process request."),
 				new XElement("detail", new XElement("error", new XElement("code", code), new XElement("description", text), new XElement("type", "Platform")))));
 		}
 
 		static void MsSoap(HttpListenerContext c, int status, XElement body)
 		{
-			XNamespace soap = "http://schemas.xmlsoap.org/soap/envelope/";
-			XElement env = new XElement(soap + "Envelope", new XAttribute(XNamespace.Xmlns + "soap", soap), new XAttribute(XNamespace.Xmlns + "xsi", xsi),
-				new XAttribute(XNamespace.Xmlns + "xsd", "http://www.w3.org/2001/XMLSchema"), new XElement(soap + "Body", body));
+			XElement env = new XElement(Soap + "Envelope", new XAttribute(XNamespace.Xmlns + "soap", Soap), new XAttribute(XNamespace.Xmlns + "xsi", Xsi),
+				new XAttribute(XNamespace.Xmlns + "xsd", "http://www.w3.org/2001/XMLSchema"), new XElement(Soap + "Body", body));
 			Answer(c, status, "text/xml; charset=utf-8", "<?xml version=\"1.0\" encoding=\"utf-8\"?>" + env.ToString(SaveOptions.DisableFormatting));
 		}
 	}

@@ -17,7 +17,7 @@ namespace CRMSite
 	static partial class Program
 	{
 		const int SagePage = 5;
-		static readonly XNamespace SoapNs = "http://schemas.xmlsoap.org/soap/envelope/", SageNs = "http://tempuri.org/";
+		static readonly XNamespace SageNs = "http://tempuri.org/";
 		class SageSession { public Queue<XElement> Query = new Queue<XElement>(), Record = new Queue<XElement>(); }
 		static Dictionary<string, SageSession> sageSessions = new Dictionary<string, SageSession>();
 
@@ -29,14 +29,14 @@ namespace CRMSite
 			bool v71 = new Version(Regex.Match((string)install.Attribute("version"), @"^\d+\.\d+").Value) >= new Version(7, 1);
 			if (seg[3] == "Do") { SageShow(c, crm); return; }
 			XElement env = XElement.Load(c.Request.InputStream);
-			XElement call = env.Element(SoapNs + "Body").Elements().First();
+			XElement call = env.Element(Soap + "Body").Elements().First();
 			Func<string, string> arg = n => (string)call.Elements().FirstOrDefault(e => e.Name.LocalName == n) ?? "";
 			string op = call.Name.LocalName, sid = (string)env.Descendants().FirstOrDefault(e => e.Name.LocalName == "sessionId") ?? "";
 			lock (log) log.Add("  sage " + op + " " + string.Join(" | ", call.Elements().Select(e => e.Value)));
-			Action<object> ok = r => Answer(c, 200, "text/xml; charset=utf-8", new XElement(SoapNs + "Envelope", new XAttribute(XNamespace.Xmlns + "soap", SoapNs), new XAttribute(XNamespace.Xmlns + "xsi", Xsi),
-				new XElement(SoapNs + "Body", new XElement(SageNs + (op + "Response"), op == "logoff" ? null : new XElement(SageNs + "result", r)))).ToString(SaveOptions.DisableFormatting));
-			Action<string> fault = text => Answer(c, 500, "text/xml; charset=utf-8", new XElement(SoapNs + "Envelope", new XAttribute(XNamespace.Xmlns + "soap", SoapNs),
-				new XElement(SoapNs + "Body", new XElement(SoapNs + "Fault", new XElement("faultcode", "soap:Server"), new XElement("faultstring", text)))).ToString(SaveOptions.DisableFormatting));
+			Action<object> ok = r => Answer(c, 200, "text/xml; charset=utf-8", new XElement(Soap + "Envelope", new XAttribute(XNamespace.Xmlns + "soap", Soap), new XAttribute(XNamespace.Xmlns + "xsi", Xsi),
+				new XElement(Soap + "Body", new XElement(SageNs + (op + "Response"), op == "logoff" ? null : new XElement(SageNs + "result", r)))).ToString(SaveOptions.DisableFormatting));
+			Action<string> fault = text => Answer(c, 500, "text/xml; charset=utf-8", new XElement(Soap + "Envelope", new XAttribute(XNamespace.Xmlns + "soap", Soap),
+				new XElement(Soap + "Body", new XElement(Soap + "Fault", new XElement("faultcode", "soap:Server"), new XElement("faultstring", text)))).ToString(SaveOptions.DisableFormatting));
 			if (op == "logon")
 			{
 				if (arg("username") != (string)crm.Attribute("user") || arg("password") != (string)crm.Attribute("password")) { fault("Logon failed: invalid user name or password"); return; }

@@ -16,8 +16,7 @@ namespace CRMSite
 {
 	static partial class Program
 	{
-		static readonly XNamespace sfP = "urn:partner.soap.sforce.com", sfO = "urn:sobject.partner.soap.sforce.com",
-			soapNs = "http://schemas.xmlsoap.org/soap/envelope/", xsi = "http://www.w3.org/2001/XMLSchema-instance";
+		static readonly XNamespace sfP = "urn:partner.soap.sforce.com", sfO = "urn:sobject.partner.soap.sforce.com";
 		static HashSet<string> sfSessions = new HashSet<string>();
 		static Dictionary<string, List<XElement>> sfBatches = new Dictionary<string, List<XElement>>();
 
@@ -32,7 +31,7 @@ namespace CRMSite
 				return;
 			}
 			XElement env = XElement.Load(c.Request.InputStream);
-			XElement call = env.Element(soapNs + "Body").Elements().First();
+			XElement call = env.Element(Soap + "Body").Elements().First();
 			string op = call.Name.LocalName, site = "http://" + c.Request.Url.Authority + "/salesforce";
 			Func<string, string> arg = n => (string)call.Element(sfP + n);
 			lock (log) log.Add("salesforce " + op + " " + (arg("queryString") ?? arg("searchString") ?? arg("queryLocator") ?? ""));
@@ -49,7 +48,7 @@ namespace CRMSite
 					new XElement(sfP + "serverUrl", site + "/services/Soap/u/26.0/00D000000000001"), new XElement(sfP + "sessionId", id)));
 				return;
 			}
-			XElement header = env.Elements(soapNs + "Header").Elements(sfP + "SessionHeader").Elements(sfP + "sessionId").FirstOrDefault();
+			XElement header = env.Elements(Soap + "Header").Elements(sfP + "SessionHeader").Elements(sfP + "sessionId").FirstOrDefault();
 			if (header == null || !sfSessions.Contains(header.Value))
 			{
 				SfFault(c, "INVALID_SESSION_ID", "Invalid Session ID found in SessionHeader: Illegal Session");
@@ -103,7 +102,7 @@ namespace CRMSite
 				case "retrieve":
 					string[] fieldList = SfList(arg("fieldList"));
 					SfReply(c, op, call.Elements(sfP + "ids").Select(id => crm.Elements(arg("sObjectType")).FirstOrDefault(e => (string)e.Attribute("Id") == id.Value))
-						.Select(e => e == null ? new XElement(sfP + "result", new XAttribute(xsi + "nil", "true")) : SfRecord(crm, "result", e, fieldList)));
+						.Select(e => e == null ? new XElement(sfP + "result", new XAttribute(Xsi + "nil", "true")) : SfRecord(crm, "result", e, fieldList)));
 					break;
 				default:
 					SfFault(c, "UNKNOWN_EXCEPTION", "No operation available for request " + op);
@@ -125,7 +124,7 @@ namespace CRMSite
 
 		static XElement SfRecord(XElement crm, string tag, XElement rec, IEnumerable<string> fields)
 		{
-			return new XElement(sfP + tag, new XAttribute(xsi + "type", "sf:sObject"),
+			return new XElement(sfP + tag, new XAttribute(Xsi + "type", "sf:sObject"),
 				new XElement(sfO + "type", rec.Name.LocalName), new XElement(sfO + "Id", (string)rec.Attribute("Id")), fields.Select(f => SfField(crm, rec, f)));
 		}
 
@@ -136,13 +135,13 @@ namespace CRMSite
 			if (dot < 0)
 			{
 				string v = (string)rec.Attribute(field) ?? "";
-				return v == "" ? new XElement(sfO + field, new XAttribute(xsi + "nil", "true")) : new XElement(sfO + field, v);
+				return v == "" ? new XElement(sfO + field, new XAttribute(Xsi + "nil", "true")) : new XElement(sfO + field, v);
 			}
 			string rel = field.Substring(0, dot);
 			XElement to = crm.Elements(rel).FirstOrDefault(e => (string)e.Attribute("Id") == (string)rec.Attribute(rel + "Id"));
-			if (to == null) return new XElement(sfO + rel, new XAttribute(xsi + "nil", "true"));
-			return new XElement(sfO + rel, new XAttribute(xsi + "type", "sf:sObject"), new XElement(sfO + "type", rel),
-				new XElement(sfO + "Id", new XAttribute(xsi + "nil", "true")), SfField(crm, to, field.Substring(dot + 1)));
+			if (to == null) return new XElement(sfO + rel, new XAttribute(Xsi + "nil", "true"));
+			return new XElement(sfO + rel, new XAttribute(Xsi + "type", "sf:sObject"), new XElement(sfO + "type", rel),
+				new XElement(sfO + "Id", new XAttribute(Xsi + "nil", "true")), SfField(crm, to, field.Substring(dot + 1)));
 		}
 
 		// WHERE: or-terms of and-terms of (..) or field LIKE|= 'value'
@@ -180,22 +179,22 @@ namespace CRMSite
 				sfBatches[locator] = records.Skip(200).ToList();
 			}
 			SfReply(c, op, new XElement(sfP + "result", new XElement(sfP + "done", locator == null ? "true" : "false"),
-				locator == null ? new XElement(sfP + "queryLocator", new XAttribute(xsi + "nil", "true")) : new XElement(sfP + "queryLocator", locator),
+				locator == null ? new XElement(sfP + "queryLocator", new XAttribute(Xsi + "nil", "true")) : new XElement(sfP + "queryLocator", locator),
 				records.Take(200), new XElement(sfP + "size", records.Count)));
 		}
 
 		static void SfReply(HttpListenerContext c, string op, params object[] content)
 		{
-			XElement env = new XElement(soapNs + "Envelope", new XAttribute(XNamespace.Xmlns + "soapenv", soapNs), new XAttribute("xmlns", sfP),
-				new XAttribute(XNamespace.Xmlns + "sf", sfO), new XAttribute(XNamespace.Xmlns + "xsi", xsi),
-				new XElement(soapNs + "Body", new XElement(sfP + (op + "Response"), content)));
+			XElement env = new XElement(Soap + "Envelope", new XAttribute(XNamespace.Xmlns + "soapenv", Soap), new XAttribute("xmlns", sfP),
+				new XAttribute(XNamespace.Xmlns + "sf", sfO), new XAttribute(XNamespace.Xmlns + "xsi", Xsi),
+				new XElement(Soap + "Body", new XElement(sfP + (op + "Response"), content)));
 			Answer(c, 200, "text/xml; charset=utf-8", "<?xml version=\"1.0\" encoding=\"UTF-8\"?>" + env.ToString(SaveOptions.DisableFormatting));
 		}
 
 		static void SfFault(HttpListenerContext c, string code, string text)
 		{
-			XElement env = new XElement(soapNs + "Envelope", new XAttribute(XNamespace.Xmlns + "soapenv", soapNs),
-				new XElement(soapNs + "Body", new XElement(soapNs + "Fault",
+			XElement env = new XElement(Soap + "Envelope", new XAttribute(XNamespace.Xmlns + "soapenv", Soap),
+				new XElement(Soap + "Body", new XElement(Soap + "Fault",
 					new XElement("faultcode", new XAttribute(XNamespace.Xmlns + "sf", "urn:fault.partner.soap.sforce.com"), "sf:" + code),
 					new XElement("faultstring", code + ": " + text))));
 			Answer(c, 500, "text/xml; charset=utf-8", "<?xml version=\"1.0\" encoding=\"UTF-8\"?>" + env.ToString(SaveOptions.DisableFormatting));

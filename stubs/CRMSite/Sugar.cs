@@ -17,7 +17,6 @@ namespace CRMSite
 	static partial class Program
 	{
 		static readonly HashSet<string> sugarSessions = new HashSet<string>();
-		static readonly XNamespace SoapEnv = "http://schemas.xmlsoap.org/soap/envelope/";
 
 		static void Sugar(HttpListenerContext c)
 		{
@@ -29,7 +28,7 @@ namespace CRMSite
 				Answer(c, r == null ? 404 : 200, "text/html", r == null ? "not found" : "<html><body><h1>" + SecurityElement.Escape(string.Join(" ", r.Attributes().Select(a => a.Value))) + "</h1></body></html>");
 				return;
 			}
-			XElement body = XElement.Load(c.Request.InputStream).Element(SoapEnv + "Body");
+			XElement body = XElement.Load(c.Request.InputStream).Element(Soap + "Body");
 			XElement call = body.Elements().First();
 			// a part's value, following href="#id" to the multi-referenced element
 			Func<XElement, XElement> deref = e => e == null || e.Attribute("href") == null ? e : body.Elements().First(x => (string)x.Attribute("id") == ((string)e.Attribute("href")).Substring(1));

@@ -16,9 +16,9 @@ namespace CRMSite
 {
 	static partial class Program
 	{
-		static readonly XNamespace Soap = "http://schemas.xmlsoap.org/soap/envelope/", Svc = "http://schemas.microsoft.com/xrm/2011/Contracts/Services",
+		static readonly XNamespace Svc = "http://schemas.microsoft.com/xrm/2011/Contracts/Services",
 			Xrm = "http://schemas.microsoft.com/xrm/2011/Contracts", Gen = "http://schemas.datacontract.org/2004/07/System.Collections.Generic",
-			Xsi = "http://www.w3.org/2001/XMLSchema-instance", Xsd = "http://www.w3.org/2001/XMLSchema", Ser = "http://schemas.microsoft.com/2003/10/Serialization/",
+			Xsd = "http://www.w3.org/2001/XMLSchema", Ser = "http://schemas.microsoft.com/2003/10/Serialization/",
 			Arr = "http://schemas.microsoft.com/2003/10/Serialization/Arrays";
 
 		/// <summary>/xrm/{org}/XRMServices/2011/Organization.svc/web</summary>
