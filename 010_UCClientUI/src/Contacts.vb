@@ -35,7 +35,9 @@ Public Class Contacts
             Dim sSource As String = CStr(oSource.GetProperty("ABName"))
             If sSource = "" Then sSource = CStr(oSource.GetProperty("Name"))
             For Each xContact As dbPacket In oSource.Search("CONTACT", oFilter.Clone()).Entities
-                lvResults.Items.Add(New ListViewItem(New String() {xContact.Value("DisplayName", xContact.Value("Company", xContact.Value("CompanyName", xContact.Value("ContactName")))), xContact.Value("Contact"), xContact.Value("Telephone\Phone1", xContact.Value("Telephone\Mobile", xContact.Value("Telephone\#1"))), xContact.Value("Address\Main\Town", xContact.Value("Address\Business\Town")), QT(sSource)}) With {.Tag = New Object() {oSource, xContact}})
+                Dim sName As String = xContact.Value("DisplayName", xContact.Value("Company", xContact.Value("CompanyName", xContact.Value("ContactName"))))
+                Dim sContact As String = xContact.Value("Contact", xContact.Value("ContactName"))
+                lvResults.Items.Add(New ListViewItem(New String() {sName, If(sContact = sName, "", sContact), xContact.Value("Telephone\Phone1", xContact.Value("Telephone\Mobile", xContact.Value("Telephone\#1"))), xContact.Value("Address\Main\Town", xContact.Value("Address\Business\Town")), QT(sSource)}) With {.Tag = New Object() {oSource, xContact}})
             Next
         Next
         lvResults.EndUpdate()

@@ -187,6 +187,7 @@ namespace CRM.Tests
 			ListView list = (ListView)book.Controls[0];
 			Assert.Equal(1, list.Items.Count);
 			Assert.Equal("Acme Tools Ltd", list.Items[0].Text);
+			Assert.Equal("Ms Jane K Doe", list.Items[0].SubItems[1].Text);
 			Assert.Equal("07700900123", list.Items[0].SubItems[2].Text);
 			Assert.Equal("Manchester", list.Items[0].SubItems[3].Text);
 			Assert.Equal("Maximizer", list.Items[0].SubItems[4].Text);
