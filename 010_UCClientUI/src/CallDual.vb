@@ -63,7 +63,7 @@ ErrorHandler:
 			If Not m_Prime And Len(m_CurrConnId) > 0 Then
 				m_Prime = m_Prime
 			End If
-            Invoke(New Delegate_ShowConn(AddressOf ShowConn))
+            BeginInvoke(New Delegate_ShowConn(AddressOf ShowConn))
             Exit Sub
         End If
 

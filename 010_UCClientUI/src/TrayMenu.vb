@@ -757,7 +757,7 @@ HandleError:
         On Error GoTo HandleError
 
         If Me.InvokeRequired Then
-            Me.Invoke(New Delegate_UpdatePreview(AddressOf UpdatePreview), New Object() {sId, sEntityType, Packet})
+            Me.BeginInvoke(New Delegate_UpdatePreview(AddressOf UpdatePreview), New Object() {sId, sEntityType, Packet})
             Exit Sub
         End If
 

@@ -72,6 +72,23 @@ Public Class ActionTests
     End Sub
 
     <Fact()>
+    Public Sub NewSettings_AppliedWhileACallRings()
+        ' The settings are applied on the tray's thread while the device's thread brings the call's events to
+        ' the tray and the phone window: neither may wait for the other.
+        m_Program.Check.Send(New dbPacket("Packet", "Command=Ring,Entity=DEVICE,Destination=201,From=01632960777,RequestId=IGNORE"))
+        Assert.True(Wait(Function() ClientApp.gDevice.RingingConnectionId <> ""))
+        Dim xConfig As New dbPacket("Configuration")
+        xConfig.SubPacket("User", True) = xUserSettings
+        xConfig.SubPacket("Machine", True) = xMachineSettings
+        For i As Integer = 1 To 3
+            UCClientUI.UCClientUi.Reinitialize(xConfig)
+            ProgramFixture.Wait(Function() False, 1)
+        Next
+        Assert.True(Wait(Function() ClientApp.gDevice.RingingConnectionId <> ""))
+        ClientApp.gDevice.Hangup(ClientApp.gDevice.RingingConnectionId)
+    End Sub
+
+    <Fact()>
     Public Sub Ringing_ShowsThePhoneOnceRunsTheApplicationAndPreviews()
         Dim sOut As String = Path.Combine(m_Program.Folder, "ringing.txt")
         xUserSettings.Value("Interface\RingingAction") = "SHOWPHONEWINDOW"
