@@ -4,6 +4,8 @@ using System.IO;
 using System.Net;
 using System.Net.Sockets;
 using System.Threading;
+using System.Windows.Forms;
+using UCClient;
 
 // the fixtures set PATH and BROWSER_LOG for the whole process: one test class at a time
 [assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
@@ -57,6 +59,21 @@ namespace Melde.Tests
 			for (DateTime end = DateTime.Now.AddSeconds(10); DateTime.Now < end; Thread.Sleep(200))
 				if (Shown().Contains(text)) return true;
 			return false;
+		}
+
+		/// <summary>What an add-in's own settings dialog saves: "Key=value" fills its box (text or combo), a bare name ticks a check box.</summary>
+		public static dbPacket Save(Form dialog, params string[] settings)
+		{
+			dynamic d = dialog;
+			d.Config = new dbPacket("Configuration", "");
+			foreach (string s in settings)
+			{
+				if (!s.Contains("=")) { ((CheckBox)dialog.Controls.Find("chk" + s, true)[0]).Checked = true; continue; }
+				string key = s.Substring(0, s.IndexOf('='));
+				Control[] box = dialog.Controls.Find("txt" + key, true);
+				(box.Length > 0 ? box[0] : dialog.Controls.Find("cbo" + key, true)[0]).Text = s.Substring(s.IndexOf('=') + 1);
+			}
+			return d.Config;
 		}
 
 		public void Dispose()

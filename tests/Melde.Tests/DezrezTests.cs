@@ -37,16 +37,8 @@ namespace Melde.Tests
 		/// <summary>The add-in with what its own settings dialog saves.</summary>
 		private IDeviceContacts Device()
 		{
-			dynamic dialog = new addinMeldeRo.frmCfgDezrez();
-			dialog.Config = new dbPacket("Configuration", "");
-			Form form = dialog;
-			((TextBox)form.Controls.Find("txtServer", true)[0]).Text = server;
-			((TextBox)form.Controls.Find("txtUsername", true)[0]).Text = "dezrez";
-			((TextBox)form.Controls.Find("txtEncryptedPassword", true)[0]).Text = "dz-K7p2";
-			foreach (string e in new[] { "Agents", "Branches", "Companies", "Customers" })
-				((CheckBox)form.Controls.Find("chk" + e, true)[0]).Checked = true;
 			IDeviceContacts device = new addinMeldeRo.Dezrez();
-			Assert.True(device.Initialize(dialog.Config).Success);
+			Assert.True(device.Initialize(CRMSiteFixture.Save(new addinMeldeRo.frmCfgDezrez(), "Server=" + server, "Username=dezrez", "EncryptedPassword=dz-K7p2", "Agents", "Branches", "Companies", "Customers")).Success);
 			return device;
 		}
 

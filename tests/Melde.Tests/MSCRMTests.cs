@@ -26,24 +26,10 @@ namespace Melde.Tests
 			}
 		}
 
-		private static dbPacket Save(Form dialog, string[] settings)
-		{
-			dynamic d = dialog;
-			d.Config = new dbPacket("Configuration", "");
-			foreach (string s in settings)
-			{
-				if (!s.Contains("=")) { ((CheckBox)dialog.Controls.Find("chk" + s, true)[0]).Checked = true; continue; }
-				string key = s.Substring(0, s.IndexOf('='));
-				Control[] box = dialog.Controls.Find("txt" + key, true);
-				(box.Length > 0 ? box[0] : dialog.Controls.Find("cbo" + key, true)[0]).Text = s.Substring(s.IndexOf('=') + 1);
-			}
-			return d.Config;
-		}
-
 		private IDeviceContacts Loaded(string kind, string password = "ms-Crm4x")
 		{
 			IDeviceContacts device = new addinMeldeRo.MSCRM();
-			dbPacket config = Save(new addinMeldeRo.frmCfgMSCRM(), Settings(kind, password));
+			dbPacket config = CRMSiteFixture.Save(new addinMeldeRo.frmCfgMSCRM(), Settings(kind, password));
 			config.set_Value("Debug", null, "1");
 			Assert.True(device.Initialize(config).Success);
 			dbResult r = device.Load();
@@ -59,7 +45,7 @@ namespace Melde.Tests
 		[Fact]
 		public void SettingsPageOpensSavesAndReadsBack()
 		{
-			dbPacket config = Save(new addinMeldeRo.frmCfgMSCRM(), new[] { "Server=crm.example", "Organization=Contoso Ltd", "AuthenticationType=SPLA", "Username=crmadmin", "EncryptedPassword=s3cret", "Location=EMEA", "HTTPS", "Use2011", "Contacts", "Users" });
+			dbPacket config = CRMSiteFixture.Save(new addinMeldeRo.frmCfgMSCRM(), new[] { "Server=crm.example", "Organization=Contoso Ltd", "AuthenticationType=SPLA", "Username=crmadmin", "EncryptedPassword=s3cret", "Location=EMEA", "HTTPS", "Use2011", "Contacts", "Users" });
 			IDeviceContacts device = new addinMeldeRo.MSCRM();
 			device.Initialize(config);
 			Assert.Equal("cfgMSCRM", ((dbPacket)device.GetProperty("ConfigurationControls")).get_Value("Page1\\Id", "").ToString());
@@ -131,7 +117,7 @@ namespace Melde.Tests
 		{
 			IDeviceContacts device = new addinMeldeRo.MSCRM();
 			string[] settings = Settings("CRM4", "ms-Crm4x");
-			device.Initialize(Save(new addinMeldeRo.frmCfgMSCRM(), Array.FindAll(settings, s => s != "Users")));
+			device.Initialize(CRMSiteFixture.Save(new addinMeldeRo.frmCfgMSCRM(), Array.FindAll(settings, s => s != "Users")));
 			Assert.True(device.Load().Success);
 			Assert.Equal("DATAERROR", Search(device, "Telephone=0161 496 0401").ErrorCode);
 			Assert.True(Search(Loaded("CRM3"), "Telephone=0161 496 0401").Success);
@@ -174,7 +160,7 @@ namespace Melde.Tests
 		public void AWrongPasswordEndsAsTheCodeSays(string kind, string error)
 		{
 			IDeviceContacts device = new addinMeldeRo.MSCRM();
-			device.Initialize(Save(new addinMeldeRo.frmCfgMSCRM(), Settings(kind, "wrong")));
+			device.Initialize(CRMSiteFixture.Save(new addinMeldeRo.frmCfgMSCRM(), Settings(kind, "wrong")));
 			dbResult r = device.Load();
 			Assert.False(r.Success);
 			// load() logs the failure and throws it on: Load answers FAILURE with its message (Mono's 401 text leaves its {0} unfilled)

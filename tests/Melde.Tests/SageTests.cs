@@ -17,16 +17,8 @@ namespace Melde.Tests
 
 		private IDeviceContacts Device(string install = "crm", string password = "sg-6Vw3", bool ie = false)
 		{
-			addinMeldeRo.frmCfgSage dialog = new addinMeldeRo.frmCfgSage();
-			dialog.Config = new dbPacket("Configuration", "");
-			Func<string, Control> find = name => dialog.Controls.Find(name, true)[0];
-			find("txtURL").Text = site.Url + "/sage/" + install;
-			find("txtUsername").Text = "admin";
-			find("txtEncryptedPassword").Text = password;
-			foreach (string entity in new[] { "Companies", "Persons", "Leads" }) ((CheckBox)find("chk" + entity)).Checked = true;
-			((CheckBox)find("chkShowContactIE")).Checked = ie;
 			IDeviceContacts device = new addinMeldeRo.Sage();
-			Assert.True(device.Initialize(dialog.Config).Success);
+			Assert.True(device.Initialize(CRMSiteFixture.Save(new addinMeldeRo.frmCfgSage(), "URL=" + site.Url + "/sage/" + install, "Username=admin", "EncryptedPassword=" + password, "Companies", "Persons", "Leads", "ShowContactIE=" + (ie ? "1" : ""))).Success);
 			return device;
 		}
 

@@ -17,15 +17,7 @@ namespace Melde.Tests
 
 		private dbPacket Save(string password)
 		{
-			Form dialog = new addinMeldeRo.frmCfgSalesForce();
-			dynamic d = dialog;
-			d.Config = new dbPacket("Configuration", "");
-			Action<string, string> set = (key, value) => ((TextBox)dialog.Controls.Find("txt" + key, true)[0]).Text = value;
-			set("user", "sf.user@example.com");
-			set("ProtectedPassword", password);
-			set("LoginURL", site.Url + "/salesforce");
-			foreach (string o in new[] { "Accounts", "Contacts", "Leads" }) ((CheckBox)dialog.Controls.Find("chk" + o, true)[0]).Checked = true;
-			return d.Config;
+			return CRMSiteFixture.Save(new addinMeldeRo.frmCfgSalesForce(), "user=sf.user@example.com", "ProtectedPassword=" + password, "LoginURL=" + site.Url + "/salesforce", "Accounts", "Contacts", "Leads");
 		}
 
 		private IDeviceContacts Device(string password = "sf-Pw7kQ2", bool load = true)

@@ -16,14 +16,8 @@ namespace Melde.Tests
 
 		private IDeviceContacts Device(string password = "sg-8Kd3p")
 		{
-			Form dialog = new addinMeldeRo.frmCfgSugar();
-			dynamic d = dialog;
-			d.Config = new dbPacket("Configuration", "");
-			foreach (string s in new[] { "url=" + site.Url + "/sugar/", "user=admin", "EncryptedPassword=" + password })
-				((TextBox)dialog.Controls.Find("txt" + s.Substring(0, s.IndexOf('=')), true)[0]).Text = s.Substring(s.IndexOf('=') + 1);
-			foreach (string m in new[] { "Accounts", "Contacts", "Leads", "Employees" }) ((CheckBox)dialog.Controls.Find("chk" + m, true)[0]).Checked = true;
 			IDeviceContacts device = new addinMeldeRo.Sugar();
-			Assert.True(device.Initialize(d.Config).Success);
+			Assert.True(device.Initialize(CRMSiteFixture.Save(new addinMeldeRo.frmCfgSugar(), "url=" + site.Url + "/sugar/", "user=admin", "EncryptedPassword=" + password, "Accounts", "Contacts", "Leads", "Employees")).Success);
 			return device;
 		}
 

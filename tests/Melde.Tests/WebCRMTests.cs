@@ -31,22 +31,10 @@ namespace Melde.Tests
 			}
 		}
 
-		private static dbPacket Save(Form dialog, string[] settings)
-		{
-			dynamic d = dialog;
-			d.Config = new dbPacket("Configuration", "");
-			foreach (string s in settings)
-			{
-				if (s.Contains("=")) ((TextBox)dialog.Controls.Find("txt" + s.Substring(0, s.IndexOf('=')), true)[0]).Text = s.Substring(s.IndexOf('=') + 1);
-				else ((CheckBox)dialog.Controls.Find("chk" + s, true)[0]).Checked = true;
-			}
-			return d.Config;
-		}
-
 		private IDeviceContacts Device(string addin, string secret = null)
 		{
 			IDeviceContacts device = (IDeviceContacts)Activator.CreateInstance(typeof(addinMeldeRo.ContactsBase).Assembly.GetType("addinMeldeRo." + addin));
-			dbPacket config = Save((Form)Activator.CreateInstance(typeof(addinMeldeRo.ContactsBase).Assembly.GetType("addinMeldeRo.frmCfg" + addin)), Settings(addin, secret));
+			dbPacket config = CRMSiteFixture.Save((Form)Activator.CreateInstance(typeof(addinMeldeRo.ContactsBase).Assembly.GetType("addinMeldeRo.frmCfg" + addin)), Settings(addin, secret));
 			Assert.True(device.Initialize(config).Success);
 			return device;
 		}
