@@ -165,46 +165,10 @@ namespace addinCRM
 		}
 	}
 
-	/// <summary>An add-in's own settings dialog: its page with OK and Cancel.</summary>
-	public class frmCfgPage : Form
+	/// <summary>A CRM add-in's own settings dialog: its page with OK and Cancel (004's dialog).</summary>
+	public class frmCfgPage : Galrelin.Base.Contacts.frmCfgPage
 	{
-		private System.Func<dbPacket> getValues;
-		private System.Action<dbPacket> setValues;
-		private dbPacket m_Config;
-
-		public frmCfgPage(string title, cfgPage page) : this(title, page, page.GetValues, page.SetValues) { }
-
-		/// <summary>The dialog around any page with GetValues and SetValues (cfgEMIS).</summary>
-		protected frmCfgPage(string title, Control page, System.Func<dbPacket> getValues, System.Action<dbPacket> setValues)
-		{
-			this.getValues = getValues;
-			this.setValues = setValues;
-			Text = title;
-			page.Width = 370;
-			Controls.Add(page);
-			Button ok = new Button { Text = "OK", DialogResult = DialogResult.OK, Location = new Point(200, page.Bottom + 6) };
-			Button cancel = new Button { Text = "Cancel", DialogResult = DialogResult.Cancel, Location = new Point(285, page.Bottom + 6) };
-			Controls.Add(ok);
-			Controls.Add(cancel);
-			ClientSize = new Size(375, ok.Bottom + 8);
-			AcceptButton = ok;
-			CancelButton = cancel;
-			ContactsBase.trans.TranslateComponent(this);
-		}
-
-		public dbPacket Config
-		{
-			get
-			{
-				foreach (dbPacket value in getValues().SubPackets) m_Config.set_SubPacket(value.Name, false, value);
-				return m_Config;
-			}
-			set
-			{
-				m_Config = value ?? new dbPacket("Configuration", "");
-				setValues(m_Config);
-			}
-		}
+		public frmCfgPage(string title, cfgPage page) : base(title, page, page.GetValues, page.SetValues) { }
 	}
 
 	public class frmCfgAX : frmCfgPage { public frmCfgAX() : base("Microsoft Dynamics AX", new cfgAX()) { } }

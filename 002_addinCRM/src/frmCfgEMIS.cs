@@ -1,7 +1,7 @@
 namespace addinCRM
 {
 	/// <summary>EMIS' own settings dialog: its page (cfgEMIS) with OK and Cancel.</summary>
-	public class frmCfgEMIS : frmCfgPage
+	public class frmCfgEMIS : Galrelin.Base.Contacts.frmCfgPage
 	{
 		public frmCfgEMIS() : this(new cfgEMIS()) { }
 

@@ -60,45 +60,10 @@ namespace addinMeldeRo
 		}
 	}
 
-	/// <summary>A web CRM's own settings dialog: its page with OK and Cancel.</summary>
-	public class frmCfgWeb : Form
+	/// <summary>A web CRM's own settings dialog: its page with OK and Cancel (004's dialog).</summary>
+	public class frmCfgWeb : Galrelin.Base.Contacts.frmCfgPage
 	{
-		private readonly cfgWeb page;
-		private dbPacket m_Config;
-
-		public frmCfgWeb(string title, cfgWeb page)
-		{
-			this.page = page;
-			Text = title;
-			ClientSize = new Size(page.Width + 10, page.Height + 40);
-			Controls.Add(page);
-			Button ok = new Button { Text = "OK", DialogResult = DialogResult.OK, Location = new Point(ClientSize.Width - 170, page.Height + 8) };
-			Button cancel = new Button { Text = "Cancel", DialogResult = DialogResult.Cancel, Location = new Point(ClientSize.Width - 85, page.Height + 8) };
-			Controls.Add(ok);
-			Controls.Add(cancel);
-			AcceptButton = ok;
-			CancelButton = cancel;
-			ContactsBase.trans.TranslateComponent(this);
-		}
-
-		public dbPacket Config
-		{
-			get
-			{
-				foreach (dbPacket value in page.GetValues().SubPackets)
-				{
-					dbPacket old = m_Config.get_SubPacket(value.Name, false);
-					if (old != null) old.RemoveFromParent();
-					m_Config.Append(value.Clone());
-				}
-				return m_Config;
-			}
-			set
-			{
-				m_Config = value ?? new dbPacket("Configuration", "");
-				page.SetValues(m_Config);
-			}
-		}
+		public frmCfgWeb(string title, cfgWeb page) : base(title, page, page.GetValues, page.SetValues) { }
 	}
 
 	public class cfgBatchbook : cfgWeb
