@@ -228,24 +228,35 @@ namespace interop.outlookmodel
             lock (Data.Lock) { if (e.ParentNode == null) folder.AppendChild(e); Data.Save(); }
         }
 
-        /// <summary>Opens the item's window (on its own thread) and notes it in the data file's log.</summary>
+        /// <summary>Opens the item's window and notes it in the data file's log once it is shown. All the windows
+        /// live on one thread of their own: Mono's forms and the process's exit don't bear several.</summary>
         public void Display()
         {
             string title = Title;
-            Data.Log("Display " + MessageClass + " " + EntryID + " " + title);
+            string line = "Display " + MessageClass + " " + EntryID + " " + title;
             var text = new List<string>();
             foreach (XmlAttribute a in e.Attributes) text.Add(a.Name + ": " + a.Value);
             foreach (XmlElement r in e.SelectNodes("Recipient")) text.Add("To: " + r.GetAttribute("Name"));
-            var t = new Thread(() =>
+            Windows.Value.BeginInvoke((Action)(() =>
             {
                 var f = new Form { Text = title, Width = 360, Height = 260, StartPosition = FormStartPosition.CenterScreen };
                 f.Controls.Add(new TextBox { Multiline = true, ReadOnly = true, Dock = DockStyle.Fill, Lines = text.ToArray() });
-                Application.Run(f);
-            });
+                f.Shown += (o, a) => Data.Log(line);
+                f.Show();
+            }));
+        }
+
+        static readonly Lazy<Control> Windows = new Lazy<Control>(() =>
+        {
+            var host = new Control { Visible = false };
+            var ready = new ManualResetEvent(false);
+            var t = new Thread(() => { host.Handle.ToString(); ready.Set(); Application.Run(); });
             t.SetApartmentState(ApartmentState.STA);
             t.IsBackground = true;
             t.Start();
-        }
+            ready.WaitOne();
+            return host;
+        });
 
         internal virtual string Title { get { return MessageClass + ": " + Subject; } }
     }
