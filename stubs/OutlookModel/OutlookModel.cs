@@ -1,16 +1,15 @@
 // A stand-in for Outlook's MAPI object model: the RDO classes ("OutlookModel.rdoSession") that devOutlookSrv (011)
 // uses early-bound, and Outlook.Application's Namespace that devOutlook (012) uses late-bound. Only the members those
 // two call. Not Outlook: contacts, appointments, tasks and mail live in one XML file that every process shares
-// (OUTLOOKMODEL_DATA, else OutlookModel.xml beside this assembly), with stable EntryIDs. Display() opens a small
-// window with the item and appends a line to <data file>.log.
+// (OUTLOOKMODEL_DATA, else OutlookModel.xml beside this assembly), with stable EntryIDs. Display() shows the item
+// in a small window (OutlookModel.Window.exe, stubs/OutlookWindow), which appends a line to <data file>.log.
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.Diagnostics;
 using System.IO;
 using System.Reflection;
 using System.Runtime.InteropServices;
-using System.Threading;
-using System.Windows.Forms;
 using System.Xml;
 
 namespace interop.outlookmodel
@@ -51,11 +50,6 @@ namespace interop.outlookmodel
         public static void Save()
         {
             lock (Lock) { doc.Save(FileName); stamp = File.GetLastWriteTimeUtc(FileName); }
-        }
-
-        public static void Log(string line)
-        {
-            lock (Lock) File.AppendAllText(FileName + ".log", line + Environment.NewLine);
         }
 
         public static XmlElement Find(string id)
@@ -228,35 +222,19 @@ namespace interop.outlookmodel
             lock (Data.Lock) { if (e.ParentNode == null) folder.AppendChild(e); Data.Save(); }
         }
 
-        /// <summary>Opens the item's window and notes it in the data file's log once it is shown. All the windows
-        /// live on one thread of their own: Mono's forms and the process's exit don't bear several.</summary>
+        /// <summary>Opens the item's window, a program of its own (OutlookModel.Window.exe beside this assembly), which
+        /// notes it in the data file's log once it is shown.</summary>
         public void Display()
         {
-            string title = Title;
-            string line = "Display " + MessageClass + " " + EntryID + " " + title;
-            var text = new List<string>();
+            var text = new List<string> { "Display " + MessageClass + " " + EntryID + " " + Title, Title };
             foreach (XmlAttribute a in e.Attributes) text.Add(a.Name + ": " + a.Value);
             foreach (XmlElement r in e.SelectNodes("Recipient")) text.Add("To: " + r.GetAttribute("Name"));
-            Windows.Value.BeginInvoke((Action)(() =>
-            {
-                var f = new Form { Text = title, Width = 360, Height = 260, StartPosition = FormStartPosition.CenterScreen };
-                f.Controls.Add(new TextBox { Multiline = true, ReadOnly = true, Dock = DockStyle.Fill, Lines = text.ToArray() });
-                f.Shown += (o, a) => Data.Log(line);
-                f.Show();
-            }));
+            string file = Path.GetTempFileName();
+            File.WriteAllLines(file, text);
+            string exe = Path.Combine(Path.GetDirectoryName(typeof(Data).Assembly.Location), "OutlookModel.Window.exe");
+            Process.Start(new ProcessStartInfo("mono", "\"" + exe + "\" \"" + file + "\" \"" + Data.FileName + ".log\"")
+                { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true });
         }
-
-        static readonly Lazy<Control> Windows = new Lazy<Control>(() =>
-        {
-            var host = new Control { Visible = false };
-            var ready = new ManualResetEvent(false);
-            var t = new Thread(() => { host.Handle.ToString(); ready.Set(); Application.Run(); });
-            t.SetApartmentState(ApartmentState.STA);
-            t.IsBackground = true;
-            t.Start();
-            ready.WaitOne();
-            return host;
-        });
 
         internal virtual string Title { get { return MessageClass + ": " + Subject; } }
     }
