@@ -19,7 +19,7 @@ Public Class CalendarTests
             Result = CType(d.Device, IDeviceCalendar).GetAppointments(Today.AddDays(20), Today.AddDays(30), 10)
             Assert.Equal("Available", CStr(Result.Value("Profile")))
 
-            Result = CType(d.Device, IDeviceTasks).GetTasks(Today, New Date(2027, 1, 1), 10)
+            Result = CType(d.Device, IDeviceTasks).GetTasks(Today, Today.AddDays(14), 10)
             Assert.True(Result.Success, Result.ErrorCode)
             Assert.Equal("Call Carol back", CStr(Result.FirstEntity.Value("Subject")))
             Assert.Equal(1, Result.Packet.SubPacket("Entities").Count)
