@@ -123,13 +123,17 @@ namespace UCServer
                 new XElement("DurationConnected", 0), new XElement("DurationRinging", 0),
                 new XElement("DurationHeld", 0), new XElement("DurationOther", 0));
 
+        /// <summary>A leg: Direction is N (internal), I or O; its Contact is the other party (Number) and its
+        /// Call\Direction is O when this device placed the call, else I.</summary>
         XElement NewLeg(string id, XElement dev, string state, string direction, string number, XElement call,
                         string callId, string peerId, bool initiator) =>
             Insert(CONN, new XElement("Row", new XElement("Id", id == "" ? X.NewId() : id),
                 new XElement("DeviceId", X.Str(dev, "Id")), new XElement("CallId", callId), new XElement("State", state),
                 new XElement("Direction", direction), new XElement("Number", number), new XElement("Start", X.Now()),
                 new XElement("PeerId", peerId), new XElement("Answered", state == "CONNECTED" ? 1 : 0),
-                new XElement("Initiator", initiator ? 1 : 0), new XElement(call)));
+                new XElement("Initiator", initiator ? 1 : 0),
+                Party(number, X.Str(call, initiator ? "CalledContact\\Name" : "CallerContact\\Name")),
+                new XElement(call.Name, call.Nodes(), new XElement("Direction", initiator ? "O" : "I"))));
 
         void SetState(XElement leg, string state, params string[] from)
         {
@@ -161,16 +165,20 @@ namespace UCServer
                 X.IsTrue(X.Str(leg, "Voicemail")) ? new XElement("Voicemail", 1) : null));
         }
 
-        /// <summary>The devices' State follows their calls: IDLE, RINGING (only ringing calls) or BUSY.</summary>
+        /// <summary>The devices' State follows their calls: ONHOOK, RINGING (only ringing calls), HELD (only
+        /// held calls) or OFFHOOK; DirectionState is the Direction of the first call.</summary>
         void RecomputeDeviceStates()
         {
             foreach (var id in touchedDevices.ToList())
             {
                 var dev = Find("DEVICE", id);
                 if (dev == null) continue;
-                var states = LegsOf(dev).Select(State).ToList();
-                string s = states.Count == 0 ? "IDLE" : states.All(x => x == "RINGING") ? "RINGING" : "BUSY";
-                if (!X.Eq(X.Str(dev, "State"), s)) Update("DEVICE", dev, ("State", s));
+                var legs = LegsOf(dev).ToList();
+                var states = legs.Select(State).ToList();
+                string s = states.Count == 0 ? "ONHOOK" : states.All(x => x == "RINGING") ? "RINGING" : states.All(x => x == "HELD") ? "HELD" : "OFFHOOK";
+                string direction = legs.Count == 0 ? "" : X.Str(legs[0], "Direction");
+                if (!X.Eq(X.Str(dev, "State"), s) || !X.Eq(X.Str(dev, "DirectionState"), direction))
+                    Update("DEVICE", dev, ("State", s), ("DirectionState", direction));
             }
         }
 
@@ -299,9 +307,11 @@ namespace UCServer
                                  X.Str(leg, "CallId"), X.Str(far, "Id"), false);
                 if (voicemail) Update(CONN, now, ("Voicemail", 1));
                 if (far != null)
-                    Update(CONN, far, ("State", voicemail ? "CONNECTED" : "RINGBACK"), ("PeerId", X.Str(now, "Id")), ("Number", destination));
+                    Update(CONN, far, ("State", voicemail ? "CONNECTED" : "RINGBACK"), ("PeerId", X.Str(now, "Id")), ("Number", destination),
+                           ("Contact\\Tel", destination), ("Contact\\Name", X.Str(target, "Name")));
             }
-            else if (far != null) Update(CONN, far, ("State", "CONNECTED"), ("PeerId", ""), ("Number", destination), ("Answered", 1));
+            else if (far != null) Update(CONN, far, ("State", "CONNECTED"), ("PeerId", ""), ("Number", destination), ("Answered", 1),
+                                         ("Contact\\Tel", destination), ("Contact\\Name", ""));
             EndLeg(leg, true);
             return null;
         }
@@ -349,9 +359,10 @@ namespace UCServer
             string telH = X.Str(held, "Number"), telC = X.Str(consult, "Number");
             bool ringing = State(consult) != "CONNECTED";
             if (farH != null)
-                Update(CONN, farH, ("PeerId", X.Str(farC, "Id")), ("Number", telC),
-                       ("State", ringing && farC != null ? "RINGBACK" : "CONNECTED"));
-            if (farC != null) Update(CONN, farC, ("PeerId", X.Str(farH, "Id")), ("Number", telH));
+                Update(CONN, farH, ("PeerId", X.Str(farC, "Id")), ("Number", telC), ("Contact\\Tel", telC),
+                       ("Contact\\Name", X.Str(consult, "Contact\\Name")), ("State", ringing && farC != null ? "RINGBACK" : "CONNECTED"));
+            if (farC != null) Update(CONN, farC, ("PeerId", X.Str(farH, "Id")), ("Number", telH), ("Contact\\Tel", telH),
+                                     ("Contact\\Name", X.Str(held, "Contact\\Name")));
             EndLeg(held, true);
             EndLeg(consult, true);
             return null;
@@ -387,6 +398,11 @@ namespace UCServer
                 new XElement("Sent", X.Now()), new XElement("Folder", "Inbox"),
                 new XElement("ReplyAddress", X.Str(from, "ShortName")), new XElement("ReplyName", X.Str(from, "Name")));
             Insert("MESSAGE", row);
+            // An accept or a reject settles the peer requests that its destination sent here.
+            if (X.Eq(X.Str(v, "ClassType"), "MA") || X.Eq(X.Str(v, "ClassType"), "MJ"))
+                foreach (var r in Table("MESSAGE").Where(r => X.Eq(X.Str(r, "ClassType"), "MR") && X.Eq(X.Str(r, "CreateUserId"), X.Str(to, "Id"))
+                             && (X.Eq(X.Str(r, "UserId"), c.UserId) || X.Eq(X.Str(r, "UserId"), c.DeviceId))).ToList())
+                    Update("MESSAGE", r, ("Unread", 0));
             return new object[] { new XElement("Id", id) };
         }
     }

@@ -414,12 +414,17 @@ namespace UCServer
                        .All(w => values.Any(v => v.IndexOf(w, StringComparison.OrdinalIgnoreCase) >= 0));
         }
 
-        /// <summary>The paths of a Fields element with their expressions; null = all fields.</summary>
+        static readonly string[] PresenceStates = { "DirectionState", "UserState", "AgentState", "DndState", "ForwardState", "MessageState" };
+
+        /// <summary>The paths of a Fields element with their expressions; null = all fields. The field State
+        /// brings the other presence states with it.</summary>
         static List<(string Path, string Expr)> FieldList(XElement fields)
         {
             if (fields == null) return null;
             var list = fields.HasElements ? X.Leaves(fields).Select(l => (l.Path, l.El.Value.Trim())).ToList()
                      : fields.Value.Split(',').Select(s => s.Trim()).Where(s => s != "").Select(s => (s, "")).ToList();
+            if (list.Any(f => X.Eq(f.Item1, "State")))
+                list.AddRange(PresenceStates.Where(p => !list.Any(f => X.Eq(f.Item1, p))).Select(p => (p, "")));
             return list.Count == 0 ? null : list;
         }
 

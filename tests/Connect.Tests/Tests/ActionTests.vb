@@ -35,19 +35,28 @@ Public Class ActionTests
         Assert.True(Wait(Function() CStr(m_Program.Row("USER", "LoginName=root").Value("UserState")) = "AVAILABLE"))
     End Sub
 
+    ''' <summary>The device's state as the tray icon shows it (its text ends with the state the icon is chosen by).</summary>
+    Private Function TrayState(ByVal sState As String) As Boolean
+        Return Wait(Function() basConnect.gTrayMenu.TrayIcon.Text.EndsWith(": " & sState))
+    End Function
+
     <Fact()>
     Public Sub CallActions_HoldUnholdRecordAndHangup_OnTheLiveCall()
         Dim sId As String = ConnectedCall("5550101").Id
+        Assert.True(TrayState("Offhook"))
         basConnect.DoAction("Hold", Nothing)
         Assert.True(Wait(Function() CStr(m_Program.Row("CONNECTION", "Id=" & sId).Value("State")) = "HELD"))
+        Assert.True(TrayState("Held"))
         basConnect.DoAction("Unhold", Nothing)
         Assert.True(Wait(Function() CStr(m_Program.Row("CONNECTION", "Id=" & sId).Value("State")) = "CONNECTED"))
+        Assert.True(TrayState("Offhook"))
         basConnect.DoAction("RecordSuspend", Nothing)
         Assert.True(Wait(Function() CStr(m_Program.Row("CONNECTION", "Id=" & sId).Value("Recording")) = "SUSPENDED"))
         basConnect.DoAction("RecordResume", Nothing)
         Assert.True(Wait(Function() CStr(m_Program.Row("CONNECTION", "Id=" & sId).Value("Recording")) = "ACTIVE"))
         basConnect.DoAction("Hangup", Nothing)
         Assert.True(Wait(Function() Not m_Program.Row("CONNECTION", "Id=" & sId).Valid()))
+        Assert.True(TrayState("Onhook"))
     End Sub
 
     <Fact()>
@@ -123,7 +132,7 @@ Public Class ActionTests
         Dim sDir As String = Path.Combine(m_Program.Folder, "connapi") & "/"
         Directory.CreateDirectory(sDir)
         xMachineSettings.Value("ConnectionAPIDir") = sDir
-        For Each sCase As String In New String() {"XML|*|", "TXT|*|", "TXT|Tel=%Call\CalledContact\Tel%;State=%State%|Tel=5550102;State=CONNECTED"}
+        For Each sCase As String In New String() {"XML|*|", "TXT|*|", "TXT|Tel=%Call\Contact\Tel%;State=%State%|Tel=5550102;State=CONNECTED"}
             Dim sParts() As String = sCase.Split("|"c)
             xMachineSettings.Value("ConnectionAPIMode") = sParts(0)
             xMachineSettings.Value("ConnectionAPIFormat") = sParts(1)
@@ -134,7 +143,7 @@ Public Class ActionTests
             Dim sText As String = File.ReadAllText(sFile)
             Select Case sParts(0) & sParts(1)
                 Case "XML*" : Assert.Equal("CONNECTIONUPDATE", CStr(StringToPacket(sText).Value("Event")))
-                Case "TXT*" : Assert.Equal(sId, sText.Split(vbTab(0))(3))
+                Case "TXT*" : Assert.Equal({"CONNECTED", "5550102", sId, "O"}, sText.Split(vbTab(0)).Skip(1).Take(4))
                 Case Else : Assert.Equal(sParts(2), sText)
             End Select
             basConnect.DoAction("Hangup", Nothing)
@@ -142,6 +151,19 @@ Public Class ActionTests
         Next
         xMachineSettings.Remove("ConnectionAPIMode")
         ClientApp.gfrmSplash.InitConnectionApi()
+    End Sub
+
+    <Fact()>
+    Public Sub PeerRequest_AcceptedInItsBox_IsDoneWithOnTheServer()
+        m_Program.Check.Send(New dbPacket("Packet", "Command=CreateAndSend,Entity=MESSAGE,Values\Destination=201,Values\ClassType=MR,Values\Body=May I follow you?,RequestId=IGNORE"))
+        Dim oBox As Form = Nothing
+        Assert.True(Wait(Function()
+                             oBox = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
+                             Return oBox IsNot Nothing
+                         End Function), "the request is not shown")
+        oBox.Invoke(Sub() oBox.Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Yes").PerformClick())
+        Assert.True(Wait(Function() m_Program.Row("MESSAGE", "ClassType=MA,Destination=bob").Valid() And m_Program.Row("MESSAGE", "ClassType=MR,Destination=bob").Valid()))
+        Assert.False(IsTrue(m_Program.Row("MESSAGE", "ClassType=MR,Destination=201").Value("Unread")))
     End Sub
 
     <Fact()>

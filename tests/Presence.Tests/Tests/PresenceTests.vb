@@ -47,11 +47,16 @@ Public Class PresenceTests
         Dim oForm As Form = F.OpenForm("frmPresence")
         Assert.True(F.Wait(Function() Rows(oView).Count = 3))
         Assert.Contains("201 Alice Example", F.Ui(Function() String.Join("|", ConnectFixture.Find(oForm, "OwnStatus").Controls.Cast(Of Control)().Select(Function(c) c.Text))))
-        Assert.Equal("IDLE", F.Ui(Function() Row(oView, "202").SubItems(3).Text))
+        Assert.Equal("ONHOOK", F.Ui(Function() Row(oView, "202").SubItems(3).Text))
         F.Ring("202", "0123456789")
-        Assert.True(F.Wait(Function() Row(oView, "202").SubItems(3).Text = "RINGING"), "202 is not shown ringing")
+        Assert.True(F.Wait(Function() Row(oView, "202").SubItems(3).Text = "RINGING" And Row(oView, "202").SubItems(4).Text = "I"), "202 is not shown ringing")
         F.Reset()
-        Assert.True(F.Wait(Function() Row(oView, "202").SubItems(3).Text = "IDLE"))
+        Assert.True(F.Wait(Function() Row(oView, "202").SubItems(3).Text = "ONHOOK"))
+
+        ' Another session sets 202's availability and do-not-disturb: the row shows both.
+        F.Bob.dbSet("DEVICE", New dbFilter("ShortName", "202"), New dbValues("UserState=BUSY,DndState=1"))
+        Assert.True(F.Wait(Function() Row(oView, "202").SubItems(5).Text = "BUSY" And Row(oView, "202").SubItems(7).Text = "1"), "202's presence is not shown")
+        F.Bob.dbSet("DEVICE", New dbFilter("ShortName", "202"), New dbValues("UserState=AVAILABLE,DndState="))
         F.CloseAll("frmPresence")
     End Sub
 

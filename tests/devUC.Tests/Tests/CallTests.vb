@@ -37,7 +37,7 @@ Public Class CallTests
             Dim sCaller As String = CStr(Result.Value("NewConnectionId"))
             a.WaitState(sCaller, "DIALTONE")
             Assert.Equal("202", CStr(a.WaitState(sCaller, "RINGBACK").Value("Call\CalledTel")))
-            a.WaitFor("STATEUPDATE", Function(p) CStr(p.Value("State")) = "BUSY")
+            a.WaitFor("STATEUPDATE", Function(p) CStr(p.Value("State")) = "OFFHOOK")
             Dim sCalled As String = CStr(b.WaitState("", "RINGING").Value("ConnectionId"))
             b.WaitFor("STATEUPDATE", Function(p) CStr(p.Value("State")) = "RINGING")
 

@@ -15,14 +15,14 @@ Public Class LoadTests
         Assert.True(oCheck.AutoConnect(m_Server.Server, "UCDevice", "bob", "", "Client").Success)
         Using d As New UCDevice(m_Server.Server, "201")
             Assert.True(d.LoadResult.Success, d.LoadResult.ErrorCode)
-            Assert.Equal("IDLE", CStr(d.WaitFor("STATEUPDATE").Value("State")))
+            Assert.Equal("ONHOOK", CStr(d.WaitFor("STATEUPDATE").Value("State")))
             d.WaitFor("READY")
             Assert.Equal(d.DeviceId, CStr(oCheck.dbGet("USER", New dbFilter("ShortName", "alice")).FirstEntity.Value("DeviceId")))
             Assert.True(IsTrue(oCheck.dbGet("DEVICE", New dbFilter("Id", d.DeviceId)).FirstEntity.Value("LoggedIn")))
 
             ' A change of the device's state on the server follows as STATEUPDATE.
-            oCheck.dbSet("DEVICE", New dbFilter("Id", d.DeviceId), New dbValues("State=BUSY"))
-            Assert.Equal("BUSY", CStr(d.WaitFor("STATEUPDATE").Value("State")))
+            oCheck.dbSet("DEVICE", New dbFilter("Id", d.DeviceId), New dbValues("State=OFFHOOK"))
+            Assert.Equal("OFFHOOK", CStr(d.WaitFor("STATEUPDATE").Value("State")))
 
             Assert.True(d.Device.Unload().Success)
             Assert.True(UCDevice.Wait(Function() CStr(oCheck.dbGet("USER", New dbFilter("ShortName", "alice")).FirstEntity.Value("DeviceId")) = ""))
