@@ -3,8 +3,9 @@ Imports System.Threading
 Imports UCClient.Interfaces
 
 ''' <summary>All the loaded accounts as one device. Telephony goes to the account that holds the
-''' connection ("*" is the active one) or to the dial device; messaging and peers to the first account
-''' that has them; a contact id "deviceId:contactId" to that device. The accounts' events come out as
+''' connection ("*" is the active one) or to the dial device; the threads of every messaging account
+''' are listed, and a thread's messages, a send in it and a read mark go to the account it came from
+''' (else the main one); peers go to the first account that has them; a contact id "deviceId:contactId" to that device. The accounts' events come out as
 ''' its own. A new call's number is looked up in the contact accounts: a contact found is kept under
 ''' Call\CallerContact\Data\Device&lt;id&gt; (or CalledContact) and the call is raised again with
 ''' UpdatedDeviceId and the EventAction flags set on it so far. Events are raised one at a time.</summary>
@@ -18,6 +19,7 @@ Public Class Device
     Private ReadOnly m_Accounts As New List(Of IDevice)
     Private ReadOnly m_Owner As New Dictionary(Of String, IDeviceTelephony)
     Private ReadOnly m_Extra As New Dictionary(Of String, dbPacket)
+    Private ReadOnly m_MessageOwner As New Dictionary(Of String, IDeviceMessaging)
     Private m_DialDeviceId As String = ""
     Private ReadOnly m_RaiseLock As New Object
     Private m_Id As String = "Device"
@@ -441,6 +443,26 @@ Public Class Device
         End Get
     End Property
 
+    ''' <summary>The account that a thread or message came from, else the main messaging account.</summary>
+    Private Function MessengerOf(ByVal sId As String) As IDeviceMessaging
+        SyncLock m_MessageOwner
+            If sId <> "" AndAlso m_MessageOwner.ContainsKey(sId) Then Return m_MessageOwner(sId)
+        End SyncLock
+        Return Messenger
+    End Function
+
+    ''' <summary>Notes the account as the owner of the threads and messages of its result.</summary>
+    Private Function Owned(ByVal oAccount As IDeviceMessaging, ByVal Result As dbResult) As dbResult
+        If Result Is Nothing OrElse Not Result.Success Then Return Result
+        SyncLock m_MessageOwner
+            For Each xMessage As dbPacket In Result.Entities
+                m_MessageOwner(xMessage.Id) = oAccount
+                m_MessageOwner(CStr(xMessage.Value("ThreadMessageId"))) = oAccount
+            Next
+        End SyncLock
+        Return Result
+    End Function
+
     Private ReadOnly Property Peers() As IDevicePeers
         Get
             Dim oAll As List(Of IDevicePeers) = Accounts(Of IDevicePeers)()
@@ -449,27 +471,47 @@ Public Class Device
     End Property
 
     Public Function SendMessage(ByVal Destination As String, ByVal Packet As dbPacket) As dbResult Implements IDeviceMessaging.SendMessage
-        Return If(Messenger Is Nothing, NoDevice(), Messenger.SendMessage(Destination, Packet))
+        Dim oAccount As IDeviceMessaging = MessengerOf(CStr(Packet.Value("ThreadMessageId")))
+        Return If(oAccount Is Nothing, NoDevice(), oAccount.SendMessage(Destination, Packet))
     End Function
 
+    ''' <summary>The threads of every messaging account, one after another; a failure only when none has any.</summary>
     Public Function GetThreads(ByVal Filter As dbPacket, ByVal iMaxRows As Integer, ByVal iPageNo As Integer) As dbResult Implements IDeviceMessaging.GetThreads
-        Return If(Messenger Is Nothing, NoDevice(), Messenger.GetThreads(Filter, iMaxRows, iPageNo))
+        Dim Result As dbResult = NoDevice()
+        Dim xAll As New dbPacket("Packet")
+        Dim xEntities As dbPacket = xAll.SubPacket("Entities", True)
+        Dim bAny As Boolean
+        For Each oAccount As IDeviceMessaging In Accounts(Of IDeviceMessaging)()
+            Dim oThreads As dbResult = Owned(oAccount, oAccount.GetThreads(If(Filter Is Nothing, Nothing, Filter.Clone()), iMaxRows, iPageNo))
+            If oThreads Is Nothing Then Continue For
+            If Not oThreads.Success Then
+                If Not bAny Then Result = oThreads
+                Continue For
+            End If
+            bAny = True
+            For Each xThread As dbPacket In oThreads.Entities
+                xEntities.Append(xThread)
+            Next
+        Next
+        Return If(bAny, New dbResult("SUCCESS", xAll), Result)
     End Function
 
     Public Function GetThreads(ByVal Filter As dbPacket, ByVal iMaxRows As Integer) As dbResult Implements IDeviceMessaging.GetThreads
-        Return If(Messenger Is Nothing, NoDevice(), Messenger.GetThreads(Filter, iMaxRows))
+        Return GetThreads(Filter, iMaxRows, 1)
     End Function
 
     Public Function GetMessages(ByVal Filter As dbPacket, ByVal iMaxRows As Integer, ByVal iPageNo As Integer) As dbResult Implements IDeviceMessaging.GetMessages
-        Return If(Messenger Is Nothing, NoDevice(), Messenger.GetMessages(Filter, iMaxRows, iPageNo))
+        Dim oAccount As IDeviceMessaging = MessengerOf(If(Filter Is Nothing, "", CStr(Filter.Value("ThreadMessageId"))))
+        Return If(oAccount Is Nothing, NoDevice(), Owned(oAccount, oAccount.GetMessages(Filter, iMaxRows, iPageNo)))
     End Function
 
     Public Function GetMessages(ByVal Filter As dbPacket, ByVal iMaxRows As Integer) As dbResult Implements IDeviceMessaging.GetMessages
-        Return If(Messenger Is Nothing, NoDevice(), Messenger.GetMessages(Filter, iMaxRows))
+        Return GetMessages(Filter, iMaxRows, 1)
     End Function
 
     Public Function SetRead(ByVal sEntityType As String, ByVal sMessageId As String, ByVal bRead As Boolean) As dbResult Implements IDeviceMessaging.SetRead
-        Return If(Messenger Is Nothing, NoDevice(), Messenger.SetRead(sEntityType, sMessageId, bRead))
+        Dim oAccount As IDeviceMessaging = MessengerOf(sMessageId)
+        Return If(oAccount Is Nothing, NoDevice(), oAccount.SetRead(sEntityType, sMessageId, bRead))
     End Function
 
     Public Function GetPeer(ByVal sId As String) As dbPacket Implements IDevicePeers.GetPeer

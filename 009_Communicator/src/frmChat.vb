@@ -53,6 +53,7 @@ ResumeNext:
     If Me.WindowState = FormWindowState.Minimized Then
       Me.WindowState = FormWindowState.Normal
     End If
+    DoAction("SetRead(Id=" & sId & ")", xMessage)
 
   End Sub
   Private Delegate Sub Delegate_Chat1_MessageReceived(ByVal sId As String, ByVal xMessage As UCClient.dbPacket)

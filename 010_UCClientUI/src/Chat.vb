@@ -2,8 +2,9 @@ Imports UCClient.Interfaces
 
 ''' <summary>A chat thread: its messages, the destination (the other side of the message it opens
 ''' with, or typed in) and a box whose text is sent with Enter (Ctrl+Enter when SendOnCtrlEnter).
-''' The thread stays in m_ActiveThreads while the chat is open, so the tray opens no other chat for
-''' it; Esc comes out as EscapePressed.</summary>
+''' The thread stays in m_ActiveThreads (by its last 36 characters, as the tray looks it up) while the
+''' chat is open, so the tray opens no other chat for it; Esc comes out as EscapePressed. A message of
+''' the other side's that it shows unread, or that arrives, comes out as MessageReceived.</summary>
 Public Class Chat
     Inherits UserControl
 
@@ -47,6 +48,7 @@ Public Class Chat
         If m_ThreadId <> "" Then
             For Each xOld As dbPacket In CType(m_Device, IDeviceMessaging).GetMessages(New dbFilter("ThreadMessageId", m_ThreadId), 50).Entities
                 ShowMessage(xOld)
+                If IsTrue(xOld.Value("Unread")) AndAlso String.Compare(xOld.Value("CreateUser\ShortName", xOld.Value("ReplyAddress")), Trim(txtTo.Text), True) = 0 Then RaiseEvent MessageReceived(xOld.Id, xOld)
             Next
         ElseIf xMessage.HasValue("Body") Then
             ShowMessage(xMessage)
@@ -61,7 +63,7 @@ Error_Handler:
     Private Sub SetThread(ByVal sThreadId As String)
         If sThreadId = "" Or m_ThreadId <> "" Then Exit Sub
         m_ThreadId = sThreadId
-        m_ActiveThreads &= m_ThreadId & ","
+        If InStr(m_ActiveThreads, "," & Strings.Right(m_ThreadId, 36) & ",", CompareMethod.Text) = 0 Then m_ActiveThreads &= Strings.Right(m_ThreadId, 36) & ","
     End Sub
 
     Private Sub ShowMessage(ByVal xMessage As dbPacket)
@@ -141,6 +143,6 @@ Error_Handler:
 
     Private Sub Chat_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
         m_Device = Nothing
-        If m_ThreadId <> "" Then m_ActiveThreads = Replace(m_ActiveThreads, "," & m_ThreadId & ",", ",")
+        If m_ThreadId <> "" Then m_ActiveThreads = Replace(m_ActiveThreads, "," & Strings.Right(m_ThreadId, 36) & ",", ",")
     End Sub
 End Class

@@ -622,6 +622,8 @@ HandleError:
                 If PreviewMessages Then
                     UpdatePreview(Packet.Id, "MESSAGE", Packet)
                 Else
+                    ' The thread is the new chat's from here on: a reply on the message's heels opens no second one.
+                    If Len(Packet.Value("ThreadMessageId")) > 0 Then UCClientUi.m_ActiveThreads &= Strings.Right(Packet.Value("ThreadMessageId"), 36) & ","
                     RaiseAction("NewMessage", Packet)
                 End If
 

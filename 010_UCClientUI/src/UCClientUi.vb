@@ -38,7 +38,9 @@ Public Module UCClientUi
 
 #Region " Start "
     ''' <summary>Loads branding and the translation, connects the session to Machine\Server and
-    ''' loads each device configured under &lt;DeviceMode&gt;\Devices.</summary>
+    ''' loads each device configured under &lt;DeviceMode&gt;\Devices. With a tray still to be set up (the
+    ''' program's start), the devices load once its window is up and the form being made is done: their
+    ''' first events (an unread message) then reach the tray, which opens their windows on its thread.</summary>
     Public Sub Initialize(ByVal sAppName As String, ByVal sMode As String, ByVal xSettings As dbPacket, ByVal bReload As Boolean)
         On Error GoTo Error_Handler
         If gAppName = "" Then gAppName = sAppName
@@ -46,6 +48,10 @@ Public Module UCClientUi
         LoadBranding()
         gTranslate = New Translation(sAppName, CStr(xSettings.Value("User\Language")))
         If gDevice Is Nothing Then gDevice = New Device()
+        If gTrayMenu IsNot Nothing AndAlso Not gTrayMenu.IsHandleCreated Then
+            AddHandler gTrayMenu.HandleCreated, Sub() gTrayMenu.BeginInvoke(Sub() LoadDevices(xSettings, sMode))
+            Exit Sub
+        End If
         LoadDevices(xSettings, sMode)
         Exit Sub
 Error_Handler:

@@ -164,7 +164,7 @@ L0:
 
         If CheckClient() = False Then Return New UCClient.dbResult("FAILURE", "NOSESSION")
 
-        Return New UCClient.dbResult(m_DeviceSrv.GetThreads(Filter.OuterXml, iMaxRows, iPageNo))
+        Return New UCClient.dbResult(m_DeviceSrv.GetThreads(If(Filter Is Nothing, "", Filter.OuterXml), iMaxRows, iPageNo))
         Exit Function
 L0:
         Common.DealError(Err.Description & " @ devOutlook.GetThreads")

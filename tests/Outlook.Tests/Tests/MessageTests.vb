@@ -1,4 +1,5 @@
-''' <summary>Message threads and messages from the messages folder; sending a message.</summary>
+''' <summary>Message threads and messages from the messages folder; sending a message; the Messages window
+''' and its chat on the program's device with the UC server's account beside Outlook's.</summary>
 Public Class MessageTests
     <Fact()>
     Public Sub Threads_Messages_Send()
@@ -20,6 +21,37 @@ Public Class MessageTests
             Assert.Equal(2, Result.Packet.SubPacket("Entities").Count)
             Assert.Contains("See you at three", Result.Packet.OuterXml)
             Assert.Contains("Name=""carol@jones.example""", File.ReadAllText(OutlookDevice.DataFile))
+        End Using
+    End Sub
+    <Fact()>
+    Public Sub MessagesWindow_ListsOutlookBesideTheUCServer_AReplyReachesOutlook()
+        Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Using oServer As New ServerFixture(), d As New OutlookDevice()
+            Dim oUC As IDevice = CType(CreateNetObjectFrom(Path.Combine(OutlookDevice.Root, "bin", "devUC.dll"), "devUC.Device"), IDevice)
+            oUC.SetProperty("Translation", New Translation())
+            Assert.True(oUC.Initialize(New dbPacket("Configuration", "Id=MAIN201,Device=201,Server=" & oServer.Server)).Success)
+            Dim oAll As New UCClient.Device()
+            oAll.AddAccount(oUC)
+            oAll.AddAccount(d.Device)
+            Assert.True(oUC.Load().Success)
+
+            ' The Messages window's list on the program's device; the window opens a thread with the packet its row holds.
+            Dim oHistory As New UCClientUI.MessageHistory()
+            oHistory.Initialize(oAll)
+            Dim oItems As List(Of ListViewItem) = oHistory.Controls.OfType(Of ListView)().First().Items.Cast(Of ListViewItem)().ToList()
+            Assert.Contains(oItems, Function(i) i.SubItems(1).Text = "Can you call Acme back?")
+
+            ' The Outlook thread's chat shows it (from Outlook) and sends the reply to Outlook.
+            Dim oChat As New UCClientUI.Chat()
+            oChat.Initialize(oAll, oItems.First(Function(i) i.SubItems(1).Text = "Voice message, 12 seconds").Tag)
+            Assert.Contains("Voicemail: Voice message, 12 seconds", CType(GetType(UCClientUI.Chat).GetProperty("txtHistory", Flags).GetValue(oChat), TextBox).Text)
+            CType(GetType(UCClientUI.Chat).GetProperty("txtMessage", Flags).GetValue(oChat), TextBox).Text = "Calling you back"
+            GetType(UCClientUI.Chat).GetMethod("Send", Flags).Invoke(oChat, Nothing)
+            Assert.Contains("Calling you back", File.ReadAllText(OutlookDevice.DataFile))
+            Assert.Contains("Name=""voicemail@example.com""", File.ReadAllText(OutlookDevice.DataFile))
+            oChat.Dispose()
+            oHistory.Dispose()
+            oUC.Unload()
         End Using
     End Sub
 End Class

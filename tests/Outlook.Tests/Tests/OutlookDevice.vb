@@ -31,8 +31,8 @@ Public Class OutlookDevice
         Return oDevice
     End Function
 
-    ''' <summary>A copy of the stand-in's data; the current appointment runs from an hour ago to an hour ahead, the holiday
-    ''' from six to nine days ahead, and a task is due today.</summary>
+    ''' <summary>A copy of the stand-in's data; the current appointment runs from an hour ago to an hour ahead, the dentist's
+    ''' is tomorrow, the holiday from six to nine days ahead, and a task is due today.</summary>
     Public Shared Sub NewData()
         Directory.CreateDirectory(Path.GetDirectoryName(DataFile))
         Dim oDoc As New XmlDocument()
@@ -40,6 +40,9 @@ Public Class OutlookDevice
         Dim oItem As XmlElement = oDoc.SelectSingleNode("//Item[@Subject='Project review']")
         oItem.SetAttribute("Start", XmlConvert.ToString(Now.AddHours(-1), XmlDateTimeSerializationMode.Local))
         oItem.SetAttribute("End", XmlConvert.ToString(Now.AddHours(1), XmlDateTimeSerializationMode.Local))
+        oItem = oDoc.SelectSingleNode("//Item[@Subject='Dentist']")
+        oItem.SetAttribute("Start", XmlConvert.ToString(Today.AddDays(1).AddHours(15), XmlDateTimeSerializationMode.Local))
+        oItem.SetAttribute("End", XmlConvert.ToString(Today.AddDays(1).AddHours(16), XmlDateTimeSerializationMode.Local))
         oItem = oDoc.SelectSingleNode("//Item[@Subject='Holiday']")
         oItem.SetAttribute("Start", XmlConvert.ToString(Today.AddDays(6), XmlDateTimeSerializationMode.Local))
         oItem.SetAttribute("End", XmlConvert.ToString(Today.AddDays(9), XmlDateTimeSerializationMode.Local))

@@ -26,14 +26,14 @@ Public Class PhoneApp
         File.WriteAllText(Path.Combine(sHome, "Go Communicator", "User.xml"), "<User></User>")
         Dim oStarted As New Threading.ManualResetEvent(False)
         Dim oThread As New Threading.Thread(Sub()
-                                                m_Splash = New Connect.frmSplash()
+                                                m_Splash = Connect.My.MyProject.Forms.frmSplash
                                                 AddHandler m_Splash.Load, Sub() oStarted.Set()
                                                 Application.Run(m_Splash)
                                             End Sub) With {.IsBackground = True}
         oThread.SetApartmentState(Threading.ApartmentState.STA)
         oThread.Start()
         Assert.True(oStarted.WaitOne(60000), "the program did not start")
-        Assert.True(Wait(Function() CStr(Ui(Function() Device.GetProperty("DisplayName"))).StartsWith("201")), "device 201 did not load")
+        Assert.True(Wait(Function() (CStr(Ui(Function() Device.GetProperty("DisplayName"))) & "").StartsWith("201")), "device 201 did not load")
     End Sub
 
     Public ReadOnly Property Device As Device

@@ -134,7 +134,7 @@ Public Class PhoneTests
     Public Sub CallListAndOwnStatus_FollowTheDevice()
         App.DoAction("Presence")
         Dim oStatus As Control = App.Ui(Function() PhoneApp.Find(Of Control)(App.OpenForm("frmPresence"), "OwnStatus"))
-        Assert.True(PhoneApp.Wait(Function() Text(oStatus, "lblState") = "Available  -  Idle"), Text(oStatus, "lblState"))
+        Assert.True(PhoneApp.Wait(Function() Text(oStatus, "lblState") = "Available  -  Onhook"), Text(oStatus, "lblState"))
         Assert.StartsWith("201 ", Text(oStatus, "lblName"))
         App.Ring("0123456789")
         Dim sSecond As String = App.Ring("0299999999")

@@ -16,6 +16,9 @@ Public Class ConnectFixture
     Public ReadOnly Server As New ServerFixture()
     Public ReadOnly Bob As New Session()
     Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "presence-tests-" & GetGuid(False))
+    ''' <summary>The chats open at the start (the seed's unread message opens one) with their text, "" for one
+    ''' made on another thread than Connect's; they are closed.</summary>
+    Public ReadOnly StartChats As New List(Of String)
     Private m_Splash As Form
 
     Public Sub New()
@@ -29,7 +32,7 @@ Public Class ConnectFixture
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Folder)
         Dim oStarted As New Threading.ManualResetEvent(False)
         Dim oThread As New Threading.Thread(Sub()
-                                                m_Splash = New Connect.frmSplash()
+                                                m_Splash = Connect.My.MyProject.Forms.frmSplash
                                                 m_Splash.Show()
                                                 oStarted.Set()
                                                 Application.Run()
@@ -38,6 +41,14 @@ Public Class ConnectFixture
         oThread.Start()
         oStarted.WaitOne()
         Assert.True(Wait(Function() CStr(UCClientUI.UCClientUi.gDevice.GetProperty("DisplayName")).StartsWith("201")), "device 201 did not load")
+        Wait(Function() Count("frmChat") > 0)
+        Threading.Thread.Sleep(500)
+        Ui(Sub()
+               For Each oChat As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Name = "frmChat").ToList()
+                   StartChats.Add(If(oChat.InvokeRequired, "", CStr(Member(Find(oChat, "Chat1"), "txtHistory").Text)))
+               Next
+           End Sub)
+        CloseAll("frmChat")
     End Sub
 
     ''' <summary>Runs on Connect's UI thread.</summary>

@@ -1,5 +1,5 @@
 ''' <summary>Messages: the threads window, the chat (Message, NewMessage, send, the other side's reply,
-''' Esc) and SetRead.</summary>
+''' Esc), the chat of an unread message at the start and of a message with its reply, and SetRead.</summary>
 <Collection("Connect")>
 Public Class MessageTests
     Private ReadOnly F As ConnectFixture
@@ -56,9 +56,29 @@ Public Class MessageTests
         Assert.True(F.Wait(Function() History(oChat).Contains("Bob Sample: Yes please")), History(oChat))
         Threading.Thread.Sleep(500)
         Assert.Equal(1, F.Count("frmChat"))
+        Assert.True(F.Wait(Function() Not IsTrue(F.Rows("MESSAGE", "Body=Yes please")(0).Value("Unread"))), "the reply shown is not read on the server")
 
         Keys(oChat, "txtMessage", Windows.Forms.Keys.Escape)
         Assert.True(F.Wait(Function() F.Count("frmChat") = 0), "Esc did not close the chat")
+    End Sub
+
+    <Fact()>
+    Public Sub Start_TheUnreadMessageOpensOneChatWithIt()
+        Assert.Equal("Bob Sample: Can you call Acme back?", Assert.Single(F.StartChats).Trim())
+    End Sub
+
+    <Fact()>
+    Public Sub MessageAndItsReply_OpenOneChat_ShownAreRead()
+        Dim sThread As String = GetGuid(False)
+        For Each sBody As String In New String() {"Are you in?", "About Acme"}
+            F.Bob.Send(New dbPacket("Packet", "Command=CreateAndSend,Entity=MESSAGE,Values\Destination=alice,Values\Body=" & sBody & ",Values\ThreadMessageId=" & sThread & ",RequestId=IGNORE"))
+        Next
+        Dim oChat As Form = F.OpenForm("frmChat")
+        Assert.True(F.Wait(Function() History(oChat).Contains("Bob Sample: About Acme")), History(oChat))
+        Threading.Thread.Sleep(500)
+        Assert.Equal(1, F.Count("frmChat"))
+        Assert.True(F.Wait(Function() F.Rows("MESSAGE", "ThreadMessageId=" & sThread).All(Function(m) Not IsTrue(m.Value("Unread")))), "the messages shown are not read on the server")
+        F.CloseAll("frmChat")
     End Sub
 
     <Fact()>
