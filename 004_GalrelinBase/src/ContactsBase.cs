@@ -166,16 +166,16 @@ namespace Galrelin.Base.Contacts
 		}
 
 		private delegate dbResult Job();
-		/// <summary>Runs a job: what the add-in throws comes back as a FAILURE (NotSupported as COMMANDNOTSUPPORTED).</summary>
+		/// <summary>Runs a job: what the add-in throws comes back as a FAILURE with its message (NotSupported as COMMANDNOTSUPPORTED).</summary>
 		private dbResult call(Job job)
 		{
 			try
 			{
 				return job();
 			}
-			catch (NotSupportedException)
+			catch (NotSupportedException ex)
 			{
-				return new dbResult("FAILURE", "COMMANDNOTSUPPORTED", "");
+				return new dbResult("FAILURE", "COMMANDNOTSUPPORTED", ex.Message);
 			}
 			catch (Exception ex)
 			{

@@ -167,13 +167,17 @@ DealError:
     ' An empty filename means no sound is configured for the event.
     If 0 = Len(sFilename) Then Exit Sub
 
+    ' The file is loaded here, before Play: under Mono, Play loads it on a pool thread, where a file
+    ' that can't be read ends the program instead of reaching this handler.
     Select Case sType
       Case SoundType.Ringing
         sndRinging.SoundLocation = sFilename
+        sndRinging.Load()
         sndRinging.Play()
 
       Case SoundType.Message
         sndMessage.SoundLocation = sFilename
+        sndMessage.Load()
         sndMessage.Play()
 
     End Select
@@ -182,7 +186,6 @@ DealError:
 
 DealError:
     DealError(Err.Description & "  @  basClientApp.PlaySound")
-    Resume Next
   End Sub
 
   Private Sub gDevice_DeviceEvent(ByVal Packet As UCClient.dbPacket) Handles gDevice.DeviceEvent

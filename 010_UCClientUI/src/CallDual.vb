@@ -131,6 +131,8 @@ ErrorHandler:
 				Case "CONNECTIONREMOVE"
 					If m_XferConnId = ConnId Then m_XferConnId = ""
 					If m_CurrConnId = ConnId Then m_CurrConnId = ""
+					' The consult side shows its call only beside a held one, as an update sets it.
+					If Not m_Prime And Len(m_XferConnId) = 0 Then m_CurrConnId = ""
 
 				Case "CONNECTIONUPDATE"
 					If State = "HELD" Or State = "RINGING" Then
@@ -150,7 +152,7 @@ ErrorHandler:
 						If ((State = "DISCONNECTED") And Len(m_CurrConnId) > 0) Then
 							Exit Select	'ignore disconnect events in treatment
 						End If
-						m_CurrConnId = CStr(IIf(Len(m_XferConnId) > 0, m_CurrConnId, ConnId))
+						m_CurrConnId = CStr(IIf(Len(m_XferConnId) > 0 And m_XferConnId <> ConnId, m_CurrConnId, ConnId))
 					Else
 						m_CurrConnId = CStr(IIf(Len(m_XferConnId) > 0 And m_XferConnId <> ConnId, ConnId, ""))
 					End If

@@ -44,6 +44,8 @@ namespace CRM.Tests
 		public void Adapt9CacheRunsToItsEndAndGivesContactData()
 		{
 			IDeviceContacts adapt = Loaded(new addinCRM.Adapt9(), Adapt9("127.0.0.1"));
+			// it only caches: a search says why it can't
+			Assert.NotEqual("", adapt.Search("CONTACT", new dbPacket("Filter", "Telephone=01632 960 422,MaxRows=2")).ErrorText);
 			Assert.True(adapt.CacheStart("CONTACT").Success);
 			StringBuilder cached = new StringBuilder();
 			int n = 0;

@@ -165,7 +165,7 @@ namespace CRM.Tests
 			nav.CacheStop();
 			IDeviceContacts sales = new addinCRM.Sales();
 			sales.Initialize(Config("Path=/tmp/sales.mdb", "x", "", "entities", "Companies"));
-			Assert.False(sales.Load().Success);
+			Assert.Equal("OleDb (Jet) is not available here", sales.Load().ErrorText);
 			Assert.False(sales.Search("CONTACT", new dbPacket("Filter", "Who=Cannon,MaxRows=1")).Success);
 			GC.Collect();
 			GC.WaitForPendingFinalizers();

@@ -128,6 +128,21 @@ Public Class ActionTests
     End Sub
 
     <Fact()>
+    Public Sub RingingSound_AMissingFileIsLogged_TheCallRingsOn()
+        Dim oLog As New StringWriter()
+        Dim oError As TextWriter = Console.Error
+        Console.SetError(oLog)
+        xUserSettings.Value("Interface\RingingSound") = Path.Combine(m_Program.Folder, "missing.wav")
+        m_Program.Check.Send(New dbPacket("Packet", "Command=Ring,Entity=DEVICE,Destination=201,From=01632960888,RequestId=IGNORE"))
+        Assert.True(Wait(Function() oLog.ToString().Contains("@  basClientApp.PlaySound")), "the missing file is not logged")
+        ProgramFixture.Wait(Function() False, 1)
+        Console.SetError(oError)
+        xUserSettings.Remove("Interface")
+        Assert.True(Wait(Function() ClientApp.gDevice.RingingConnectionId <> ""))
+        ClientApp.gDevice.Hangup(ClientApp.gDevice.RingingConnectionId)
+    End Sub
+
+    <Fact()>
     Public Sub ConnectionApi_WritesXmlTabAndTemplateFiles_DeletesThemAtTheEnd()
         Dim sDir As String = Path.Combine(m_Program.Folder, "connapi") & "/"
         Directory.CreateDirectory(sDir)

@@ -112,6 +112,31 @@ Public Class PhoneTests
         Next
         Assert.True(PhoneApp.Wait(Function() App.Calls().Count = 0), "the transfer did not complete")
     End Sub
+    <Fact()>
+    Public Sub TransferPanel_ShowsTheHeldCall_LeavesOnConference_HangupEndsIt()
+        Dim sHeld As String = App.Ring("0123456789")
+        App.ClickAction("actAnswer")
+        App.WaitCall(Function(c) CStr(c.Value("State")) = "CONNECTED")
+        Dim oPage As UCClientUI.CallPage = App.Page
+        Dim oInFront As Func(Of Boolean) = Function() App.Ui(Function() oPage.Controls.GetChildIndex(PhoneApp.Find(Of Control)(oPage, "pnlDual")) < oPage.Controls.GetChildIndex(PhoneApp.Find(Of Control)(oPage, "pnlCall")))
+        ' A held side set up once the call is on (a phone window opened then) shows it when it is held.
+        Dim oLate As UCClientUI.CallDual = App.Ui(Function()
+                                                      Dim oDual As New UCClientUI.CallDual()
+                                                      oDual.Initialize(App.Device, True)
+                                                      Return oDual
+                                                  End Function)
+        App.ClickAction("actConsult")
+        Assert.Equal("Consult", App.AnswerMakeCall("0612345678"))
+        Dim sConsult As String = App.WaitCall(Function(c) c.Id <> sHeld AndAlso CStr(c.Value("State")) = "CONNECTED").Id
+        Assert.True(PhoneApp.Wait(oInFront), "no transfer panel")
+        Assert.True(PhoneApp.Wait(Function() App.Ui(Function() oLate.CurrentConnection IsNot Nothing AndAlso oLate.CurrentConnection.Id = sHeld)), "the held call is not on the held side")
+        App.Ui(Sub() oLate.Dispose())
+        App.Ui(Function() App.Device.ConferenceComplete(sHeld, sConsult))
+        App.WaitCall(Function(c) c.Id = sConsult AndAlso CStr(c.Value("State")) = "CONFERENCED")
+        Assert.True(PhoneApp.Wait(Function() Not oInFront()), "the transfer panel stays")
+        App.ClickAction("actHangup")
+        Assert.True(PhoneApp.Wait(Function() App.Calls().Count = 0), "the conference did not end")
+    End Sub
 
     <Fact()>
     Public Sub MakeCallForm_DeflectMakeCallSendDigitsTransfer_ReachTheDevice()
