@@ -49,7 +49,7 @@ Public Module UCClientUi
         gTranslate = New Translation(sAppName, CStr(xSettings.Value("User\Language")))
         If gDevice Is Nothing Then gDevice = New Device()
         If gTrayMenu IsNot Nothing AndAlso Not gTrayMenu.IsHandleCreated Then
-            AddHandler gTrayMenu.HandleCreated, Sub() gTrayMenu.BeginInvoke(Sub() LoadDevices(xSettings, sMode))
+            LoadDevicesWhenTrayIsUp(xSettings, sMode)
             Exit Sub
         End If
         LoadDevices(xSettings, sMode)
@@ -74,6 +74,15 @@ Error_Handler:
 Error_Handler:
         DealError(Err.Description & "  @  UCClientUi.Reinitialize")
         Resume Next
+    End Sub
+
+    Private Sub LoadDevicesWhenTrayIsUp(ByVal xSettings As dbPacket, ByVal sMode As String)
+        Dim oUp As EventHandler = Nothing
+        oUp = Sub()
+                  RemoveHandler gTrayMenu.HandleCreated, oUp
+                  gTrayMenu.BeginInvoke(Sub() LoadDevices(xSettings, sMode))
+              End Sub
+        AddHandler gTrayMenu.HandleCreated, oUp
     End Sub
 
     Private Sub LoadDevices(ByVal xSettings As dbPacket, ByVal sMode As String)

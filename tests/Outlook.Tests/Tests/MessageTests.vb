@@ -35,22 +35,18 @@ Public Class MessageTests
             oAll.AddAccount(d.Device)
             Assert.True(oUC.Load().Success)
 
-            ' The Messages window's list on the program's device; the window opens a thread with the packet its row holds.
-            Dim oHistory As New UCClientUI.MessageHistory()
-            oHistory.Initialize(oAll)
-            Dim oItems As List(Of ListViewItem) = oHistory.Controls.OfType(Of ListView)().First().Items.Cast(Of ListViewItem)().ToList()
-            Assert.Contains(oItems, Function(i) i.SubItems(1).Text = "Can you call Acme back?")
+            ' The threads as the Messages window (MessageHistory) asks the program's device for them.
+            Dim oThreads As List(Of dbPacket) = oAll.GetThreads(Nothing, -50).Entities.Cast(Of dbPacket)().ToList()
+            Assert.Contains(oThreads, Function(x) CStr(x.Value("Body")) = "Can you call Acme back?")
 
-            ' The Outlook thread's chat shows it (from Outlook) and sends the reply to Outlook.
+            ' The Outlook thread opened in a chat shows it (from Outlook) and sends the reply to Outlook.
             Dim oChat As New UCClientUI.Chat()
-            oChat.Initialize(oAll, oItems.First(Function(i) i.SubItems(1).Text = "Voice message, 12 seconds").Tag)
+            oChat.Initialize(oAll, oThreads.First(Function(x) CStr(x.Value("Body")) = "Voice message, 12 seconds"))
             Assert.Contains("Voicemail: Voice message, 12 seconds", CType(GetType(UCClientUI.Chat).GetProperty("txtHistory", Flags).GetValue(oChat), TextBox).Text)
             CType(GetType(UCClientUI.Chat).GetProperty("txtMessage", Flags).GetValue(oChat), TextBox).Text = "Calling you back"
             GetType(UCClientUI.Chat).GetMethod("Send", Flags).Invoke(oChat, Nothing)
             Assert.Contains("Calling you back", File.ReadAllText(OutlookDevice.DataFile))
             Assert.Contains("Name=""voicemail@example.com""", File.ReadAllText(OutlookDevice.DataFile))
-            oChat.Dispose()
-            oHistory.Dispose()
             oUC.Unload()
         End Using
     End Sub

@@ -154,6 +154,7 @@ Public Class PresenceTests
         ContextAction(oView, "203", "tsDND")
         Assert.True(F.Wait(Function() IsTrue(F.Rows("DEVICE", "ShortName=203")(0).Value("DndState"))), "no DND")
         F.Bob.dbCommand("DEVICE", "Feature", New dbPacket("Packet", "Id=203,Feature=DND,State=OFF"))
+        Assert.True(F.Wait(Function() Row(oView, "203").SubItems(7).Text = ""), "DND is still shown")
         ContextAction(oView, "203", "tsForward")
         F.Ui(Sub()
                  Dim oDest As ToolStripTextBox = ConnectFixture.Member(oView, "tsForwardDest")
