@@ -5,10 +5,11 @@ Imports UCClient.Interfaces
 ''' <summary>All the loaded accounts as one device. Telephony goes to the account that holds the
 ''' connection ("*" is the active one) or to the dial device; the threads of every messaging account
 ''' are listed, and a thread's messages, a send in it and a read mark go to the account it came from
-''' (else the main one); peers go to the first account that has them; a contact id "deviceId:contactId" to that device. The accounts' events come out as
-''' its own. A new call's number is looked up in the contact accounts: a contact found is kept under
-''' Call\CallerContact\Data\Device&lt;id&gt; (or CalledContact) and the call is raised again with
-''' UpdatedDeviceId and the EventAction flags set on it so far. Events are raised one at a time.</summary>
+''' (else the main one); peers go to the first account that has them; a contact id "deviceId:contactId"
+''' to that device. The accounts' events come out as its own. A new call's number is looked up in the
+''' contact accounts: a contact found is kept under Call\CallerContact\Data\Device&lt;id&gt; (or
+''' CalledContact) and the call is raised again with UpdatedDeviceId and the EventAction flags set on it
+''' so far. Events are raised one at a time.</summary>
 Public Class Device
     Implements IDevice, IDeviceTelephony, IDeviceMessaging, IDevicePeers
 

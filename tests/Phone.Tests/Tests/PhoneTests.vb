@@ -93,32 +93,39 @@ Public Class PhoneTests
         Assert.True(PhoneApp.Wait(Function() App.Calls().Count = 0 AndAlso App.Ui(Function() PhoneApp.Find(Of ListView)(App.Page, "lstCalls").Items.Count = 0)))
     End Sub
 
-    <Fact()>
-    Public Sub SecondCall_TransferPanel_ConsultCancelComplete()
-        Dim sHeld As String = App.Ring("0123456789")
+    ''' <summary>A call rung from outside and answered on the phone; its id.</summary>
+    Private Function AnsweredCall() As String
+        Dim sId As String = App.Ring("0123456789")
         App.ClickAction("actAnswer")
         App.WaitCall(Function(c) CStr(c.Value("State")) = "CONNECTED")
+        Return sId
+    End Function
+
+    ''' <summary>The transfer panel (held and consult call) is in front of the call panel.</summary>
+    Private Function PanelInFront() As Boolean
         Dim oPage As UCClientUI.CallPage = App.Page
-        Dim oDual As UCClientUI.CallDual = App.Ui(Function() PhoneApp.Find(Of UCClientUI.CallDual)(oPage, "dualConsult"))
-        Dim oInFront As Func(Of Boolean) = Function() App.Ui(Function() oPage.Controls.GetChildIndex(PhoneApp.Find(Of Control)(oPage, "pnlDual")) < oPage.Controls.GetChildIndex(PhoneApp.Find(Of Control)(oPage, "pnlCall")))
+        Return App.Ui(Function() oPage.Controls.GetChildIndex(PhoneApp.Find(Of Control)(oPage, "pnlDual")) < oPage.Controls.GetChildIndex(PhoneApp.Find(Of Control)(oPage, "pnlCall")))
+    End Function
+
+    <Fact()>
+    Public Sub SecondCall_TransferPanel_ConsultCancelComplete()
+        Dim sHeld As String = AnsweredCall()
+        Dim oDual As UCClientUI.CallDual = App.Ui(Function() PhoneApp.Find(Of UCClientUI.CallDual)(App.Page, "dualConsult"))
         For Each sEnd As String In New String() {"calAction1", "calAction2"}
             App.ClickAction("actConsult")
             Assert.Equal("Consult", App.AnswerMakeCall("202"))
             App.WaitCall(Function(c) c.Id = sHeld AndAlso CStr(c.Value("State")) = "HELDXFER")
-            Assert.True(PhoneApp.Wait(Function() oInFront() AndAlso App.Ui(Function() CStr(oDual.CurrentContact.Value("Tel")) = "202")), "no transfer panel")
+            Assert.True(PhoneApp.Wait(Function() PanelInFront() AndAlso App.Ui(Function() CStr(oDual.CurrentContact.Value("Tel")) = "202")), "no transfer panel")
             App.Click(App.Ui(Function() PhoneApp.Find(Of Control)(oDual, sEnd)))
             If sEnd = "calAction1" Then App.WaitCall(Function(c) c.Id = sHeld AndAlso CStr(c.Value("State")) = "CONNECTED")
-            Assert.True(PhoneApp.Wait(Function() Not oInFront()), "the transfer panel stays")
+            Assert.True(PhoneApp.Wait(Function() Not PanelInFront()), "the transfer panel stays")
         Next
         Assert.True(PhoneApp.Wait(Function() App.Calls().Count = 0), "the transfer did not complete")
     End Sub
+
     <Fact()>
     Public Sub TransferPanel_ShowsTheHeldCall_LeavesOnConference_HangupEndsIt()
-        Dim sHeld As String = App.Ring("0123456789")
-        App.ClickAction("actAnswer")
-        App.WaitCall(Function(c) CStr(c.Value("State")) = "CONNECTED")
-        Dim oPage As UCClientUI.CallPage = App.Page
-        Dim oInFront As Func(Of Boolean) = Function() App.Ui(Function() oPage.Controls.GetChildIndex(PhoneApp.Find(Of Control)(oPage, "pnlDual")) < oPage.Controls.GetChildIndex(PhoneApp.Find(Of Control)(oPage, "pnlCall")))
+        Dim sHeld As String = AnsweredCall()
         ' A held side set up once the call is on (a phone window opened then) shows it when it is held.
         Dim oLate As UCClientUI.CallDual = App.Ui(Function()
                                                       Dim oDual As New UCClientUI.CallDual()
@@ -128,12 +135,12 @@ Public Class PhoneTests
         App.ClickAction("actConsult")
         Assert.Equal("Consult", App.AnswerMakeCall("0612345678"))
         Dim sConsult As String = App.WaitCall(Function(c) c.Id <> sHeld AndAlso CStr(c.Value("State")) = "CONNECTED").Id
-        Assert.True(PhoneApp.Wait(oInFront), "no transfer panel")
+        Assert.True(PhoneApp.Wait(AddressOf PanelInFront), "no transfer panel")
         Assert.True(PhoneApp.Wait(Function() App.Ui(Function() oLate.CurrentConnection IsNot Nothing AndAlso oLate.CurrentConnection.Id = sHeld)), "the held call is not on the held side")
         App.Ui(Sub() oLate.Dispose())
         App.Ui(Function() App.Device.ConferenceComplete(sHeld, sConsult))
         App.WaitCall(Function(c) c.Id = sConsult AndAlso CStr(c.Value("State")) = "CONFERENCED")
-        Assert.True(PhoneApp.Wait(Function() Not oInFront()), "the transfer panel stays")
+        Assert.True(PhoneApp.Wait(Function() Not PanelInFront()), "the transfer panel stays")
         App.ClickAction("actHangup")
         Assert.True(PhoneApp.Wait(Function() App.Calls().Count = 0), "the conference did not end")
     End Sub
