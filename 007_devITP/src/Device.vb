@@ -132,7 +132,7 @@ ErrorHandler:
 ErrorHandler:
   m_Error = Err.Description
   AppendLog("Registry error: " & m_Error)
-  Resume Next
+  Return False
  End Function
 
  Public Sub StartITP(ByVal State As Object)
