@@ -124,6 +124,7 @@ DealError:
           key.SetValue("UC", "")
           key.DeleteValue("UC")
         End If
+        key.Close()
       End If
 
       If sLanguage <> UCase(xUserSettings.Value("Language")) Then
