@@ -119,11 +119,11 @@ L1:
         gConnApiFormat = GetSetting("Machine\ConnectionAPIFormat", "*")
 
         ' A registry value, where present, replaces the setting read above.
-        gConnApiDir = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "Directory", gConnApiDir)
-        gConnApiFile = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "File", gConnApiFile)
-        gConnApiMode = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "Mode", gConnApiMode)
-        gConnApiStates = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "States", gConnApiStates)
-        gConnApiFormat = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "Format", gConnApiFormat)
+        gConnApiDir = If(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "Directory", gConnApiDir), gConnApiDir)
+        gConnApiFile = If(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "File", gConnApiFile), gConnApiFile)
+        gConnApiMode = If(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "Mode", gConnApiMode), gConnApiMode)
+        gConnApiStates = If(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "States", gConnApiStates), gConnApiStates)
+        gConnApiFormat = If(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "Format", gConnApiFormat), gConnApiFormat)
 
         ' Wrapping in commas puts every entry between two commas: "Busy,Away" becomes
         ' ",Busy,Away,".
