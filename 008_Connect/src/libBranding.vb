@@ -69,9 +69,10 @@ Try_Renamed:
             Return iDefault
         End If
 
-        ' If GetInteger throws, Resume Next skips this Return and the function yields 0 rather
-        ' than iDefault.
+        ' If GetInteger throws, Resume Next skips this Return and the function falls through to
+        ' return iDefault.
         Return Branding.GetInteger(sName, iDefault)
+        Return iDefault
     End Function
 
     Public Function GetBrandingColor(ByVal sName As String, ByVal cDefault As Color) As Color
@@ -88,6 +89,7 @@ Try_Renamed:
         End If
 
         Return Branding.GetColor(sName, cDefault)
+        Return cDefault
     End Function
 
     Public Function GetBrandingText(ByVal sName As String, ByVal sDefault As String) As String
@@ -104,6 +106,7 @@ Try_Renamed:
         End If
 
         Return Branding.GetText(sName, sDefault)
+        Return sDefault
     End Function
 
 End Module
