@@ -206,6 +206,20 @@ ER:
 Call Common.DealError(Err.Description & " @ AppBarForm.frm_SizeChanged")
 Resume Next
     End Sub
+
+    Private Sub frm_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        On Error GoTo ER
+        ' Release the docked screen edge when the window closes
+        If m_Created Then
+            AppBarMessage(AppBarMessages.Remove)
+            m_Created = False
+        End If
+Exit Sub
+
+ER:
+Call Common.DealError(Err.Description & " @ AppBarForm.frm_FormClosed")
+Resume Next
+    End Sub
 #End Region
 
 
