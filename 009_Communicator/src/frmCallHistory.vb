@@ -25,7 +25,7 @@ ErrorHandler:
 ResumeNext:
 
     Me.Text = QT("Call History", False, "", "")
-    Me.History.Initialize(gDevice)
+    Me.History.Initialize(_Device)
 
   End Sub
   Public Overloads Sub Initialize(ByVal _Filter As UCClient.dbFilter)
