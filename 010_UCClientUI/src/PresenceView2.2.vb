@@ -483,8 +483,16 @@ failed:
 
         Dim sFolder As String = IIf(m_PictureType = "STATE", m_EntityType, m_PictureType)
         If CustomImages Then
-            If Exist(sFolder & "-" & sState & "16.png") Then bmp16 = Bitmap.FromFile(sFolder & "-" & sState & "16.png")
-            If Exist(sFolder & "-" & sState & "32.png") Then bmp32 = Bitmap.FromFile(sFolder & "-" & sState & "32.png")
+            If Exist(sFolder & "-" & sState & "16.png") Then
+                Using img16 As Image = Image.FromFile(sFolder & "-" & sState & "16.png")
+                    bmp16 = New Bitmap(img16)
+                End Using
+            End If
+            If Exist(sFolder & "-" & sState & "32.png") Then
+                Using img32 As Image = Image.FromFile(sFolder & "-" & sState & "32.png")
+                    bmp32 = New Bitmap(img32)
+                End Using
+            End If
         End If
         If bmp16 Is Nothing Then bmp16 = EntityPicture(sFolder, sState)
         If bmp32 Is Nothing Then bmp32 = EntityPicture(sFolder, sState, 32)
