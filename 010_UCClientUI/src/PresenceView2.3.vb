@@ -44,16 +44,22 @@ Partial Public Class PresenceView2
         If IsDisposed Then m_Device = Nothing
 
         If m_ImageList1.Images.Count = 0 OrElse m_ImageList1.Tag & "" = "CUSTOM" Then
+            m_ImageList1.Dispose()
             m_ImageList1 = New System.Windows.Forms.ImageList
             m_ImageList1.Tag = "CUSTOM"
             m_ImageList1.ImageSize = New System.Drawing.Size(16, 16)
             m_ImageList1.ColorDepth = ColorDepth.Depth32Bit
         End If
         If m_ImageList2.Images.Count = 0 OrElse m_ImageList2.Tag & "" = "CUSTOM" Then
+            m_ImageList2.Dispose()
             m_ImageList2 = New System.Windows.Forms.ImageList
             m_ImageList2.Tag = "CUSTOM"
             m_ImageList2.ImageSize = New System.Drawing.Size(32, 32)
             m_ImageList2.ColorDepth = ColorDepth.Depth32Bit
+        End If
+        If IsDisposed Then
+            m_ImageList1.Dispose()
+            m_ImageList2.Dispose()
         End If
 
         Exit Sub
