@@ -6,8 +6,8 @@ Partial Public Class PresenceView2
     Private Sub PresenceView_DrawItem(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawListViewItemEventArgs) Handles ListView1.DrawItem
         On Error GoTo Err_Handler
 
-        Dim bshBack As Brush = New SolidBrush(BackColor)
-        Dim bshFore As Brush = New SolidBrush(ForeColor)
+        Dim bshBack As Brush = Nothing
+        Dim bshFore As Brush = Nothing
         Dim bshGray As Brush = Brushes.DarkGray
 
         Dim LineImage As Image = My.Resources.Blank1
@@ -24,6 +24,7 @@ Partial Public Class PresenceView2
             e.Graphics.FillRectangle(bshBack, e.Bounds)
         Else
             bshBack = New SolidBrush(Color.FromArgb(&HFFEDF2F9))
+            bshFore = New SolidBrush(ForeColor)
             e.Graphics.DrawImage(My.Resources.PresenceOps, e.Bounds)
             e.Graphics.DrawRectangle(Pens.LightBlue, e.Bounds)
         End If
@@ -188,11 +189,13 @@ Err_Handler:
 
             If ListView1.SelectedItems.Count = 0 Then Exit Sub
 
-            mnuContext.Tag = ListView1.FocusedItem.Tag
-            RedrawActions(m_Device.State, CType(ListView1.FocusedItem.Tag, dbPacket), False)
+            Dim oItem As ListViewItem = ListView1.FocusedItem
+            If oItem Is Nothing OrElse Not oItem.Selected Then oItem = ListView1.SelectedItems(0)
+            mnuContext.Tag = oItem.Tag
+            RedrawActions(m_Device.State, CType(oItem.Tag, dbPacket), False)
 
             Dim Pos As Point = ListView1.SelectedItems(0).Position
-            Dim rc As Rectangle = ListView1.GetItemRect(ListView1.FocusedItem.Index)
+            Dim rc As Rectangle = ListView1.GetItemRect(oItem.Index)
             Pos = New Point(rc.Left, rc.Bottom)
             Pos.Y += ListView1.Top
             mnuContext.Show(Me, Pos, ToolStripDropDownDirection.BelowRight)
@@ -251,7 +254,7 @@ Err_Handler:
         On Error GoTo Err_Handler
 
         tsForwardDest.Text = ""
-        tsForwardDest.Font = New Font(tsForwardDest.Font, FontStyle.Regular)
+        SetForwardFont(FontStyle.Regular)
         tsForwardDest.ForeColor = Color.Black
         Exit Sub
 
@@ -263,7 +266,11 @@ Err_Handler:
     Private Sub tsForwardDest_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles tsForwardDest.KeyPress
         On Error GoTo Err_Handler
 
-        If e.KeyChar = vbCr Or e.KeyChar = ChrW(27) Then tsForwardDest_LostFocus(Nothing, Nothing)
+        If e.KeyChar = vbCr Then tsForwardDest_LostFocus(Nothing, Nothing)
+        If e.KeyChar = ChrW(27) Then
+            tsForwardDest.Text = ""
+            tsForwardDest_LostFocus(Nothing, Nothing)
+        End If
         Exit Sub
 Err_Handler:
         DealError(Err.Description & "  @  PresenceView.tsForwardDest_KeyPress")
@@ -292,7 +299,7 @@ Err_Handler:
         End If
 
         tsForwardDest.Text = QT("(Enter destination)", False, "", "")
-        tsForwardDest.Font = New Font(tsForwardDest.Font, FontStyle.Italic)
+        SetForwardFont(FontStyle.Italic)
         tsForwardDest.ForeColor = Color.Gray
 
         mnuContext.Hide()
@@ -301,6 +308,15 @@ Err_Handler:
 Err_Handler:
         DealError(Err.Description & "  @  PresenceView.tsForward_LostFocus")
         Resume Next
+    End Sub
+
+    Private m_ForwardDestFont As Font
+
+    Private Sub SetForwardFont(ByVal Style As FontStyle)
+        Dim oOldFont As Font = m_ForwardDestFont
+        m_ForwardDestFont = New Font(tsForwardDest.Font, Style)
+        tsForwardDest.Font = m_ForwardDestFont
+        If oOldFont IsNot Nothing Then oOldFont.Dispose()
     End Sub
 
     Public Property TileWidth() As Integer
@@ -344,7 +360,7 @@ Err_Handler:
             iNewWidth = ListView1.TileSize.Width
             iNewWidth = Math.Max(iNewWidth, 60)
         Else
-            iNewWidth = Int((ListView1.ClientSize.Width / m_TileWidth) + 0.5)
+            iNewWidth = Math.Max(Int((ListView1.ClientSize.Width / Math.Max(m_TileWidth, 1)) + 0.5), 1)
             iNewWidth = Int((ListView1.ClientSize.Width - 0) / iNewWidth)
             iNewWidth = Math.Max(iNewWidth, 60)
         End If
@@ -406,7 +422,7 @@ Err_Handler:
         End If
 
         ' Return if we have already added this one
-        If InStr(m_CustomIds, sId & ",") > 0 Then
+        If InStr("," & m_CustomIds, "," & sId & ",") > 0 Then
             Exit Sub
         End If
 

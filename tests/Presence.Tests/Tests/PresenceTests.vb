@@ -155,6 +155,14 @@ Public Class PresenceTests
         Assert.True(F.Wait(Function() IsTrue(F.Rows("DEVICE", "ShortName=203")(0).Value("DndState"))), "no DND")
         F.Bob.dbCommand("DEVICE", "Feature", New dbPacket("Packet", "Id=203,Feature=DND,State=OFF"))
         Assert.True(F.Wait(Function() Row(oView, "203").SubItems(7).Text = ""), "DND is still shown")
+        ' Escape leaves the destination box without forwarding
+        ContextAction(oView, "203", "tsForward")
+        F.Ui(Sub()
+                 Dim oDest As ToolStripTextBox = ConnectFixture.Member(oView, "tsForwardDest")
+                 oDest.Text = "202"
+                 ConnectFixture.Member(oView, "tsForwardDest_KeyPress", oDest, New KeyPressEventArgs(ChrW(27)))
+             End Sub)
+        Assert.NotEqual("202", CStr(F.Rows("DEVICE", "ShortName=203")(0).Value("ForwardState")))
         ContextAction(oView, "203", "tsForward")
         F.Ui(Sub()
                  Dim oDest As ToolStripTextBox = ConnectFixture.Member(oView, "tsForwardDest")
