@@ -98,7 +98,7 @@ L1:
         RebuildRows()
 
         For Each aItem As ListViewItem In ListView1.Items
-            If InStr(m_PageIds, aItem.Tag.id, CompareMethod.Text) = 0 Then
+            If InStr("," & m_PageIds & ",", "," & aItem.Tag.id & ",", CompareMethod.Text) = 0 Then
                 aItem.Remove()
             End If
         Next
@@ -131,7 +131,7 @@ L1:
             Dim aPacket2 As dbPacket
             For Each aPacket2 In m_Devices
                 If m_Page > 0 Then
-                    If InStr(m_PageIds, aPacket2.Id) = 0 Then
+                    If InStr("," & m_PageIds & ",", "," & aPacket2.Id & ",") = 0 Then
                         Continue For ' not on this page
                     End If
                 End If
@@ -466,7 +466,7 @@ L1:
         Dim aList As String = aPacket.Value("Devices", Nothing)
 
         For Each aItem As ListViewItem In ListView1.SelectedItems
-            If InStr(aList, aItem.Tag.id, CompareMethod.Binary) = 0 Then
+            If InStr("," & aList & ",", "," & aItem.Tag.id & ",", CompareMethod.Binary) = 0 Then
                 aList &= aItem.Tag.id & ","
             End If
         Next
