@@ -100,7 +100,8 @@ ErrorHandler:
         Dim s As String = pk.Value("Devices")
         Dim i As ListViewItem
         For Each i In ListView1.SelectedItems
-            s = Replace(s, i.Tag.id & ",", "")
+            s = Mid(Replace("," & s & ",", "," & i.Tag.id & ",", ","), 2)
+            If Len(s) > 0 Then s = Strings.Left(s, Len(s) - 1)
             ListView1.Items.Remove(i)
         Next
         pk.Value("Devices") = s
