@@ -158,6 +158,9 @@ HandleError:
         Dim mnuItem As ToolStripItem = Nothing
         Dim mnuGroup As ToolStripMenuItem = Nothing
 
+        RemoveHandler SystemEvents.PowerModeChanged, AddressOf DisplaySessionOrPowerChanged
+        RemoveHandler SystemEvents.DisplaySettingsChanging, AddressOf DisplaySessionOrPowerChanged
+        RemoveHandler SystemEvents.SessionSwitch, AddressOf DisplaySessionOrPowerChanged
         AddHandler SystemEvents.PowerModeChanged, AddressOf DisplaySessionOrPowerChanged
         AddHandler SystemEvents.DisplaySettingsChanging, AddressOf DisplaySessionOrPowerChanged
         AddHandler SystemEvents.SessionSwitch, AddressOf DisplaySessionOrPowerChanged
@@ -496,7 +499,7 @@ HandleError:
             Me.ParentForm.BeginInvoke(New RingTimerTick(AddressOf RingTimer_Tick), New Object() {Quarter})
             Exit Sub
         End If
-        If TrayIcon.Icon IsNot Nothing Then Win32.DestroyIcon(TrayIcon.Icon.Handle)
+        Dim oOldIcon As Icon = TrayIcon.Icon
 
         If m_State = "RINGING" Then
             Select Case Quarter
@@ -521,6 +524,8 @@ HandleError:
                     Exit Sub
             End Select
         End If
+
+        If oOldIcon IsNot Nothing AndAlso oOldIcon IsNot TrayIcon.Icon Then Win32.DestroyIcon(oOldIcon.Handle)
 
         Exit Sub
 HandleError:
@@ -898,7 +903,7 @@ HandleError:
                         If i >= m_MaxRecents Then Exit For
                     Next
                     If i = 0 Then
-                        mnuSubItem = mnuItems.Add(UCClientUi.QT("(No items)", False, "", ""), Nothing, New System.EventHandler(AddressOf TrayItem_Click))
+                        mnuSubItem = mnuItems.Add(UCClientUi.QT("(No items)", False, "", ""), Nothing, Nothing)
                         mnuSubItem.Tag = ""
                     End If
 
@@ -1064,7 +1069,7 @@ HandleError:
 
         With tsForwardDest
             .Text = ""
-            .Font = New Font(.Font, FontStyle.Regular)
+            SetForwardFont(FontStyle.Regular)
             .ForeColor = Color.Black
         End With
         Exit Sub
@@ -1076,6 +1081,7 @@ HandleError:
     Private Sub tsForwardDest_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles tsForwardDest.KeyPress
         On Error GoTo HandleError
 
+        If e.KeyChar = ChrW(27) Then tsForwardDest.Text = ""
         If e.KeyChar = vbCr Or e.KeyChar = ChrW(27) Then tsForwardDest_LostFocus(Nothing, Nothing)
 
         Exit Sub
@@ -1094,7 +1100,7 @@ HandleError:
         End If
         With tsForwardDest
             .Text = UCClientUi.QT("(Enter destination)", False, "", "")
-            .Font = New Font(.Font, FontStyle.Italic)
+            SetForwardFont(FontStyle.Italic)
             .ForeColor = Color.Gray
         End With
         mnuTray.Hide()
@@ -1102,6 +1108,15 @@ HandleError:
 HandleError:
         Common.DealError(Err.Description & "  @  TrayMenu.tsForward_LostFocus")
         Resume Next
+    End Sub
+
+    Private m_ForwardDestFont As Font
+
+    Private Sub SetForwardFont(ByVal Style As FontStyle)
+        Dim oOldFont As Font = m_ForwardDestFont
+        m_ForwardDestFont = New Font(tsForwardDest.Font, Style)
+        tsForwardDest.Font = m_ForwardDestFont
+        If oOldFont IsNot Nothing Then oOldFont.Dispose()
     End Sub
 
 End Class
