@@ -129,7 +129,7 @@ SuppressError:
                         If Not (xT.GetInterface("IDeviceContacts", True) Is Nothing) Then
                             If UCase(xT.Name) = "CONTACTSBASE" Then Continue For
                             If Strings.Left(xT.Name, 1) = "_" Then Continue For
-                            If InStr(strExclude, "," & xT.Name & ",") > 0 Then Continue For
+                            If InStr(strExclude, "," & xT.Name & ",", CompareMethod.Text) > 0 Then Continue For
                             scan = scan & xT.Name & ","
                             If Len(strInclude) > 3 AndAlso InStr(strInclude, "," & xT.Name & ",", CompareMethod.Text) = 0 Then Continue For
                             xAvail = CreateNetObjectFrom(str, xT.FullName)
