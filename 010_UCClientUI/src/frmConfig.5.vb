@@ -8,7 +8,6 @@ Partial Public Class frmConfig
         GoTo skipcode
 err_Renamed:
         DealError(Err.Description & " @ frmConfig.LoadConfig")
-        On Error GoTo 0
         Resume Next
 skipcode:
 
@@ -136,6 +135,7 @@ skipcode:
         End If
 
         logEnabled.Checked = IsTrue(m_Config.Value("Machine\Logging\Enabled"))
+        On Error GoTo 0
     End Sub
 
 
