@@ -29,12 +29,12 @@ Partial Public Class frmConfig
             devTest = CreateNetObjectFrom(My.Application.Info.DirectoryPath & "\" & xType.Value("Filename"), xType.Value("Name"))
 
             setAppTestSearch.Enabled = False
-            If devTest Is Nothing Then Exit Sub
+            If devTest Is Nothing Then setAppTestSearch.Enabled = True : Exit Sub
 
             xResult = devTest.Initialize(xConfig)
             setAppTestResult.Text = UCClientUi.QT("Loading", False) & "..."
 
-            xResult = devTest.Load()
+            If xResult.Success Then xResult = devTest.Load()
         End If
         If xResult.Success Then
             Dim xFilter As New dbFilter("Telephone", Trim(setAppTestTel.Text))
@@ -46,6 +46,7 @@ Partial Public Class frmConfig
 
             xResult = devTest.Search("CONTACT", xFilter)
         Else
+            devTest.Unload()
             devTest = Nothing
         End If
 
