@@ -31,7 +31,7 @@ as_if:
         xItem.Value("Result") = ""
         If xAccount Is Nothing Then
             For Each xRow As DataGridViewRow In grdSocial.Rows
-                If xRow.Tag Is Nothing Then Continue For
+                If xRow.Tag Is Nothing OrElse xRow.Index = iRow Then Continue For
                 If UCase(CType(xRow.Tag, dbPacket).Value("Type")) = UCase(xItem.Value("Type")) Then
                     MsgBox(QT("You cannot add more than one account of this type."), MsgBoxStyle.Exclamation, gAppDisplayName)
                     Exit Sub
@@ -156,6 +156,7 @@ as_if:
                     xResult.Packet.Value("ShortName") = "devOSC.device"
                     xResult.Packet.Value("Caption") = ""
                     SetSocRow(iRow, xResult.Packet)
+                    If grdSocial.Rows(iRow).Tag Is Nothing Then grdSocial.Rows.RemoveAt(iRow)
                 End If
             Case "SETSOCEDIT"
                 Dim xDevice As UCClient.Interfaces.IDevice
@@ -183,10 +184,12 @@ outta:
 hell:        : DealError(Err.Description & "  @  frmConfig.DisposeCrmControls")
         Resume Next
 as_if:
-        For Each xControl As Control In pnlCRMOptions.Controls
-            For Each xSubControl As Control In xControl.Controls
-                xSubControl.Dispose()
+        For iControl As Integer = pnlCRMOptions.Controls.Count - 1 To 0 Step -1
+            Dim xControl As Control = pnlCRMOptions.Controls(iControl)
+            For iSub As Integer = xControl.Controls.Count - 1 To 0 Step -1
+                xControl.Controls(iSub).Dispose()
             Next
+            xControl.Dispose()
         Next
         pnlCRMOptions.Controls.Clear()
     End Sub
