@@ -32,6 +32,7 @@ L1:
 
         If Not gfrmMain Is Nothing Then gfrmMain.LogAdd("GetProfiles")
 
+        ReleaseSession()
         m_Session = CreateObject("OutlookModel.rdoSession")
 
         Dim sProfile As String
@@ -58,10 +59,7 @@ L1:
 
         If Not gfrmMain Is Nothing Then gfrmMain.LogAdd("GetStores: " & sProfile)
 
-        If m_Session.LoggedOn = True Then
-            m_Session.Logoff()
-            Runtime.InteropServices.Marshal.ReleaseComObject(m_Session)
-        End If
+        ReleaseSession()
         m_Session = CreateObject("OutlookModel.rdoSession")
         m_Session.Logon(sProfile, , False, True)
 
@@ -131,6 +129,13 @@ L1:
         Return True
     End Function
 
+    Private Sub ReleaseSession()
+        If m_Session Is Nothing Then Exit Sub
+        If m_Session.LoggedOn = True Then m_Session.Logoff()
+        Runtime.InteropServices.Marshal.ReleaseComObject(m_Session)
+        m_Session = Nothing
+    End Sub
+
     Private disposedValue As Boolean = False        ' To detect redundant calls
 
     ' IDisposable
@@ -145,7 +150,7 @@ L1:
             If disposing Then
                 gCount -= 1
                 If Not gfrmMain Is Nothing Then gfrmMain.LogAdd("Config-: " & gCount)
-
+                ReleaseSession()
             End If
         End If
         Me.disposedValue = True
