@@ -351,6 +351,7 @@ L1:
                     End If
                 End If
             End If
+            ReleaseObject(oApt)
         Next
         rsEnt.Sort("DateStart", True)
 
@@ -527,7 +528,7 @@ L1:
                     rd = StringToPacket(GetMessage(oMsg))
                     rsEnt.Append(rd)
                 Else
-                    If sType = "VOICE" Then
+                    If UCase(sType) = "VOICE" Then
                         If InStr(sSubj, "] Message for ", vbTextCompare) Then
                             rd = StringToPacket(GetMessage(oMsg))
                             rsEnt.Append(rd)
@@ -1201,6 +1202,7 @@ L1:
                 If Me.objLastContact Is Nothing Then
                     Me.objLastContact = Me.oMapiSess.GetMessageFromID(sContactId)
                 ElseIf Me.objLastContact.EntryID <> sContactId Then
+                    ReleaseObject(objLastContact)
                     Me.objLastContact = Me.oMapiSess.GetMessageFromID(sContactId)
                 End If
 
@@ -1478,10 +1480,10 @@ L0:     iErr = Err.Number : Resume Next
 L1:
         If Not m_Ready Then Return False
         If Me.oMapiSess Is Nothing OrElse Not Me.oMapiSess.LoggedOn Then
-            Unload()
+            UnloadObjects()
             Load_Async()
         End If
-        Return True
+        Return m_Ready
 
     End Function
     Public Function DoAction(ByVal sAction As String, ByVal sContactId As String) As String
