@@ -52,6 +52,7 @@ skipErr:
                 Me.Profile.Items.Add(instance)
             Next
 
+            .Close()
         End With
         SetComboText(Me.Profile, m_Config.Value("Profile", "(Default)"))
         SetComboText(Me.ContactsFolder, m_Config.Value("ContactsFolder", "(Default)"))
