@@ -32,11 +32,12 @@ L0:
     Public Function Configure(ByVal rd As UCClient.dbPacket) As UCClient.dbResult Implements UCClient.Interfaces.IDevice.Configure
         On Error GoTo L0
 
-        Dim sPage As String = rd.Value("Page")
+        Dim sPage As String = ""
 
         If rd Is Nothing Then
             TempVars = New UCClient.dbPacket
         Else
+            sPage = rd.Value("Page")
             TempVars = rd.Clone()
         End If
         TempVars.Value("Page") = UCase(sPage)
@@ -68,6 +69,7 @@ L0:
         If CheckClient() = False Then Return New UCClient.dbResult("FAILURE", "NOSESSION")
         InitializeBase(Config)
         Return New UCClient.dbResult(m_DeviceSrv.Initialize(Config.OuterXml))
+        Return New UCClient.dbResult("FAILURE")
 
         Exit Function
 L0:
@@ -510,14 +512,24 @@ L0:
 
         On Error GoTo L0
         If CheckClient = False Then
-            m_DeviceSrv = Nothing
-            If InitClient() = False Then Return False
+            If mrSync.WaitOne(1500) = False Then Return False
+            On Error Resume Next
+            If m_DeviceSrv IsNot Nothing Then CheckClient = m_DeviceSrv.IsReady()
+            On Error GoTo L0
+            If CheckClient = False Then
+                m_DeviceSrv = Nothing
+                If InitClient() = False Then
+                    mrSync.Release()
+                    Return False
+                End If
 
-            CheckClient = m_DeviceSrv.IsReady()
-            If CheckClient Then
-                m_DeviceSrv.Initialize(m_Config.OuterXml)
-                m_DeviceSrv.Load()
+                CheckClient = m_DeviceSrv.IsReady()
+                If CheckClient Then
+                    m_DeviceSrv.Initialize(m_Config.OuterXml)
+                    m_DeviceSrv.Load()
+                End If
             End If
+            mrSync.Release()
         End If
 
         Exit Function
