@@ -27,7 +27,7 @@ EndSub:
 
         udp.Send(msg, msg.Length, GetSetting("Machine\DiscoveryAddress", "127.0.0.1"), 21059)
 
-        ThreadPool.QueueUserWorkItem(AddressOf Udp_Async, Nothing)
+        ThreadPool.QueueUserWorkItem(AddressOf Udp_Async, udp)
 
     End Sub
 
@@ -41,7 +41,13 @@ EndSub:
 
         Dim msg As [Byte]()
         Dim ip As System.Net.IPEndPoint = Nothing
-        msg = udp.Receive(ip)
+        Dim client As UdpClient = CType(state, UdpClient)
+        If Not client.Client.Poll(5000000, SelectMode.SelectRead) Then
+            client.Close()
+            Exit Sub
+        End If
+        msg = client.Receive(ip)
+        client.Close()
 
         Dim sMsg As String
         sMsg = System.Text.Encoding.Unicode.GetString(msg)
