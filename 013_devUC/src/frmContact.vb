@@ -200,7 +200,11 @@ Err_Renamed:
                 Me.m_devUC.PostEvent("CONTACTUPDATE", oValues)
             End If
         End If
-        Me.Close()
+        If oResult.Success Then
+            Me.Close()
+        Else
+            MsgBox(m_devUC.QT("Could not save", False, "", ""))
+        End If
 
         Exit Sub
 Err_Renamed:
@@ -215,8 +219,12 @@ Err_Renamed:
             Dim oResult As dbResult
             oResult = m_devUC.m_Session.dbDelete("COMPANY", New dbFilter("Id", Id))
 
-            m_devUC.PostEvent("CONTACTREMOVE", New dbPacket("Packet", "Id=" & Id))
-            Me.Close()
+            If oResult.Success Then
+                m_devUC.PostEvent("CONTACTREMOVE", New dbPacket("Packet", "Id=" & Id))
+                Me.Close()
+            Else
+                MsgBox(m_devUC.QT("Could not delete", False, "", ""))
+            End If
         End If
         Exit Sub
 Err_Renamed:

@@ -79,6 +79,18 @@ Public Class ContactTests
             Assert.True(bAsked)
             Assert.Equal(sId, a.WaitFor("CONTACTREMOVE").Id)
             Assert.False(Company(a, sId).Valid())
+
+            ' A save or a delete that the server fails keeps the form open.
+            a.Contacts.DoAction("ShowContact", "C0C0C0C0-0000-4000-8000-000000000001")
+            oForm = OpenForm("frmContact")
+            a.Session.Close()
+            oYes.Start()
+            CType(Field(oForm, "btnSave"), Button).PerformClick()
+            Assert.False(oForm.IsDisposed)
+            CType(Field(oForm, "btnDelete"), Button).PerformClick()
+            oYes.Stop()
+            Assert.False(oForm.IsDisposed)
+            oForm.Close()
         End Using
     End Sub
 End Class
