@@ -93,6 +93,7 @@ public class Access : ContactsBase
     try
     {
       if (odcDatabase.State == System.Data.ConnectionState.Closed) { odcDatabase.Open(); }
+      if (odrCache != null) { odrCache.Close(); odrCache.Dispose(); }
       odrCache = odc.ExecuteReader();
       mreCaching.Set();
       return new dbResult("SUCCESS", "NOERROR");
@@ -354,11 +355,11 @@ public class Access : ContactsBase
                 break;
             }
           }
-          if (!SQL.ToString().EndsWith(")") && !SQL.ToString().EndsWith(" ("))
-          {
-            SQL.Append(")");
-          }
         }
+      }
+      if (!SQL.ToString().EndsWith(")") && !SQL.ToString().EndsWith(" ("))
+      {
+        SQL.Append(")");
       }
     }
 
@@ -366,6 +367,7 @@ public class Access : ContactsBase
     {
       return new dbResult("FAILURE", "MISSINGPARAMETER", "Nothing to search for");
     }
+    OleDbDataReader odr = null;
 
     try
     {
@@ -379,7 +381,7 @@ public class Access : ContactsBase
       }
       odcSearch.CommandText = SQL.ToString();
       odcSearch.Connection = odcDatabase;
-      OleDbDataReader odr = odcSearch.ExecuteReader();
+      odr = odcSearch.ExecuteReader();
       if (!odr.HasRows) {
         odr.Close();
         odr.Dispose();
@@ -419,6 +421,8 @@ public class Access : ContactsBase
     catch (Exception ex)
     {
       AddLogRow("Query failed. CommandText: '" + SQL.ToString() + "'. Exception: " + ex.Message);
+      if (odr != null) { odr.Close(); }
+      odcSearch.Dispose();
       return new dbResult("FAILURE", "UNDERLYING", ex.Message);
     }
   }
@@ -930,15 +934,17 @@ public class Access : ContactsBase
       }
 
       odc.CommandText = query;
-      OleDbDataReader odr = odc.ExecuteReader(System.Data.CommandBehavior.SingleRow);
-      if (odr.Read())
+      using (OleDbDataReader odr = odc.ExecuteReader(System.Data.CommandBehavior.SingleRow))
       {
-        return new dbResult("SUCCESS", getContactForCache(odr));
-      }
-      else
-      {
-        AddLogRow("GetContactData failed because query returned no rows");
-        return new dbResult("FAILURE", "NODATA", "Contact not found");
+        if (odr.Read())
+        {
+          return new dbResult("SUCCESS", getContactForCache(odr));
+        }
+        else
+        {
+          AddLogRow("GetContactData failed because query returned no rows");
+          return new dbResult("FAILURE", "NODATA", "Contact not found");
+        }
       }
 
     }
@@ -946,6 +952,10 @@ public class Access : ContactsBase
     {
       AddLogRow("GetContactData failed. Exception: " + ex.Message);
       return new dbResult("FAILURE", "UNDERLYING", ex.Message);
+    }
+    finally
+    {
+      if (odc != null) { odc.Dispose(); }
     }
   }
 }
