@@ -295,9 +295,9 @@ namespace addinCRM
 
             if (cMax > 200) { cMax = 200; }
 
-            string who = vars.get_Value("Who", null).ToString().Replace("'", "''");
-            string where = vars.get_Value("Where", null).ToString().Replace("'", "''");
-            string what = vars.get_Value("What", null).ToString().Replace("'", "''");
+            string who = vars.get_Value("Who", null).ToString();
+            string where = vars.get_Value("Where", null).ToString();
+            string what = vars.get_Value("What", null).ToString();
             String tel = "";
             String telMatch = ((string)vars.get_Value("Telephone", "")).ToString();
             for (int i = 0; i < telMatch.Length; i++)
