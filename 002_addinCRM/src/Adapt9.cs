@@ -128,6 +128,11 @@ namespace addinCRM
 
         protected override void load()
         {
+            if (tlbiRec == null)
+            {
+                throw new Exception("Could not create iRecC. Is AdaptNetObjects installed?");
+            }
+
             iRecC = Activator.CreateInstance(tlbiRec);
             iRecC2 = Activator.CreateInstance(tlbiRec);
 
