@@ -20,6 +20,7 @@ namespace addinCRM
         private string cacheEntity = "";
         private cfgMax pageMax;
         private OdbcDataReader odbcCache;
+        private OdbcCommand odbcCacheCommand;
 
         internal enum Entities
         {
@@ -143,6 +144,7 @@ namespace addinCRM
             {
                 AddLogRow("Exception showing contact: " + e.Message);
                 Console.WriteLine(e.Message);
+                return new dbResult("FAILURE", "WRONGSTATE", e.Message);
             }
             return base.errSuccess;
 		}
@@ -258,6 +260,11 @@ namespace addinCRM
                 odbcCache.Dispose();
                 odbcCache = null;
             }
+            if (odbcCacheCommand != null)
+            {
+                odbcCacheCommand.Dispose();
+                odbcCacheCommand = null;
+            }
         }
 
         protected override dbResult cacheRecord()
@@ -286,7 +293,10 @@ namespace addinCRM
                 cacheEntities.SubPackets[0].RemoveFromParent();
         
                 // create the appropriate cursor for the table
+                if (odbcCacheCommand != null)
+                    odbcCacheCommand.Dispose();
                 OdbcCommand odbcGetCommand = odbcConn.CreateCommand();
+                odbcCacheCommand = odbcGetCommand;
                 string sqlStatement = "";
                 string maxType = "";
                 if (m_config.get_Value("DBType", "").ToString() == "MaxODBC")
@@ -694,6 +704,7 @@ namespace addinCRM
                 dbPacket addr = new dbPacket("Email");
                 addr.InnerText = System.Convert.ToString(rec["Email2"]);
                 temp.Append(addr);
+                addr = new dbPacket("Email");
                 addr.InnerText = System.Convert.ToString(rec["Email3"]);
                 temp.Append(addr);
             }
