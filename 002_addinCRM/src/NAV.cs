@@ -29,6 +29,7 @@ namespace addinCRM
             private dbPacket cacheEntities = null;
             private string cacheEntity;
             private OdbcDataReader cacheRecs;
+            private OdbcCommand cacheCmd;
         #endregion
 
 
@@ -382,6 +383,7 @@ namespace addinCRM
                     What = "%" + What + "%";
 
                 OdbcCommand cmd = null;
+                OdbcDataReader rec = null;
 
                 try
                 {
@@ -450,6 +452,8 @@ namespace addinCRM
 
                             tablePart = tablePart.Substring(tablePart.LastIndexOf('$') + 1);
 
+                            if (cmd != null)
+                                cmd.Dispose();
                             cmd = odbcConn.CreateCommand();
 
                             if (Telephone != "")
@@ -506,6 +510,9 @@ namespace addinCRM
                                 sql.Append(") AND ");
                             }
 
+                            if (sql.ToString().EndsWith(" WHERE ") && Where != "")
+                                continue;
+
                             sql = sql.Remove(sql.Length - 5, 5);
 
                             if (Convert.ToInt32(m_config.get_Value("DBType", 0)) != 0) // ACC
@@ -520,7 +527,7 @@ namespace addinCRM
                             LogString("Executing command = '{0}' with {1} parameter(s)...",
                                                 cmd.CommandText, cmd.Parameters.Count);
 
-                            OdbcDataReader rec = cmd.ExecuteReader();
+                            rec = cmd.ExecuteReader();
                             while (rec.Read())
                             {
                                 // test if one of the numbers exactly matches the phone number... 
@@ -556,6 +563,13 @@ namespace addinCRM
                     }
 
                     return new dbResult("FAILURE", "UNDERLYING", e.Message);
+                }
+                finally
+                {
+                    if (rec != null)
+                        rec.Close();
+                    if (cmd != null)
+                        cmd.Dispose();
                 }
 
                 if (entities == null)
@@ -669,6 +683,7 @@ namespace addinCRM
             {
                 LogString("Getting picture {0} from contact {1}...", type, state);
 
+                OdbcCommand cmd = null;
                 try
                 {
                     string table = "";
@@ -703,7 +718,7 @@ namespace addinCRM
 
                     string sql = "SELECT Picture FROM [" + table + "] WHERE No_ = ?";
 
-                    OdbcCommand cmd = new OdbcCommand(sql, odbcConn);
+                    cmd = new OdbcCommand(sql, odbcConn);
                     cmd.Parameters.AddWithValue("?", state.Substring(1));
 
                     object o = cmd.ExecuteScalar();
@@ -725,6 +740,11 @@ namespace addinCRM
                     AddLogRow("Exception getting picture: " + e.Message);
                     return null;
                 }
+                finally
+                {
+                    if (cmd != null)
+                        cmd.Dispose();
+                }
             }
 
             protected override dbResult cacheRecord()
@@ -740,7 +760,10 @@ namespace addinCRM
                     cacheEntity = cacheEntities.SubPackets[0].Name;
                     cacheEntities.SubPackets[0].RemoveFromParent();
 
+                    if (cacheCmd != null)
+                        cacheCmd.Dispose();
                     OdbcCommand cmd = odbcConn.CreateCommand();
+                    cacheCmd = cmd;
                     cmd.CommandText = string.Format("SELECT * FROM [{0}]", getTableName(cacheEntity));
                     cacheRecs = cmd.ExecuteReader();
 
@@ -778,6 +801,11 @@ namespace addinCRM
                     if (!cacheRecs.IsClosed)
                         cacheRecs.Close();
                     cacheRecs = null;
+                }
+                if (cacheCmd != null)
+                {
+                    cacheCmd.Dispose();
+                    cacheCmd = null;
                 }
                 cacheEntity = "";
                 cacheEntities = null;

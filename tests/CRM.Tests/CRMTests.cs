@@ -129,6 +129,9 @@ namespace CRM.Tests
 			r = nav.Search("CONTACT", new dbPacket("Filter", "Who=townsend,MaxRows=5"));
 			Assert.Contains("CT000010", r.Packet.OuterXml);
 			Assert.False(nav.Search("CONTACT", new dbPacket("Filter", "Who=nobody,MaxRows=5")).Success);
+			r = nav.Search("CONTACT", new dbPacket("Filter", "Where=Birmingham,MaxRows=5"));
+			Assert.Contains("Cannon", r.Packet.OuterXml);
+			Assert.DoesNotContain("Saddow", r.Packet.OuterXml);
 			string log = ShowLog(nav, "C10000");
 			for (DateTime end = DateTime.Now.AddSeconds(10); !log.Contains("open") && DateTime.Now < end; System.Threading.Thread.Sleep(200)) log = File.Exists(Environment.GetEnvironmentVariable("CRMINTEROP_LOG")) ? File.ReadAllText(Environment.GetEnvironmentVariable("CRMINTEROP_LOG")) : "";
 			Assert.Contains("open http://127.0.0.1:1/nav/List.aspx?Company=", log);
