@@ -213,12 +213,17 @@ namespace addinCRM
                             }
                             val = "";
                             tag = "";
+                            bTag = true;
                         }
                         else
                         {
                             val += dn[i];
                         }
                     }
+                }
+                if (tag == "CN")
+                {
+                    return val;
                 }
                 return dn;
             }
@@ -308,7 +313,7 @@ namespace addinCRM
             {
                 //late binding
                 Type NotesUIWorkspaceClass = Helper.GetTypeFromProgID("Notes.NotesUIWorkspace");
-                object nuiCur = Activator.CreateInstance(NotesUIWorkspaceClass);
+                object nuiCur = NotesUIWorkspaceClass == null ? null : Activator.CreateInstance(NotesUIWorkspaceClass);
 
                 if (nuiCur == null)
                 {
