@@ -103,6 +103,10 @@ namespace addinCRM
                 }
                 catch
                 {
+                    if (p.HasExited)
+                    {
+                        throw;
+                    }
                     connected = false;
                     System.Threading.Thread.Sleep(1);
                 }
