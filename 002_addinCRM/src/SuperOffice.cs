@@ -345,6 +345,15 @@ namespace addinCRM
                 sqlCmdStr.Append("title LIKE ?)");
                 cmdCommand.Parameters.AddWithValue("?", sWhat);
             }
+
+            if (sWhere != "")
+            {
+                if (sqlCmdStr[sqlCmdStr.Length - 1] == ')') { sqlCmdStr.Append(" AND ("); }
+                sqlCmdStr.Append(String.Format("EXISTS (SELECT 1 FROM {0}.ADDRESS WHERE {0}.ADDRESS.owner_id = {0}.PERSON.person_id AND {0}.ADDRESS.atype_idx>=16384 AND {0}.ADDRESS.city LIKE ?))", m_config.get_Value("Prefix", "crm5").ToString()));
+                cmdCommand.Parameters.AddWithValue("?", sWhere);
+            }
+
+            if (sqlCmdStr[sqlCmdStr.Length - 1] == '(') { sqlCmdStr.Append("1=1)"); }
             OdbcDataReader dtrResults;
             try
             {
@@ -441,6 +450,15 @@ namespace addinCRM
                 sqlCmdStr.Append("department LIKE ?)");
                 cmdCommand.Parameters.AddWithValue("?", sWhat);
             }
+
+            if (sWhere != "")
+            {
+                if (sqlCmdStr[sqlCmdStr.Length - 1] == ')') { sqlCmdStr.Append(" AND ("); }
+                sqlCmdStr.Append(String.Format("EXISTS (SELECT 1 FROM {0}.ADDRESS WHERE {0}.ADDRESS.owner_id = {0}.CONTACT.contact_id AND {0}.ADDRESS.atype_idx<16384 AND {0}.ADDRESS.city LIKE ?))", m_config.get_Value("Prefix", "crm5").ToString()));
+                cmdCommand.Parameters.AddWithValue("?", sWhere);
+            }
+
+            if (sqlCmdStr[sqlCmdStr.Length - 1] == '(') { sqlCmdStr.Append("1=1)"); }
 
             OdbcDataReader dtrResults;
             try
@@ -567,6 +585,8 @@ namespace addinCRM
 
                 cacheNext = null;
                 cacheLastId = 0;
+                if (cacheCmd != null)
+                    cacheCmd.Dispose();
                 if(cacheEntity == "Companies")
                 {
                     OdbcCommand cmdCommand = odbcDatabase.CreateCommand();
@@ -575,6 +595,7 @@ namespace addinCRM
                         "FROM {0}.PHONE LEFT OUTER JOIN {0}.CONTACT " +
                         "ON {0}.phone.owner_id = {0}.contact.contact_id LEFT OUTER JOIN {0}.ADDRESS ON {0}.contact.contact_id = {0}.address.owner_id, {0}.COUNTRY " +
                         "WHERE {0}.CONTACT.country_id={0}.COUNTRY.country_id AND ((ptype_idx < 16384 and ptype_idx<>3) OR ptype_idx is null) and (atype_idx<16384 or atype_idx is null)", m_config.get_Value("Prefix", "crm5").ToString());
+                    cacheCmd = cmdCommand;
                     cacheRecs = cmdCommand.ExecuteReader();
                     if(!cacheRecs.HasRows)
                     {
@@ -594,6 +615,7 @@ namespace addinCRM
                         "ON {0}.phone.owner_id = {0}.person.person_id " +
                         " left OUTER JOIN {0}.ADDRESS ON {0}.person.person_id = {0}.address.owner_id, {0}.COUNTRY " +
                         "WHERE {0}.CONTACT.country_id = {0}.COUNTRY.country_id AND (ptype_idx >= 16384 OR ptype_idx is null) and (atype_idx>=16384 or atype_idx is null)", m_config.get_Value("Prefix", "crm5").ToString());
+                    cacheCmd = cmdCommand;
                     cacheRecs = cmdCommand.ExecuteReader(); 
                     if(!cacheRecs.HasRows)
                     {
@@ -720,6 +742,11 @@ namespace addinCRM
                 cacheRecs.Dispose();
                 cacheRecs = null;
             }
+            if (cacheCmd != null)
+            {
+                cacheCmd.Dispose();
+                cacheCmd = null;
+            }
             cacheEntities = null;
             cacheEntity = null;
             cacheNext = null;
@@ -727,6 +754,7 @@ namespace addinCRM
         }
         dbPacket cacheNext;
         OdbcDataReader cacheRecs;
+        OdbcCommand cacheCmd;
         string cacheEntity;
         dbPacket cacheEntities;
         int cacheLastId;
