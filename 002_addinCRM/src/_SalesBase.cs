@@ -48,14 +48,16 @@ namespace addinCRM
 		//
 		protected override DialogResult configure(ref UCClient.dbPacket cfg)
 		{
-			frmCfgSalesBase dlg = new frmCfgSalesBase();
-			dlg.Config = cfg;
-			DialogResult rc = dlg.ShowDialog();
-			if (rc == System.Windows.Forms.DialogResult.OK)
+			using (frmCfgSalesBase dlg = new frmCfgSalesBase())
 			{
-				cfg = dlg.Config;
+				dlg.Config = cfg;
+				DialogResult rc = dlg.ShowDialog();
+				if (rc == System.Windows.Forms.DialogResult.OK)
+				{
+					cfg = dlg.Config;
+				}
+				return (rc);
 			}
-			return (rc);
 		}
 
 		#endregion
