@@ -115,20 +115,21 @@ namespace addinCRM
 		{
 			try
 			{
-				OdbcConnection conn = new OdbcConnection(BuildConnectionString());
-				
-				conn.Open();
+				using (OdbcConnection conn = new OdbcConnection(BuildConnectionString()))
+				{
+					conn.Open();
 
-				OdbcCommand cmd = conn.CreateCommand();
-				cmd.CommandText = "SELECT Count(*) FROM " + QuoteIdentifier(cbView.Text);
-				Object recordcount = cmd.ExecuteScalar();
+					OdbcCommand cmd = conn.CreateCommand();
+					cmd.CommandText = "SELECT Count(*) FROM " + QuoteIdentifier(cbView.Text);
+					Object recordcount = cmd.ExecuteScalar();
 
-				if (recordcount != null)
-					MessageBox.Show("Test succeeded! " + Convert.ToInt32(recordcount) + " records in view.", "FileMaker Pro", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
-				else
-					MessageBox.Show("Test failed. No records in view.", "FileMaker Pro", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+					if (recordcount != null)
+						MessageBox.Show("Test succeeded! " + Convert.ToInt32(recordcount) + " records in view.", "FileMaker Pro", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+					else
+						MessageBox.Show("Test failed. No records in view.", "FileMaker Pro", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
 
-				conn.Close();
+					conn.Close();
+				}
 			}
 			catch (Exception exp)
 			{
@@ -182,15 +183,17 @@ namespace addinCRM
 			List<String> lsTables = new List<String>();
 			try
 			{
-				OdbcConnection conn = new OdbcConnection(BuildConnectionString());
-				conn.Open();
-
-				DataTable dt = conn.GetSchema(OdbcMetaDataCollectionNames.Tables);
-				foreach (DataRow row in dt.Rows)
+				using (OdbcConnection conn = new OdbcConnection(BuildConnectionString()))
 				{
-					lsTables.Add(row["TABLE_NAME"].ToString());
+					conn.Open();
+
+					DataTable dt = conn.GetSchema(OdbcMetaDataCollectionNames.Tables);
+					foreach (DataRow row in dt.Rows)
+					{
+						lsTables.Add(row["TABLE_NAME"].ToString());
+					}
+					cbView.Items.AddRange(lsTables.ToArray());
 				}
-				cbView.Items.AddRange(lsTables.ToArray());
 			}
 			catch (Exception)
 			{ }
@@ -204,18 +207,21 @@ namespace addinCRM
 
 			try
 			{
-				OdbcConnection cs = new OdbcConnection(BuildConnectionString());
-				cs.Open();
-			
-				cmd = new OdbcCommand("SELECT * FROM " + QuoteIdentifier(cbView.Text), cs);
-				OdbcDataReader odr = cmd.ExecuteReader();
-
-				Filemaker.m_FieldList = new string[odr.FieldCount];
-				Filemaker.m_FieldTypes = new System.Type[odr.FieldCount];
-				for (int i = 0; i < Filemaker.m_FieldList.Length; i++)
+				using (OdbcConnection cs = new OdbcConnection(BuildConnectionString()))
 				{
-					Filemaker.m_FieldList[i] = odr.GetName(i);
-					Filemaker.m_FieldTypes[i] = odr.GetFieldType(i);
+					cs.Open();
+			
+					using (cmd = new OdbcCommand("SELECT * FROM " + QuoteIdentifier(cbView.Text), cs))
+					using (OdbcDataReader odr = cmd.ExecuteReader())
+					{
+						Filemaker.m_FieldList = new string[odr.FieldCount];
+						Filemaker.m_FieldTypes = new System.Type[odr.FieldCount];
+						for (int i = 0; i < Filemaker.m_FieldList.Length; i++)
+						{
+							Filemaker.m_FieldList[i] = odr.GetName(i);
+							Filemaker.m_FieldTypes[i] = odr.GetFieldType(i);
+						}
+					}
 				}
 			}
 			catch (Exception exp)
