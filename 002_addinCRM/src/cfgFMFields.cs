@@ -174,7 +174,7 @@ namespace addinCRM
 				{
 					lp2 = Filemaker.m_FieldList.Length;
 					found = false;
-					switch(dgvFields.Rows[lp].HeaderCell.Value.ToString().ToLower())
+					switch(Convert.ToString(dgvFields.Rows[lp].HeaderCell.Tag).ToLower())
 					{
 						case "id":
 							lp2 = 0;
@@ -406,6 +406,7 @@ namespace addinCRM
 								lp2++;
 							}
 							break;
+						case "street":
 						case "address":
 							lp2 = 0;
 							while(lp2 < Filemaker.m_FieldList.Length)
