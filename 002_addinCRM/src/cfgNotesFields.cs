@@ -326,6 +326,7 @@ namespace addinCRM
                             }
                             break;
 
+                        case "street":
                         case "address":
                             i = 0;
                             for (; i < Notes.m_FieldList.Length; i++)
