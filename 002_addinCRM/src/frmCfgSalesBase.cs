@@ -81,14 +81,15 @@ namespace addinCRM
             try
             {
                 if (Type.GetType("Mono.Runtime") != null) throw new NotSupportedException("OleDb (Jet) is not available here"); // an OleDb object's finalizer would end the program
-                System.Data.OleDb.OleDbConnection oleDb = new System.Data.OleDb.OleDbConnection(string.Format("Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0};Mode=1", tbPath.Text));
-                oleDb.Open();
-                System.Data.OleDb.OleDbCommand oc = new System.Data.OleDb.OleDbCommand("SELECT Count(*) FROM Companies", oleDb);
-                int i = (int)oc.ExecuteScalar();
-                oc.Dispose();
-                oleDb.Close();
-                oleDb.Dispose();
-                MessageBox.Show("Test succeeded!\r\n" + i.ToString() + " companies in selected database", "Integrate SalesBase", MessageBoxButtons.OK, MessageBoxIcon.Information);
+                using (System.Data.OleDb.OleDbConnection oleDb = new System.Data.OleDb.OleDbConnection(string.Format("Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0};Mode=1", tbPath.Text)))
+                {
+                    oleDb.Open();
+                    using (System.Data.OleDb.OleDbCommand oc = new System.Data.OleDb.OleDbCommand("SELECT Count(*) FROM Companies", oleDb))
+                    {
+                        int i = (int)oc.ExecuteScalar();
+                        MessageBox.Show("Test succeeded!\r\n" + i.ToString() + " companies in selected database", "Integrate SalesBase", MessageBoxButtons.OK, MessageBoxIcon.Information);
+                    }
+                }
             }
             catch (Exception k)
             {
