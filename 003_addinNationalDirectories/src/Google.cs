@@ -56,7 +56,16 @@ namespace addinNationalDirectories
 				{
 					WebRequest wr = WebRequest.Create(address);
 					wr.Proxy = WebRequest.DefaultWebProxy;
-					return Image.FromStream(WebRequest.Create(address).GetResponse().GetResponseStream());
+					using (WebResponse wresp = wr.GetResponse())
+					using (Stream rs = wresp.GetResponseStream())
+					{
+						MemoryStream ms = new MemoryStream();
+						byte[] buf = new byte[8192];
+						int n;
+						while ((n = rs.Read(buf, 0, buf.Length)) > 0) ms.Write(buf, 0, n);
+						ms.Position = 0;
+						return Image.FromStream(ms);
+					}
 				}
 				catch
 				{
@@ -306,14 +315,23 @@ namespace addinNationalDirectories
 			HttpWebRequest req = (HttpWebRequest)WebRequest.Create(query);
 			req.Proxy = WebRequest.DefaultWebProxy;
 			HttpWebResponse resp = (HttpWebResponse)req.GetResponse();
-			Encoding enc;
-			if (resp.CharacterSet != "")
-				enc = Encoding.GetEncoding(resp.CharacterSet);
-			else
-				enc = Encoding.Default;
-			TextReader tinput = new StreamReader(resp.GetResponseStream(), enc, true);
-			string output = tinput.ReadToEnd();
-			resp.Close();
+			string output;
+			try
+			{
+				Encoding enc;
+				if (resp.CharacterSet != "")
+					enc = Encoding.GetEncoding(resp.CharacterSet);
+				else
+					enc = Encoding.Default;
+				using (TextReader tinput = new StreamReader(resp.GetResponseStream(), enc, true))
+				{
+					output = tinput.ReadToEnd();
+				}
+			}
+			finally
+			{
+				resp.Close();
+			}
 			output = output.Substring(9);
 
             string[] entities = new string[0];
@@ -446,6 +464,7 @@ namespace addinNationalDirectories
 				bool allBlank = true;
 				foreach (dbPacket ap in p.get_SubPacket("Address\\Business", false).SubPackets)
 				{
+					if (ap.InnerText.Trim() != "") allBlank = false;
 					if (ap.InnerText.IndexOf(where, StringComparison.CurrentCultureIgnoreCase) != -1)
 					{
 						foundWhere = true;

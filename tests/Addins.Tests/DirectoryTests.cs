@@ -81,6 +81,9 @@ namespace Addins.Tests
 			Assert.True(google.DoAction("ShowContact", r.FirstEntity.get_Value("Id", "").ToString()).Success);
 			for (DateTime end = DateTime.Now.AddSeconds(10); !site.Log().Contains("cid=7001") && DateTime.Now < end; ) Thread.Sleep(200);
 			Assert.Contains("www.google.ch/maps/place?cid=7001", site.Log());
+			// a town asked for keeps only the places there
+			Assert.False(Search(google, "Who=Blue Bottle,Where=Bern").Success);
+			Assert.True(Search(google, "Who=Hotel Bellevue,Where=Bern").Success);
 		}
 
 		[Fact]
