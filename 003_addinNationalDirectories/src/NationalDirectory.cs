@@ -99,8 +99,14 @@ namespace addinNationalDirectories
 
                 req = WebRequest.Create(detailsUri);
                 resp = req.GetResponse();
-                d.Load(resp.GetResponseStream(), System.Text.Encoding.Default);
-                resp.Close();
+                try
+                {
+                    d.Load(resp.GetResponseStream(), System.Text.Encoding.Default);
+                }
+                finally
+                {
+                    resp.Close();
+                }
                 parseBE("result", d, ref limit, ref results);
                 if (results != null)
                 {
@@ -134,7 +140,7 @@ namespace addinNationalDirectories
 
             if (Uri.TryCreate(state, UriKind.Absolute, out src))
             {
-                return Image.FromStream(WebRequest.Create(src).GetResponse().GetResponseStream());
+                return Image.FromStream(new MemoryStream(new WebClient().DownloadData(src)));
             }
             return null;
         }
@@ -168,7 +174,8 @@ namespace addinNationalDirectories
             cacheNS.AddNamespace("tel", "http://tel.search.ch/api/spec/result/1.0/");
             doc.LoadXml(xml);
             cacheEntries = doc.SelectNodes("atom:feed/atom:entry", cacheNS);
-            cacheNext = doc.SelectSingleNode("atom:feed/atom:link[@rel='next']", cacheNS).Attributes["href"].Value;
+            XmlNode next = doc.SelectSingleNode("atom:feed/atom:link[@rel='next']", cacheNS);
+            cacheNext = (next == null ? "" : next.Attributes["href"].Value);
             cacheIndex = 0;
         }
 
@@ -208,7 +215,12 @@ namespace addinNationalDirectories
             ns = new XmlNamespaceManager(doc.NameTable);
             ns.AddNamespace("atom", "http://www.w3.org/2005/Atom");
             doc.LoadXml(xml);
-            uri = doc.SelectSingleNode("atom:feed/atom:entry/atom:link[@rel='alternate' and @type='text/html']", ns).Attributes["href"].Value;
+            XmlNode link = doc.SelectSingleNode("atom:feed/atom:entry/atom:link[@rel='alternate' and @type='text/html']", ns);
+            if (link == null || link.Attributes["href"] == null)
+            {
+                return new UCClient.dbResult("FAILURE", "DATAERROR", "No results");
+            }
+            uri = link.Attributes["href"].Value;
             return openWebPage(uri);
         }
         
@@ -247,6 +259,10 @@ namespace addinNationalDirectories
             }
             if (cacheEntries == null || cacheEntries.Count <= cacheIndex)
             {
+                if (cacheNext == "")
+                {
+                    return new UCClient.dbResult("SUCCESS", new UCClient.dbValues("Eof=1"));
+                }
                 WebClient client = new WebClient();
                 XmlDocument doc;
                 string xml = client.DownloadString(cacheNext);
@@ -254,7 +270,8 @@ namespace addinNationalDirectories
                 doc.LoadXml(xml);
                 cacheEntries = doc.SelectNodes("atom:feed/atom:entry", cacheNS);
                 cacheIndex = 0;
-                cacheNext = doc.SelectSingleNode("atom:feed/atom:link[@rel='next']", cacheNS).Attributes["href"].Value;
+                XmlNode next = doc.SelectSingleNode("atom:feed/atom:link[@rel='next']", cacheNS);
+                cacheNext = (next == null ? "" : next.Attributes["href"].Value);
             }
             UCClient.dbPacket retItem = getContactForCacheCH(cacheEntries[cacheIndex], cacheNS);
             cacheIndex++;
@@ -524,8 +541,14 @@ namespace addinNationalDirectories
 
                 req = WebRequest.Create(string.Format("{0}inverse.aspx?qPhone={1}", baseurl, tel));
                 resp = req.GetResponse();
-                d.Load(resp.GetResponseStream(), System.Text.Encoding.Default);
-                resp.Close();
+                try
+                {
+                    d.Load(resp.GetResponseStream(), System.Text.Encoding.Default);
+                }
+                finally
+                {
+                    resp.Close();
+                }
                 parseBE("result", d, ref limit, ref results);
             }
             else
@@ -542,10 +565,16 @@ namespace addinNationalDirectories
                         first = who.Substring(0, who.IndexOf(' '));
                         last = who.Substring(who.IndexOf(' ') + 1);
                     }
-                    req = WebRequest.Create(string.Format("{0}people.aspx?qlastname={1}&qfirstname={2}&qcity={3}", baseurl, last, first, where));
+                    req = WebRequest.Create(string.Format("{0}people.aspx?qlastname={1}&qfirstname={2}&qcity={3}", baseurl, Uri.EscapeDataString(last), Uri.EscapeDataString(first), Uri.EscapeDataString(where)));
                     resp = req.GetResponse();
-                    d.Load(resp.GetResponseStream(), System.Text.Encoding.Default);
-                    resp.Close();
+                    try
+                    {
+                        d.Load(resp.GetResponseStream(), System.Text.Encoding.Default);
+                    }
+                    finally
+                    {
+                        resp.Close();
+                    }
                     parseBE("person", d, ref limit, ref results);
                 }
                 if (limit > 0)
@@ -553,10 +582,16 @@ namespace addinNationalDirectories
                     d = new HtmlDocument();
                     d.OptionReadEncoding = false;
 
-                    req = WebRequest.Create(string.Format("{0}business.aspx?qNace={1}&qLastnameb={2}&qCityb={3}", baseurl, what, who, where));
+                    req = WebRequest.Create(string.Format("{0}business.aspx?qNace={1}&qLastnameb={2}&qCityb={3}", baseurl, Uri.EscapeDataString(what), Uri.EscapeDataString(who), Uri.EscapeDataString(where)));
                     resp = req.GetResponse();
-                    d.Load(resp.GetResponseStream(), System.Text.Encoding.Default);
-                    resp.Close();
+                    try
+                    {
+                        d.Load(resp.GetResponseStream(), System.Text.Encoding.Default);
+                    }
+                    finally
+                    {
+                        resp.Close();
+                    }
                     parseBE("business", d, ref limit, ref results);
                 }
             }
@@ -620,14 +655,14 @@ namespace addinNationalDirectories
                 iLimit = 200;
             }
             client = new WebClient();
-            uri = "http://tel.search.ch/api/?key=" + m_config.get_Value("APIKey", "YOUR_API_KEY") + "&wo=" + sWhere + "&was=";
+            uri = "http://tel.search.ch/api/?key=" + m_config.get_Value("APIKey", "YOUR_API_KEY") + "&wo=" + Uri.EscapeDataString(sWhere) + "&was=";
             if (sTel != "")
             {
                 uri += sTel;
             }
             else
             {
-                uri = uri + sWho + "+" + sWhat;
+                uri = uri + Uri.EscapeDataString(sWho) + "+" + Uri.EscapeDataString(sWhat);
             }
             uri = uri + "&maxnum=" + iLimit;
             xml = client.DownloadString(new Uri(uri));
@@ -867,10 +902,16 @@ namespace addinNationalDirectories
             d = new HtmlDocument();
             d.OptionReadEncoding = true;
             req = WebRequest.Create(string.Format("http://gulasidorna.eniro.se/hitta:{0}+{1}+{2}/{3}",
-                tel, who.Replace(' ', '+'), what.Replace(' ', '+'), where.Replace(' ', '+')));
+                tel, Uri.EscapeDataString(who).Replace("%20", "+"), Uri.EscapeDataString(what).Replace("%20", "+"), Uri.EscapeDataString(where).Replace("%20", "+")));
             resp = req.GetResponse();
-            d.Load(resp.GetResponseStream(), true);
-            resp.Close();
+            try
+            {
+                d.Load(resp.GetResponseStream(), true);
+            }
+            finally
+            {
+                resp.Close();
+            }
             HtmlNode nod = d.DocumentNode.SelectSingleNode("//div[@id='result-list' and @class='company-result']");
             if (nod != null)
             {
