@@ -514,6 +514,11 @@ namespace addinMeldeRo
                         break;
                 }
 
+                if (sqlComm.Parameters.Count == 0 && what != "")//no criteria apply to this entity
+                {
+                    sqlComm.Dispose();
+                    continue;
+                }
                 sqlComm.CommandText = sqlquery;
                 SqlDataReader recs = sqlComm.ExecuteReader();
 
