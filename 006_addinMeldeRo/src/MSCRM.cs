@@ -407,6 +407,10 @@ namespace addinMeldeRo
                 }
                 catch
                 {
+                    if (p.HasExited)
+                    {
+                        throw;
+                    }
                     ready = false;
                     System.Threading.Thread.Sleep(1);
                 }
@@ -1584,6 +1588,10 @@ namespace addinMeldeRo
             string strURL = "";
             if (id == "")
             {
+                if (vars == null)
+                {
+                    vars = new dbPacket();
+                }
                 strURL = string.Format("/Activities/phone/edit.aspx?contactInfo={0}", vars.get_Value("Tel", "???????").ToString());
             }
             else
@@ -3061,6 +3069,24 @@ namespace addinMeldeRo
                 cleanRecTel = this.cleanTel(con.pager);
                 if (fuzzyTel != "" && cleanRecTel.Contains(fuzzyTel))
                     return true;
+                cleanRecTel = this.cleanTel(con.address1_telephone1);
+                if (fuzzyTel != "" && cleanRecTel.Contains(fuzzyTel))
+                    return true;
+                cleanRecTel = this.cleanTel(con.address1_telephone2);
+                if (fuzzyTel != "" && cleanRecTel.Contains(fuzzyTel))
+                    return true;
+                cleanRecTel = this.cleanTel(con.address1_telephone3);
+                if (fuzzyTel != "" && cleanRecTel.Contains(fuzzyTel))
+                    return true;
+                cleanRecTel = this.cleanTel(con.address2_telephone1);
+                if (fuzzyTel != "" && cleanRecTel.Contains(fuzzyTel))
+                    return true;
+                cleanRecTel = this.cleanTel(con.address2_telephone2);
+                if (fuzzyTel != "" && cleanRecTel.Contains(fuzzyTel))
+                    return true;
+                cleanRecTel = this.cleanTel(con.address2_telephone3);
+                if (fuzzyTel != "" && cleanRecTel.Contains(fuzzyTel))
+                    return true;
             }
             if (entityName == CRM3SDK.EntityName.account.ToString())
             {
@@ -3073,6 +3099,24 @@ namespace addinMeldeRo
                 if (fuzzyTel != "" && cleanRecTel.Contains(fuzzyTel))
                     return true;
                 cleanRecTel = this.cleanTel(act.telephone3);
+                if (fuzzyTel != "" && cleanRecTel.Contains(fuzzyTel))
+                    return true;
+                cleanRecTel = this.cleanTel(act.address1_telephone1);
+                if (fuzzyTel != "" && cleanRecTel.Contains(fuzzyTel))
+                    return true;
+                cleanRecTel = this.cleanTel(act.address1_telephone2);
+                if (fuzzyTel != "" && cleanRecTel.Contains(fuzzyTel))
+                    return true;
+                cleanRecTel = this.cleanTel(act.address1_telephone3);
+                if (fuzzyTel != "" && cleanRecTel.Contains(fuzzyTel))
+                    return true;
+                cleanRecTel = this.cleanTel(act.address2_telephone1);
+                if (fuzzyTel != "" && cleanRecTel.Contains(fuzzyTel))
+                    return true;
+                cleanRecTel = this.cleanTel(act.address2_telephone2);
+                if (fuzzyTel != "" && cleanRecTel.Contains(fuzzyTel))
+                    return true;
+                cleanRecTel = this.cleanTel(act.address2_telephone3);
                 if (fuzzyTel != "" && cleanRecTel.Contains(fuzzyTel))
                     return true;
             }
@@ -3268,6 +3312,7 @@ namespace addinMeldeRo
                 option.set_Value("Email", null, con.emailaddress1);
                 option4.InnerText = con.emailaddress2;
                 option.Append(option4);
+                option4 = new dbPacket("Email");
                 option4.InnerText = con.emailaddress3;
                 option.Append(option4);
             }
@@ -3295,6 +3340,7 @@ namespace addinMeldeRo
                 dbPacket option4 = new dbPacket("Email");
                 option4.InnerText = acct.emailaddress2;
                 option.Append(option4);
+                option4 = new dbPacket("Email");
                 option4.InnerText = acct.emailaddress3;
                 option.Append(option4);
             }
@@ -3326,6 +3372,7 @@ namespace addinMeldeRo
                 dbPacket option4 = new dbPacket("Email");
                 option4.InnerText = ld.emailaddress2;
                 option.Append(option4);
+                option4 = new dbPacket("Email");
                 option4.InnerText = ld.emailaddress3;
                 option.Append(option4);
             }
@@ -3348,6 +3395,7 @@ namespace addinMeldeRo
                 dbPacket option4 = new dbPacket("Email");
                 option4.InnerText = usr.mobilealertemail;
                 option.Append(option4);
+                option4 = new dbPacket("Email");
                 option4.InnerText = usr.personalemailaddress;
                 option.Append(option4);
             }
@@ -3388,6 +3436,7 @@ namespace addinMeldeRo
                 dbPacket option4 = new dbPacket("Email");
                 option4.InnerText = con.emailaddress2;
                 option.Append(option4);
+                option4 = new dbPacket("Email");
                 option4.InnerText = con.emailaddress3;
                 option.Append(option4);
             }
@@ -3415,6 +3464,7 @@ namespace addinMeldeRo
                 dbPacket option4 = new dbPacket("Email");
                 option4.InnerText = acct.emailaddress2;
                 option.Append(option4);
+                option4 = new dbPacket("Email");
                 option4.InnerText = acct.emailaddress3;
                 option.Append(option4);
             }
@@ -3446,6 +3496,7 @@ namespace addinMeldeRo
                 dbPacket option4 = new dbPacket("Email");
                 option4.InnerText = ld.emailaddress2;
                 option.Append(option4);
+                option4 = new dbPacket("Email");
                 option4.InnerText = ld.emailaddress3;
                 option.Append(option4);
             }
@@ -3468,6 +3519,7 @@ namespace addinMeldeRo
                 dbPacket option4 = new dbPacket("Email");
                 option4.InnerText = usr.personalemailaddress;
                 option.Append(option4);
+                option4 = new dbPacket("Email");
                 option4.InnerText = usr.mobilealertemail;
                 option.Append(option4);
             }

@@ -104,6 +104,7 @@ namespace Melde.Tests
 
 		[Theory]
 		[InlineData("CRM3", "0161 496 0401", "Helen Ward")]
+		[InlineData("CRM3", "0113 496 0205", "Fabrikam Ltd")]
 		[InlineData("CRM4", "01134960201", "Fabrikam Ltd")]
 		public void AnInboundCallersNumberIsLookedUp(string kind, string tel, string caller)
 		{
