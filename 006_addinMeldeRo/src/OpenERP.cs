@@ -62,7 +62,8 @@ namespace addinMeldeRo
 
                 byte[] ImageBytes = Convert.FromBase64String(xrsSel[strImage].ToString());
                 using (Stream stream = new MemoryStream(ImageBytes))
-                    return Image.FromStream(stream);
+                using (Image img = Image.FromStream(stream))
+                    return new Bitmap(img);
             }
             catch (Exception ex)
             {
