@@ -361,9 +361,15 @@ namespace addinMeldeRo
             HttpWebResponse response = (HttpWebResponse)request.GetResponse();
             XmlDocument xml = new XmlDocument();
             xml.XmlResolver = null;
-            xml.Load(response.GetResponseStream());
-            // Close the response.
-            response.Close();
+            try
+            {
+                xml.Load(response.GetResponseStream());
+            }
+            finally
+            {
+                // Close the response.
+                response.Close();
+            }
 
             return xml;
         }
