@@ -160,6 +160,7 @@ namespace addinMeldeRo
             bool quots = false;
             for (i = 0; i < ret.Length; i++)
             {
+                if (quots && ret[i] == '\\') { i++; continue; };
                 if (ret[i] == '"') { quots = !quots; };
                 if (ret[i] == '[' && !quots) { no++; };
                 if (ret[i] == ']' && !quots) { no--; };
@@ -385,7 +386,10 @@ namespace addinMeldeRo
             {
                 case '"': // string value
                     if (!json.Substring(1).Contains("\"")) { return def; };
-                    json = json.Substring(0, json.IndexOf('"', 1) + 1);
+                    int end = 1;
+                    while (end < json.Length && json[end] != '"') { end += (json[end] == '\\') ? 2 : 1; };
+                    if (end >= json.Length) { return def; };
+                    json = json.Substring(0, end + 1);
                     break;
                 case '{': // object value, we just grab and continue the path
                     string subjson = "";
@@ -417,7 +421,7 @@ namespace addinMeldeRo
             };
 
             if (path.Contains("/")) { return JSONval(json, path.Substring(path.IndexOf('/') + 1), def); };
-            if (json[0] == '"') { return json.Substring(1, json.Length - 2); };
+            if (json[0] == '"') { return JsonConvert.DeserializeObject<string>(json); };
             return json;
         }
         private string sessionId = "";
@@ -493,7 +497,7 @@ namespace addinMeldeRo
                     ret.set_Value("Telephone\\Phone1", null, JSONval(json, "phone", ""));
                     ret.set_Value("Telephone\\Phone2", null, JSONval(json, "otherphone", ""));
                     ret.set_Value("Email", null, JSONval(json, "email1", ""));
-                    ret.set_Value("Email", null, JSONval(json, "email2", ""));
+                    if (JSONval(json, "email1", "") == "") { ret.set_Value("Email", null, JSONval(json, "email2", "")); };
                     ret.set_Value("Notes", null, JSONval(json, "description", ""));
                     ret.set_Value("Address\\Business\\Street", null, JSONval(json, "bill_street", ""));
                     ret.set_Value("Address\\Business\\Town", null, JSONval(json, "bill_city", ""));

@@ -199,6 +199,10 @@ namespace Melde.Tests
 			string[] records = (string[])array.Invoke(vt, new object[] { json, "result" });
 			Assert.Equal(2, records.Length);
 			Assert.Equal("Jean", val.Invoke(vt, new object[] { records[1], "firstname", "" }));
+			// a quote in a value comes escaped, and so do letters beyond ASCII
+			records = (string[])array.Invoke(vt, new object[] { "{\"result\":[{\"vendorname\":\"Fr\\u00e8res \\\"Roux\",\"id\":\"13x9\"},{\"id\":\"13x10\"}]}", "result" });
+			Assert.Equal(2, records.Length);
+			Assert.Equal("Fr\u00e8res \"Roux", val.Invoke(vt, new object[] { records[0], "vendorname", "" }));
 		}
 	}
 }
