@@ -263,7 +263,7 @@ sub_error:
         Dim data As Byte() = System.Text.Encoding.Unicode.GetBytes("<packet><command>FindServer</command></packet>")
 
         udp.Send(data, data.Length, GetSetting("Machine\DiscoveryAddress", "127.0.0.1"), 21059)
-        System.Threading.ThreadPool.QueueUserWorkItem(AddressOf Udp_Async)
+        System.Threading.ThreadPool.QueueUserWorkItem(AddressOf Udp_Async, udp)
 
 sub_exit:
         Exit Sub
@@ -281,12 +281,15 @@ sub_error:
         Dim data As Byte()
         Dim ip As Net.IPEndPoint = Nothing
 
-        data = udp.Receive(ip)
+        Dim client As Net.Sockets.UdpClient = CType(state, Net.Sockets.UdpClient)
+        If Not client.Client.Poll(5000000, Net.Sockets.SelectMode.SelectRead) Then GoTo sub_exit
+        data = client.Receive(ip)
         Dim ret As String = System.Text.Encoding.Unicode.GetString(data)
 
         BeginInvoke(New Udp_Set_Delegate(AddressOf Udp_Set), ip.Address.ToString())
 
 sub_exit:
+        If client IsNot Nothing Then client.Close()
         Exit Sub
 
 sub_error:
