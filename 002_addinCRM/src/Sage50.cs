@@ -228,9 +228,9 @@ namespace addinCRM
             {
                 maxrows = 200;
             }
-            string Who = vars.get_Value("Who", null).ToString().Replace("'", "''");
-            string Where = vars.get_Value("Where", null).ToString().Replace("'", "''");
-            string What = vars.get_Value("What", null).ToString().Replace("'", "''");
+            string Who = vars.get_Value("Who", null).ToString();
+            string Where = vars.get_Value("Where", null).ToString();
+            string What = vars.get_Value("What", null).ToString();
             string tels = "";
             string Telephone = vars.get_Value("Telephone", "").ToString();
             for (int j = 0; j < Telephone.Length; j++)

@@ -316,9 +316,9 @@ namespace addinCRM
                 }
             }
      
-            string Who = vars.get_Value("Who", null).ToString().Replace("'", "''");
-            string Where = vars.get_Value("Where", null).ToString().Replace("'", "''");
-            string What = vars.get_Value("What", null).ToString().Replace("'", "''");
+            string Who = vars.get_Value("Who", null).ToString();
+            string Where = vars.get_Value("Where", null).ToString();
+            string What = vars.get_Value("What", null).ToString();
             if (Who != "")
             {
                 Who = "%" + Who + "%";
