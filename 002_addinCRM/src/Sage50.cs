@@ -21,6 +21,7 @@ namespace addinCRM
 
         private dbPacket cacheEntities;
         OdbcDataReader odbcCache;
+        OdbcCommand odbcCacheCommand;
 
         private dbPacket _configControls;
         protected override dbPacket m_configurationControls
@@ -463,7 +464,10 @@ namespace addinCRM
                 cacheEntity = cacheEntities.SubPackets[0].Name;
                 cacheEntities.SubPackets[0].RemoveFromParent();
 
+                if (odbcCacheCommand != null)
+                    odbcCacheCommand.Dispose();
                 OdbcCommand odc = odbcConn.CreateCommand();
+                odbcCacheCommand = odc;
                 string QueryText = "select ACCOUNT_REF, NAME, ADDRESS_1, ADDRESS_2, ADDRESS_3, ADDRESS_4, ADDRESS_5, CONTACT_NAME, TELEPHONE, TELEPHONE_2, E_MAIL, WEB_ADDRESS,"
                     + " DEL_ADDRESS_1, DEL_ADDRESS_2, DEL_ADDRESS_3, DEL_ADDRESS_4, DEL_ADDRESS_5, DEL_TELEPHONE, DEPT_NAME from ";
                 switch (cacheEntity)
@@ -509,6 +513,11 @@ namespace addinCRM
                 odbcCache.Close();
                 odbcCache.Dispose();
                 odbcCache = null;
+            }
+            if (odbcCacheCommand != null)
+            {
+                odbcCacheCommand.Dispose();
+                odbcCacheCommand = null;
             }
         }
 
