@@ -151,15 +151,15 @@ namespace addinMeldeRo
             }
             else if (searchWho != "")
             {
-                param = "title=" + searchWho;
+                param = "title=" + Uri.EscapeDataString(searchWho);
             }
             else if (searchWhere != "")
             {
-                param = "custom_63=" + searchWhere;
+                param = "custom_63=" + Uri.EscapeDataString(searchWhere);
             }
             else if (searchWhat != "")
             {
-                param = "custom_46=" + searchWhat;
+                param = "custom_46=" + Uri.EscapeDataString(searchWhat);
             }
 
             if (m_config.get_SubPacket("entities", false).HasSubPacket("Individuals"))
@@ -189,7 +189,7 @@ namespace addinMeldeRo
                     //Issue #135 - Batchbook modified their API and rewjected the "title=" search, so for company names, use the name field
                     if (param.StartsWith("title="))
                     {
-                        param = "name=" + searchWho;
+                        param = "name=" + Uri.EscapeDataString(searchWho);
                     }
                     doc = doRequest("/service/companies.xml?" + param);
 
@@ -298,7 +298,13 @@ namespace addinMeldeRo
                     System.Net.WebRequest req = System.Net.WebRequest.Create(uri);
                     req.Proxy = System.Net.WebRequest.DefaultWebProxy;
 
-                    return System.Drawing.Image.FromStream(System.Net.WebRequest.Create(uri).GetResponse().GetResponseStream());
+                    using (System.Net.WebResponse resp = req.GetResponse())
+                    {
+                        System.IO.MemoryStream ms = new System.IO.MemoryStream();
+                        resp.GetResponseStream().CopyTo(ms);
+                        ms.Position = 0;
+                        return System.Drawing.Image.FromStream(ms);
+                    }
                 }
                 catch { }
             }
@@ -389,8 +395,14 @@ namespace addinMeldeRo
             System.Net.HttpWebResponse resp = (System.Net.HttpWebResponse)hwr.GetResponse();
 
             XmlDocument ret = new XmlDocument();
-            ret.Load(resp.GetResponseStream());
-            resp.Close();
+            try
+            {
+                ret.Load(resp.GetResponseStream());
+            }
+            finally
+            {
+                resp.Close();
+            }
 
             return ret;
         }

@@ -33,8 +33,14 @@ namespace addinMeldeRo
             req.Credentials = new NetworkCredential(Helper.DecryptAES(this.m_config.get_Value("EncryptedPassword", "").ToString(), "Highrise"), "");
             HttpWebResponse response = (HttpWebResponse)req.GetResponse();
             XmlDocument result = new XmlDocument();
-            result.Load(response.GetResponseStream());
-            response.Close();
+            try
+            {
+                result.Load(response.GetResponseStream());
+            }
+            finally
+            {
+                response.Close();
+            }
 
             XmlNode nod = result.SelectSingleNode(entity + "/avatar-url");
             if (nod == null || nod.InnerText == "")
@@ -42,7 +48,13 @@ namespace addinMeldeRo
 
             req = (HttpWebRequest)HttpWebRequest.Create(nod.InnerText);
             req.Credentials = new NetworkCredential(Helper.DecryptAES(this.m_config.get_Value("EncryptedPassword", "").ToString(), "Highrise"), "");
-            return Image.FromStream(req.GetResponse().GetResponseStream());
+            using (WebResponse resp = req.GetResponse())
+            {
+                MemoryStream ms = new MemoryStream();
+                resp.GetResponseStream().CopyTo(ms);
+                ms.Position = 0;
+                return Image.FromStream(ms);
+            }
         }
 
 
@@ -111,8 +123,14 @@ namespace addinMeldeRo
                         req.Credentials = new NetworkCredential(Helper.DecryptAES(this.m_config.get_Value("EncryptedPassword", "").ToString(), "Highrise"), "");
                         HttpWebResponse response = (HttpWebResponse)req.GetResponse();
                         cacheRecords = new XmlDocument();
-                        cacheRecords.Load(response.GetResponseStream());
-                        response.Close();
+                        try
+                        {
+                            cacheRecords.Load(response.GetResponseStream());
+                        }
+                        finally
+                        {
+                            response.Close();
+                        }
                         if (cacheRecords.SelectSingleNode(cacheEntity) == null || cacheRecords.SelectSingleNode(cacheEntity).ChildNodes.Count == 0)
                             cacheRecords = null;
                     }
@@ -134,8 +152,14 @@ namespace addinMeldeRo
                         req.Credentials = new NetworkCredential(Helper.DecryptAES(this.m_config.get_Value("EncryptedPassword", "").ToString(), "Highrise"), "");
                         HttpWebResponse response = (HttpWebResponse)req.GetResponse();
                         cacheRecords = new XmlDocument();
-                        cacheRecords.Load(response.GetResponseStream());
-                        response.Close();
+                        try
+                        {
+                            cacheRecords.Load(response.GetResponseStream());
+                        }
+                        finally
+                        {
+                            response.Close();
+                        }
                         if (cacheRecords.SelectSingleNode(cacheEntity) == null || cacheRecords.SelectSingleNode(cacheEntity).ChildNodes.Count == 0)
                             cacheRecords = null;
                     }
@@ -203,11 +227,11 @@ namespace addinMeldeRo
                     if (tel != "")
                         url += string.Format("criteria[phone]={0}&", tel);
                     if (who != "")
-                        url += string.Format("criteria[name]={0}&", who);
+                        url += string.Format("criteria[name]={0}&", Uri.EscapeDataString(who));
                     if (where != "")
-                        url += string.Format("criteria[city]={0}&", where);
+                        url += string.Format("criteria[city]={0}&", Uri.EscapeDataString(where));
                     if (what != "")
-                        url += string.Format("criteria[email]={0}&", what);
+                        url += string.Format("criteria[email]={0}&", Uri.EscapeDataString(what));
                     if (url.EndsWith("?"))
                         continue;
                     
@@ -216,8 +240,14 @@ namespace addinMeldeRo
                     HttpWebResponse response = (HttpWebResponse)request.GetResponse();
                     result2 = new XmlDocument();
                  
-                    result2.Load(response.GetResponseStream());
-                    response.Close();
+                    try
+                    {
+                        result2.Load(response.GetResponseStream());
+                    }
+                    finally
+                    {
+                        response.Close();
+                    }
 
                     root = result2.SelectSingleNode(string.Format("/{0}", packet.Name.ToLower()));
                     if (root == null)
@@ -304,8 +334,14 @@ namespace addinMeldeRo
             req.Credentials = new NetworkCredential(Helper.DecryptAES(this.m_config.get_Value("EncryptedPassword", "").ToString(), "Highrise"), "");
             response = (HttpWebResponse)req.GetResponse();
             XmlDocument result = new XmlDocument();
-            result.Load(response.GetResponseStream());
-            response.Close();
+            try
+            {
+                result.Load(response.GetResponseStream());
+            }
+            finally
+            {
+                response.Close();
+            }
             
             return getContactForCache(result.SelectSingleNode(entity));
         }
