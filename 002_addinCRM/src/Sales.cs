@@ -182,14 +182,16 @@ namespace addinCRM
 
         protected override System.Windows.Forms.DialogResult configure(ref dbPacket cfg)
         {
-            frmCfgSalesBase cfgMain = new frmCfgSalesBase();
-            cfgMain.Config = cfg;
-            DialogResult dr = cfgMain.ShowDialog();
-            if (dr == DialogResult.OK)
+            using (frmCfgSalesBase cfgMain = new frmCfgSalesBase())
             {
-                cfg = cfgMain.Config;
+                cfgMain.Config = cfg;
+                DialogResult dr = cfgMain.ShowDialog();
+                if (dr == DialogResult.OK)
+                {
+                    cfg = cfgMain.Config;
+                }
+                return dr;
             }
-            return dr;
         }
         protected override dbPacket getContactData(string id)
         {
