@@ -186,7 +186,7 @@ namespace addinMeldeRo
             {
                 if (entities == null || entities.SubPackets.Count < maxRows)
                 {
-                    //Issue #135 - Batchbook modified their API and rewjected the "title=" search, so for company names, use the name field
+                    //Batchbook modified their API and rejected the "title=" search, so for company names, use the name field
                     if (param.StartsWith("title="))
                     {
                         param = "name=" + Uri.EscapeDataString(searchWho);
