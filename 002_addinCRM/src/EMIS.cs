@@ -235,7 +235,7 @@ namespace addinCRM
                 int retVal = service.GetMatchedPatient(mTerm, out result);
                 if (result.Error != "")
                     AddLogRow("GetMatchedPatient returned " + result.Error);
-                if (retVal == 0 || (result.Outcome != EM_PACC.Outcomes.GetMatchedPatient.PatientsFound && (int)result.Outcome != 0) || result.MatchedList == "")
+                if (retVal == 0 || (result.Outcome != EM_PACC.Outcomes.GetMatchedPatient.PatientsFound && result.Outcome != EM_PACC.Outcomes.GetMatchedPatient.SomeKindOfUndocumentedSuccess) || result.MatchedList == "")
                     return new dbResult("FAILURE", "DATAERROR", "No results");
 
                 try

@@ -87,12 +87,12 @@ namespace addinCRM
             Helper.WINDOWPLACEMENT place = new Helper.WINDOWPLACEMENT();
             place.length = 44;
             Helper.GetWindowPlacement(process,ref place);
-            if(place.showCmd==2)
+            if(place.showCmd==Helper.SW_SHOWMINIMIZED)
             {
                 const uint WPF_RESTORETOMAXIMIZED = 0x0002u;
                 if( (place.flags & WPF_RESTORETOMAXIMIZED) != 0)
                 {
-                    place.showCmd = 3;
+                    place.showCmd = Helper.SW_MAXIMIZE;
                 }
                 else
                 {

@@ -146,7 +146,7 @@ ErrorHandler:
     hWindow = FindWindow(0, "OfficeServ Softphone 1.3")
 
     If hWindow Then
-      ShowWindow(New IntPtr(hWindow), 0)
+      ShowWindow(New IntPtr(hWindow), SW_HIDE)
       nStep += 1
       If nStep > 10 Then Exit For
     End If
@@ -154,7 +154,7 @@ ErrorHandler:
     Thread.Sleep(500)
   Next 'i
 
-  ShowWindow(New IntPtr(hWindow), 0)
+  ShowWindow(New IntPtr(hWindow), SW_HIDE)
   Exit Sub
 
 ErrorHandler:
@@ -200,7 +200,7 @@ ErrorHandler:
 
     If sState = "HIDE" Then
       SetWindowPos(CInt(hWindow), HWND_TOPMOST, 32767, 32767, 0, 0, SWP_NOSIZE)
-      ShowWindow(New IntPtr(hWindow), 0)
+      ShowWindow(New IntPtr(hWindow), SW_HIDE)
     Else
       rect = Screen.PrimaryScreen.WorkingArea
       SetWindowPos(CInt(hWindow), HWND_TOPMOST, CInt(rect.Width / 2 - 100), _

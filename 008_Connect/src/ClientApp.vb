@@ -145,7 +145,7 @@ DealError:
       End If
 
       If bChangedConfig = True Then
-        gfrmSplash.Invoke(Sub() gTrayMenu.TrayIcon.ShowBalloonTip(5000, gAppDisplayName, QT("Applying new settings"), System.Windows.Forms.ToolTipIcon.Info))
+        gfrmSplash.Invoke(Sub() gTrayMenu.TrayIcon.ShowBalloonTip(BalloonTimeOut, gAppDisplayName, QT("Applying new settings"), System.Windows.Forms.ToolTipIcon.Info))
         gfrmSplash.Invoke(New Action(Of dbPacket)(AddressOf UCClientUI.UCClientUi.Reinitialize), xConfig)
       End If
     End If

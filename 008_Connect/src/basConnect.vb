@@ -199,14 +199,14 @@ ErrorHandler:
                 ' The balloon depends on the User\Recording\UI setting. The suspend below runs
                 ' either way.
                 If IsTrue(xCombinedSettings.Value("User\Recording\UI", Nothing)) Then
-                    gTrayMenu.TrayIcon.ShowBalloonTip(5000, gAppDisplayName, ClientApp.QT("Recording muted", False, "", ""), ToolTipIcon.Info)
+                    gTrayMenu.TrayIcon.ShowBalloonTip(BalloonTimeOut, gAppDisplayName, ClientApp.QT("Recording muted", False, "", ""), ToolTipIcon.Info)
                 End If
 
                 gDevice.RecordSuspend("*")
 
             Case "RECORDRESUME"
                 If IsTrue(xCombinedSettings.Value("User\Recording\UI", Nothing)) Then
-                    gTrayMenu.TrayIcon.ShowBalloonTip(5000, gAppDisplayName, ClientApp.QT("Recording unmuted", False, "", ""), ToolTipIcon.Info)
+                    gTrayMenu.TrayIcon.ShowBalloonTip(BalloonTimeOut, gAppDisplayName, ClientApp.QT("Recording unmuted", False, "", ""), ToolTipIcon.Info)
                 End If
 
                 gDevice.RecordResume("*")
