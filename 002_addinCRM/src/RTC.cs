@@ -72,13 +72,13 @@ namespace addinCRM
 		}
 		protected override UCClient.dbResult find(dbPacket vars)
 		{
-			string			xxx = "", who, where, what;
+			string			digits = "", who, where, what;
 			char			ch;
 			for (int i=0;i<(((string)vars.get_Value("Telephone","")).Length);i++)
 			{
 				ch=((string)vars.get_Value("Telephone","")) [i];
 				if (ch >= '0' && ch <= '9')
-					xxx += ch;
+					digits += ch;
 			}
 
 			who = (string)vars.get_Value ("Who", "");
@@ -88,9 +88,9 @@ namespace addinCRM
 			int max = Convert.ToInt32 (vars.get_Value ("MaxRows", 1));
 			UCClient.dbPacket dbc = null;
 			UCClient.dbPacket dbt = null;
-			if (xxx != "")
+			if (digits != "")
 			{
-				dbt = findByTel (xxx);
+				dbt = findByTel (digits);
 				if (dbt == null)
 				{
 					return new dbResult("FAILURE", "DATAERROR", "No results");
@@ -109,18 +109,18 @@ namespace addinCRM
 					return new dbResult("FAILURE", "MISSINGPARAMETER", "Nothing to search for");
 
 				wsRTC.dSet ds = service.GetContactsFromSearchString (str);
-				foreach (wsRTC.dSet.PhoneSearchRow drando in ds.PhoneSearch)
+				foreach (wsRTC.dSet.PhoneSearchRow row in ds.PhoneSearch)
 				{
 					dbt = new dbPacket("contact");
 
 					dbt.set_Value("Id", null, "#");
-					dbt.set_Value("ContactName", null, (string) drando ["Name"]);
+					dbt.set_Value("ContactName", null, (string) row ["Name"]);
 					dbt.set_Value("CompanyName", null, "");
 					dbt.set_Value("ContactType", null, dbt.get_Value("ContactName", null).ToString() == "" ? "Company" : "Contact");
 			
-					dbt.set_Value("Telephone\\Phone", null, (string)drando["Telephone"]);
-					dbt.set_Value("Email", null, (string)drando["Email"]);
-					dbt.set_Value("Address\\Business\\Town", null, (string)drando["Town"]);
+					dbt.set_Value("Telephone\\Phone", null, (string)row["Telephone"]);
+					dbt.set_Value("Email", null, (string)row["Email"]);
+					dbt.set_Value("Address\\Business\\Town", null, (string)row["Town"]);
 
 					if (dbc == null) dbc = new dbPacket("Entities", "");
 					dbc.SubPackets.Add(dbt);

@@ -2,13 +2,13 @@ Imports UCClient
 
 
 Public Class frmAB
-    Private Sub frmAB_FormClosed(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmAB_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         On Error GoTo ErrorHandler
 
         GoTo Proc_Exit
 
 ErrorHandler:
-        DealError(Err.Description & "  @  frmAB.FormClosed")
+        DealError(Err.Description & "  @  frmAB.FormClosing")
         Resume Next
 
 Proc_Exit:

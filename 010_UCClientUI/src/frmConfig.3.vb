@@ -15,7 +15,7 @@ Partial Public Class frmConfig
     Public Sub ItemClick(ByVal sPage As String, Optional ByVal itm As ctlItem = Nothing)
         On Error GoTo sub_error
 
-        Dim Test As Object = UCase(Mid(sPage, InStr(sPage & ":", ":") + 1))
+        Dim sCrmId As Object = UCase(Mid(sPage, InStr(sPage & ":", ":") + 1))
 
         sPage = UCase(Strings.Left(sPage, InStr(sPage & ":", ":") - 1))
         pnlCRM.Visible = False
@@ -43,7 +43,7 @@ Partial Public Class frmConfig
             Case "RECORDING" : pnl = pnlRecording
             Case "SOCIAL NETWORKING" : pnl = pnlSocial
             Case "EVENTS" : pnl = pnlEvents
-            Case "CRM" : pnl = pnlCRM : setAppEnable.Enabled = False : LoadCrmConfig(Test)
+            Case "CRM" : pnl = pnlCRM : setAppEnable.Enabled = False : LoadCrmConfig(sCrmId)
 
             Case "VERSIONS"
 

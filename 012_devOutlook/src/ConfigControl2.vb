@@ -36,14 +36,14 @@ sh_error:
 
         Profile.Items.Clear()
         Profile.Items.Add(QT("(Default)", False, "", ""))
-        Dim all2 As New UCClient.dbPacket
+        Dim xList As New UCClient.dbPacket
         If CheckClient() Then
-            all2 = StringToPacket(m_DeviceConfig.GetProfiles())
+            xList = StringToPacket(m_DeviceConfig.GetProfiles())
         End If
-        Dim des2 As UCClient.dbPacket
-        For Each des2 In all2.SubPackets
-            des2.ToStringName = "Name"
-            Profile.Items.Add(des2)
+        Dim xItem As UCClient.dbPacket
+        For Each xItem In xList.SubPackets
+            xItem.ToStringName = "Name"
+            Profile.Items.Add(xItem)
         Next
 
         Store.Items.Clear()
@@ -80,14 +80,14 @@ sh_error:
         Store.Items.Add(QT("(Default)", False, "", ""))
 
         If Profile.SelectedIndex <= 0 Then Exit Sub
-        Dim all2 As New UCClient.dbPacket
+        Dim xList As New UCClient.dbPacket
         If CheckClient() Then
-            all2 = StringToPacket(m_DeviceConfig.GetStores(Profile.SelectedItem.ToString))
+            xList = StringToPacket(m_DeviceConfig.GetStores(Profile.SelectedItem.ToString))
         End If
-        Dim des2 As UCClient.dbPacket
-        For Each des2 In all2.SubPackets
-            des2.ToStringName = "Name"
-            Store.Items.Add(des2)
+        Dim xItem As UCClient.dbPacket
+        For Each xItem In xList.SubPackets
+            xItem.ToStringName = "Name"
+            Store.Items.Add(xItem)
         Next
 
         Exit Sub
@@ -105,17 +105,17 @@ sh_error:
         AppointmentsFolder.Items.Add(QT("(None)", False, "", ""))
 
         If Store.SelectedIndex <= 0 Then Exit Sub
-        Dim all2 As New UCClient.dbPacket
+        Dim xList As New UCClient.dbPacket
         If CheckClient() Then
-            all2 = StringToPacket(m_DeviceConfig.GetFolders(Profile.SelectedItem.ToString, Store.SelectedItem.ToString))
+            xList = StringToPacket(m_DeviceConfig.GetFolders(Profile.SelectedItem.ToString, Store.SelectedItem.ToString))
         End If
-        Dim des2 As UCClient.dbPacket
-        For Each des2 In all2.SubPackets
-            des2.ToStringName = "Name"
-            If (IsTrue(des2("Contact"))) Then
-                ContactsFolder.Items.Add(des2)
-            ElseIf IsTrue(des2("Appointment")) Then
-                AppointmentsFolder.Items.Add(des2)
+        Dim xItem As UCClient.dbPacket
+        For Each xItem In xList.SubPackets
+            xItem.ToStringName = "Name"
+            If (IsTrue(xItem("Contact"))) Then
+                ContactsFolder.Items.Add(xItem)
+            ElseIf IsTrue(xItem("Appointment")) Then
+                AppointmentsFolder.Items.Add(xItem)
             End If
 
         Next

@@ -326,7 +326,7 @@ Error_Handler:
     ' These updates are packaged in CONNECTIONxxxx events
     On Error GoTo Error_Handler
     Dim iConnCntr As Integer
-    Dim isALCaS, isALCalD As Boolean
+    Dim bCallerChanged, bCalledChanged As Boolean
     Dim iFirstEmptyConn As Integer
 
     'Keep queued and ringing as caller tel
@@ -408,7 +408,7 @@ Error_Handler:
           Select Case Vars.Value("Call\CallerContact\ClassType").ToString
             Case "CI", "CU" 'organization is used when both caller is internal (not related to phonetel)
             Case Else
-              isALCaS = True
+              bCallerChanged = True
           End Select
         End If
 
@@ -423,7 +423,7 @@ Error_Handler:
               'Ignore the caller (main contact) paramet if caller and called are both internal
               Case "CI", "CU" 'organization is used when both caller is internal (not related to phonetel)
               Case Else
-                isALCalD = True
+                bCalledChanged = True
             End Select
           End If
         End If
@@ -486,7 +486,7 @@ Error_Handler:
 
   Private Sub AddCallActions(ByRef xPacket As UCClient.dbPacket)
     On Error GoTo Error_Handler
-    Dim sAction, sConnId, sState, sExtra, sCallState As String
+    Dim sAction, sConnId, sCode, sExtra, sCallState As String
     Dim sCallAction As String
     Dim xAction As UCClient.dbPacket
     Dim xActions As New UCClient.dbPacket("Actions")
@@ -550,15 +550,15 @@ Error_Handler:
       If Len(sCallAction) = 0 Then Continue For
       xAction = New UCClient.dbPacket("Action")
       If InStr(sCallAction, ",") > 0 Then
-        sState = Mid(sCallAction, InStr(sCallAction, ",") + 1)
+        sCode = Mid(sCallAction, InStr(sCallAction, ",") + 1)
         sCallAction = Left(sCallAction, InStr(sCallAction, ",") - 1)
-        sState = Replace(sState, ")", ",ConnectionId=" & sConnId & sExtra & ")")
+        sCode = Replace(sCode, ")", ",ConnectionId=" & sConnId & sExtra & ")")
       Else
-        sState = Replace(sCallAction, " ", "") & "(" & ",ConnectionId=" & sConnId & sExtra & ")"
+        sCode = Replace(sCallAction, " ", "") & "(" & ",ConnectionId=" & sConnId & sExtra & ")"
       End If
       xAction.Value("Text") = sCallAction
       xAction.Value("Picture") = Proper(sCallAction) & "16"
-      xAction.Value("Action") = sState
+      xAction.Value("Action") = sCode
       xActions.Append(xAction)
     Next
 
