@@ -428,9 +428,9 @@ public class Access : ContactsBase
   }
   private bool testFuzzyTel(OleDbDataReader rdr, string tel) {
     string tel1 = "";
-    for (int ix = 0; ix < Convert.ToString(tel).Length; ix++) // strip out all non number characters
+    for (int ix = 0; ix < tel.Length; ix++) // strip out all non number characters
     {
-      char c = Convert.ToString(tel)[ix];
+      char c = tel[ix];
       if (c >= '0' && c <= '9')
       {
         tel1 += c;

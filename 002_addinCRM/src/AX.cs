@@ -299,7 +299,7 @@ namespace addinCRM
             string where = vars.get_Value("Where", null).ToString();
             string what = vars.get_Value("What", null).ToString();
             String tel = "";
-            String telMatch = ((string)vars.get_Value("Telephone", "")).ToString();
+            String telMatch = (string)vars.get_Value("Telephone", "");
             for (int i = 0; i < telMatch.Length; i++)
             {
                 if (telMatch[i] >= '0' && telMatch[i] <= '9')

@@ -68,7 +68,7 @@ ErrorHandler:
 
   If m_Device Is Nothing = True Then Return False
 
-  Result = m_Session.dbGet("Equipment", New UCClient.dbFilter("Id", CType(m_Device, UCClient.dbPacket)("EquipmentId")), New UCClient.dbFields("IP,ItpIp"))
+  Result = m_Session.dbGet("Equipment", New UCClient.dbFilter("Id", m_Device("EquipmentId")), New UCClient.dbFields("IP,ItpIp"))
 
   sIP = CType(Result.FirstEntity("Ip"), String)
   sIP = CType(Result.FirstEntity("ItpIp", sIP), String)

@@ -109,7 +109,6 @@ ErrorHandler:
             Case "BTNMIN"
                 WindowState = FormWindowState.Minimized
             Case "BTNCLOSE"
-                Dim ME1 As MouseEventArgs = TryCast(e, MouseEventArgs)
                 ' Any value other than HIDE closes the form.
                 Select Case UCase(GetSetting("User\Interface\CloseAction", "CLOSE"))
                     Case "HIDE"

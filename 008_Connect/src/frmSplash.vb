@@ -87,7 +87,7 @@ L1:
 
         ' Show branded form
 
-        UCClientUI.UCClientUi.ShowBrandedForm(Me, CType(libBranding.GetBrandingImage("Splash"), Drawing.Bitmap), False)
+        UCClientUI.UCClientUi.ShowBrandedForm(Me, libBranding.GetBrandingImage("Splash"), False)
 
         ' This replaces the designer's 3000 ms: 500 ms with -nosplash, otherwise 6000 ms before
         ' the splash is hidden.

@@ -178,8 +178,7 @@ Resume Next
             .uCallbackMessage = m_Callback
         End With
 
-        Dim hr As UInteger = 1
-        hr = Win32.SHAppBarMessage(CType(msg, UInteger), ab)
+        Win32.SHAppBarMessage(msg, ab)
         Exit Sub
 
 ER:

@@ -318,9 +318,9 @@ ErrorHandler:
 
 		If Len(m_CurrConnId) = 0 Then Exit Sub
 		If m_Prime Then
-			CType(gDevice, IDeviceTelephony).Hangup(m_CurrConnId)
+			gDevice.Hangup(m_CurrConnId)
 		Else
-			If Len(m_XferConnId) > 0 Then CType(gDevice, IDeviceTelephony).TransferCancel(m_XferConnId, m_CurrConnId)
+			If Len(m_XferConnId) > 0 Then gDevice.TransferCancel(m_XferConnId, m_CurrConnId)
 		End If
 
 		Exit Sub
@@ -334,9 +334,9 @@ ErrorHandler:
 
 		If Len(m_CurrConnId) = 0 Then Exit Sub
 		If m_Prime Then
-			CType(gDevice, IDeviceTelephony).Hold(m_CurrConnId)
+			gDevice.Hold(m_CurrConnId)
 		Else
-			If Len(m_XferConnId) > 0 Then CType(gDevice, IDeviceTelephony).TransferComplete(m_XferConnId, m_CurrConnId)
+			If Len(m_XferConnId) > 0 Then gDevice.TransferComplete(m_XferConnId, m_CurrConnId)
 		End If
 
 		Exit Sub

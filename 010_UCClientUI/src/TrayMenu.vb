@@ -93,7 +93,7 @@ Public Class TrayMenu
                 CType(m_Device, Interfaces.IDeviceTelephony).Feature("SOFTPHONE", "SHOW")
 
             Case "DIALDEVICE"
-                CType(m_Device, IComponent).SetProperty("DialDeviceId", Replace$(sEntityId, ")", ""))
+                m_Device.SetProperty("DialDeviceId", Replace$(sEntityId, ")", ""))
 
             Case "ANSWER"
                 CType(m_Device, IDeviceTelephony).Answer(sConnectionId)
@@ -185,7 +185,7 @@ HandleError:
                     Canvas = Me.CreateGraphics
                     mnuItem.AutoSize = False
                     mnuItem.Width = Canvas.MeasureString(mnuItem.Text, mnuItem.Font, 1000).Width
-                    If Canvas IsNot Nothing Then CType(Canvas, IDisposable).Dispose()
+                    If Canvas IsNot Nothing Then Canvas.Dispose()
                     With CType(mnuItem, ToolStripTextBox)
                         AddHandler .Click, AddressOf mnuMakeCall_Click
                         AddHandler .GotFocus, AddressOf mnuMakeCall_GotFocus
@@ -560,7 +560,7 @@ HandleError:
 
         If Len(TrayIcon.Tag) > 0 Then
             If UCase$(Strings.Left(CType(TrayIcon.Tag, String), 5)) = "DIAL(" Then
-                CType(UCClientUi.gDevice, IDeviceTelephony).MakeCall(Mid$(CType(TrayIcon.Tag, String), 6), "")
+                UCClientUi.gDevice.MakeCall(Mid$(CType(TrayIcon.Tag, String), 6), "")
             Else
                 RaiseAction(CType(TrayIcon.Tag, String), New dbPacket)
             End If

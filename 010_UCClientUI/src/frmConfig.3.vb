@@ -284,7 +284,6 @@ sub_error:
         Dim client As Net.Sockets.UdpClient = CType(state, Net.Sockets.UdpClient)
         If Not client.Client.Poll(5000000, Net.Sockets.SelectMode.SelectRead) Then GoTo sub_exit
         data = client.Receive(ip)
-        Dim ret As String = System.Text.Encoding.Unicode.GetString(data)
 
         BeginInvoke(New Udp_Set_Delegate(AddressOf Udp_Set), ip.Address.ToString())
 

@@ -1148,11 +1148,7 @@ L1:
 L0:     DealError(Err.Description & " @ devOutlook.FixNumber") : Resume Next
 
 L1:
-        Dim sResult As String
-
-        tel = Trim(tel)
-        sResult = tel
-        Return sResult
+        Return Trim(tel)
 
     End Function
     Private Function WordsMatch(ByVal Words As String, ByVal Txts As String) As Boolean

@@ -49,9 +49,6 @@ EndSub:
         msg = client.Receive(ip)
         client.Close()
 
-        Dim sMsg As String
-        sMsg = System.Text.Encoding.Unicode.GetString(msg)
-
         Me.BeginInvoke(New Udp_Set_Delegate(AddressOf Udp_Set), ip.Address.ToString())
 
     End Sub

@@ -199,10 +199,9 @@ Error_Handler:
   Default Public ReadOnly Property ConnectionIndex(ByVal sId As String) As Integer Implements UCClient.Interfaces.IDeviceTelephony.ConnectionIndex
     Get
       On Error GoTo Error_Handler
-      Dim iCntr, iIndex As Integer
+      Dim iCntr As Integer
       Dim oConnection As Connection
       iCntr = 0
-      iIndex = 0
 
       SyncLock Connections.SyncRoot
         For Each oConnection In Connections
@@ -210,8 +209,7 @@ Error_Handler:
           If Len(oConnection.Id) > 0 Then
             iCntr = iCntr + 1
             If oConnection.Id = sId Then
-              iIndex = iCntr
-              Return iIndex
+              Return iCntr
             End If
           End If
         Next oConnection
@@ -968,11 +966,9 @@ Error_Handler:
         xPacket.Append(New UCClient.dbPacket("Input", "L=30||40||-70||20,Label=Number:,Name=Device,Value=" & m_Config.Value("Device")))
         Return xPacket
       Case "LOCALINFORMATION"
-        xCap = New UCClient.dbPacket("LocalInformation")
-        Return xCap
+        Return New UCClient.dbPacket("LocalInformation")
       Case "FEATURES"
-        xCap = New UCClient.dbPacket("Features")
-        Return xCap
+        Return New UCClient.dbPacket("Features")
       Case "LOCATION"
         Return m_Location.Clone("Location")
       Case "CAPABILITIES"

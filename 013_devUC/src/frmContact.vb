@@ -113,11 +113,11 @@ Err_Renamed:
 
         Select Case UCase(sender.name)
             Case "BTNDIAL1"
-                CType(m_devUC, UCClient.Interfaces.IDeviceTelephony).MakeCall(txtPhone1.Text, "")
+                m_devUC.MakeCall(txtPhone1.Text, "")
             Case "BTNDIAL2"
-                CType(m_devUC, UCClient.Interfaces.IDeviceTelephony).MakeCall(txtPhone2.Text, "")
+                m_devUC.MakeCall(txtPhone2.Text, "")
             Case "BTNDIAL3"
-                CType(m_devUC, UCClient.Interfaces.IDeviceTelephony).MakeCall(txtPhone3.Text, "")
+                m_devUC.MakeCall(txtPhone3.Text, "")
         End Select
 
         Exit Sub
