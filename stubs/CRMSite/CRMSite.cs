@@ -193,14 +193,14 @@ namespace CRMSite
 				Match m = Regex.Match(q["searchCondition"] ?? "", @"^\((.*)\|contains\|(.*)\)$");
 				Regex like = new Regex("^" + Regex.Escape(m.Groups[2].Value).Replace(@"\*", ".*") + "$", RegexOptions.IgnoreCase);
 				string field = m.Groups[1].Value == "Lead Name" ? null : m.Groups[1].Value;
-				rows = rows.Where(r => like.IsMatch(field == null ? (V2(r, "First Name") + " " + V2(r, "Last Name")) : V2(r, field))).ToList();
+				rows = rows.Where(r => like.IsMatch(field == null ? (ZohoField(r, "First Name") + " " + ZohoField(r, "Last Name")) : ZohoField(r, field))).ToList();
 			}
 			for (int i = 0; i < rows.Count; i++) rows[i] = new XElement("row", new XAttribute("no", i + 1), rows[i].Elements());
 			Answer(c, 200, "text/xml", answer(new XElement("response", new XAttribute("uri", c.Request.Url.AbsolutePath),
 				rows.Count == 0 ? (object)new XElement("nodata", new XElement("code", "4422")) : new XElement("result", new XElement(module, rows)))));
 		}
 
-		static string V2(XElement row, string field) { XElement f = row.Elements("FL").FirstOrDefault(e => (string)e.Attribute("val") == field); return f == null ? "" : f.Value; }
+		static string ZohoField(XElement row, string field) { XElement f = row.Elements("FL").FirstOrDefault(e => (string)e.Attribute("val") == field); return f == null ? "" : f.Value; }
 
 		static string Json(XElement rec) { return "{" + string.Join(",", rec.Attributes().Select(a => "\"" + a.Name.LocalName + "\":\"" + a.Value + "\"")) + "}"; }
 
