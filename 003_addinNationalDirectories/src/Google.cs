@@ -60,9 +60,7 @@ namespace addinNationalDirectories
 					using (Stream rs = wresp.GetResponseStream())
 					{
 						MemoryStream ms = new MemoryStream();
-						byte[] buf = new byte[8192];
-						int n;
-						while ((n = rs.Read(buf, 0, buf.Length)) > 0) ms.Write(buf, 0, n);
+						rs.CopyTo(ms);
 						ms.Position = 0;
 						return Image.FromStream(ms);
 					}
