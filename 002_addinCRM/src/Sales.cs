@@ -86,6 +86,10 @@ namespace addinCRM
                 while (i < orig.Length)
                 {
                     j = orig.IndexOf("<i=", i);
+                    if (j < 0) break;
+                    sb.Append(orig, i, j - i);
+                    i = j + 3;
+                    j = orig.IndexOf('>', i);
                     switch (orig.Substring(i, j - i))
                     {
                         case "54":
@@ -294,7 +298,7 @@ namespace addinCRM
                 return new dbResult("FAILURE", "DATAERROR", "No record types specified for search");
             }
             string queryText = "select * from ";
-            if (tableNames.Length == 2)
+            if (tableNames.Length == 4)
             {
                 queryText = queryText+ tableNames.Remove(0, 1).ToString();
             }
@@ -358,7 +362,7 @@ namespace addinCRM
                 queryText = queryText.Substring(0, queryText.Length - 4);
             }
 
-            string orderBy = getOrderBy(vars.get_Value("OrderBy", "[S].[Code]").ToString(), tables);
+            string orderBy = getOrderBy(vars.get_Value("OrderBy", tables.Contains("S") ? "[S].[Code]" : "[O].[Code]").ToString(), tables);
             if (orderBy == null)
             {
                 return new dbResult("FAILURE", "DATAERROR", "Invalid sort order");
@@ -395,7 +399,7 @@ namespace addinCRM
                         {
                             re = new dbPacket("Entities", "");
                         }
-                        re.SubPackets.Add(getContact(Convert.ToBoolean(oleReader["Individual"]) ? 'F' : (Convert.ToChar(oleReader["Code"]) == 'O' ? 'O' : 'S'), oleReader));
+                        re.SubPackets.Add(getContact(Convert.ToBoolean(oleReader["Individual"]) ? 'F' : (Convert.ToString(oleReader["Code"]).StartsWith("O") ? 'O' : 'S'), oleReader));
                         countrows++;
                         if (countrows >= maxrows)
                         {
