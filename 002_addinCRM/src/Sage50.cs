@@ -322,7 +322,7 @@ namespace addinCRM
                         }
                      
                         rec1.CommandText = sb.Remove(sb.Length - 5, 5).ToString();
-                        OdbcDataReader rs1 = rec1.ExecuteReader();
+                        using (OdbcDataReader rs1 = rec1.ExecuteReader())
                         while (rs1.Read())
                         {
                             if (testTels(rs1, tels))
@@ -339,6 +339,7 @@ namespace addinCRM
                                 }
                             }
                         }
+                        rec1.Dispose();
                         if (currentrows >= maxrows)
                         {
                             break;
