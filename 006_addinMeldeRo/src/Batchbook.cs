@@ -191,9 +191,9 @@ namespace addinMeldeRo
                     {
                         param = "name=" + Uri.EscapeDataString(searchWho);
                     }
-                    doc = doRequest("/service/companies.xml?" + param);
+                    XmlDocument companiesDoc = doRequest("/service/companies.xml?" + param);
 
-                    foreach (XmlNode rec in doc.SelectNodes("/companies/company"))
+                    foreach (XmlNode rec in companiesDoc.SelectNodes("/companies/company"))
                     {
                         dbPacket c = getContactForCache(rec);
                         if (testTels(searchTel, c))

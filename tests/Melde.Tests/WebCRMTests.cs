@@ -164,6 +164,8 @@ namespace Melde.Tests
 				Assert.True(r.Success, r.ErrorText);
 				Assert.NotEqual("", r.Packet.get_Value("Id", "").ToString());
 				Assert.True(++n <= count, "more records than the site holds");
+				// a caller's lookup between two records leaves the cache's page as it was
+				if (n == 1) Search(device, "Who=Fischer");
 			}
 			Assert.Equal(count, n);
 			Assert.True(device.CacheStop().Success);
