@@ -260,7 +260,7 @@ namespace addinMeldeRo
         {
             string module = id.Substring(0, id.IndexOf(":"));
             string rec_id = id.Substring(id.IndexOf(":") + 1);
-            string[] Fields = new string[0];
+            string[] Fields = getFields(module);
             get_entry_result res = this.sugarService.get_entry(sugarSessionId, module, rec_id, Fields);
             if (res.error.number != "0")
             {
@@ -318,7 +318,8 @@ namespace addinMeldeRo
                 {
                     // Get next 'page'
                     fields = this.getFields(cacheModule);
-                    cacheEntries = this.sugarService.get_entry_list(sugarSessionId, cacheModule, "", "", cacheEntries.next_offset, fields, 0, 0);
+                    int nextOffset = cacheEntries.next_offset;
+                    cacheEntries = this.sugarService.get_entry_list(sugarSessionId, cacheModule, "", "", nextOffset, fields, 0, 0);
                     if (cacheEntries.error.number == "10")
                     {
                         // Seems like the session timed out.
@@ -327,7 +328,7 @@ namespace addinMeldeRo
                         sugarSessionId = logres.id;
                         if (sugarSessionId != "")
                         {
-                            cacheEntries = this.sugarService.get_entry_list(sugarSessionId, cacheModule, "", "", cacheEntries.next_offset, fields, 0, 0);
+                            cacheEntries = this.sugarService.get_entry_list(sugarSessionId, cacheModule, "", "", nextOffset, fields, 0, 0);
                         }
                         else
                         {
