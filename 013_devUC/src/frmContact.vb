@@ -331,6 +331,7 @@ Err_Renamed:
         Dim bGridRec As Boolean
         Dim dtGroupDate As Date
         Dim oCellStyle As DataGridViewCellStyle
+        Dim oTranslate As Translation = If(m_devUC.m_Translate, New Translation())
         dtGroupDate = #1/1/1999#
 
         oCellStyle = New DataGridViewCellStyle(grdCalls.DefaultCellStyle)
@@ -348,7 +349,7 @@ Err_Renamed:
             dbStart = CDate(oPacket.Value("Start", "00:00:00"))
 
             If dtGroupDate <> dbStart.Date Then
-                sTitle = m_devUC.m_Translate.TranslateDateTime(dbStart, True)
+                sTitle = oTranslate.TranslateDateTime(dbStart, True)
                 nRow = grdCalls.Rows.Add(My.Resources.TreeOpen, My.Resources.Blank1, sTitle)
                 grdCalls.Rows(nRow).Height = nWidthA
                 grdCalls.Rows(nRow).DefaultCellStyle = oCellStyle
@@ -376,20 +377,20 @@ Err_Renamed:
                     sDirectionKey = IIf(bMissed, "No ans", "Int")
             End Select
             nRow = 0
-            sDirection = m_devUC.m_Translate.Translate(sDirectionKey)
+            sDirection = oTranslate.Translate(sDirectionKey)
             nDuration = Val(oPacket.Value("DurationTotal"))
             nDurationTotal = Val(oPacket.Value("CallHistory\DurationTotal"))
             If ((nDurationTotal > 0) AndAlso (nDurationTotal <> nDuration)) Then
-                sDuration = m_devUC.m_Translate.TranslateDuration(nDuration, 1, True) + " (" + m_devUC.m_Translate.TranslateDuration(nDurationTotal, 1, True) + ")"
+                sDuration = oTranslate.TranslateDuration(nDuration, 1, True) + " (" + oTranslate.TranslateDuration(nDurationTotal, 1, True) + ")"
             Else
-                sDuration = m_devUC.m_Translate.TranslateDuration(nDuration, 2, True)
+                sDuration = oTranslate.TranslateDuration(nDuration, 2, True)
             End If
 
             oPacket.Value("DialTel") = oPacket.Value("CallHistory\" + sCaller + "Tel")
             oPacket.Value("DialName") = oPacket.Value(sCaller + "Contact\Name")
             oPacket.Value("DialClassType") = oPacket.Value(sCaller + "Contact\ClassType", "CK")
             bmpDir = My.Resources.ResourceManager.GetObject("Direction" + Replace(sDirectionKey, " ", ""))
-            nRow = grdCalls.Rows.Add(bmpDir, IIf(bShowRec, My.Resources.Recording, My.Resources.Blank1), NiceDateTime(dbStart.TimeOfDay, False), oPacket.Value("CallHistory\CallerTel") & "  " & oPacket.Value("CallerContact\Name"), oPacket.Value("CallHistory\CalledTel") & "  " & oPacket.Value("CalledContact\Name"), sDirection, m_devUC.m_Translate.TranslateDuration(Val(oPacket.Value("CallHistory\DurationTotal", oPacket.Value("DurationTotal"))), 2, True))
+            nRow = grdCalls.Rows.Add(bmpDir, IIf(bShowRec, My.Resources.Recording, My.Resources.Blank1), NiceDateTime(dbStart.TimeOfDay, False), oPacket.Value("CallHistory\CallerTel") & "  " & oPacket.Value("CallerContact\Name"), oPacket.Value("CallHistory\CalledTel") & "  " & oPacket.Value("CalledContact\Name"), sDirection, oTranslate.TranslateDuration(Val(oPacket.Value("CallHistory\DurationTotal", oPacket.Value("DurationTotal"))), 2, True))
             If nRow <> 0 Then
                 oPacket.Value("CallId") = oPacket.Value("CallHistoryId")
                 oPacket.Value("ContactId") = oPacket.Value(sCaller + "Contact\Id")

@@ -41,8 +41,18 @@ Public Class ContactTests
     <Fact()>
     Public Sub ContactForm_CreateShowChangeDelete()
         Using a As New UCDevice(m_Server.Server, "201")
-            Assert.True(a.Contacts.DoAction("CreateContact", "", New dbPacket("Values", "Tel=0118 496 0000")).Success)
+            ' The call history tab lists the number's calls under their day, with no translation too.
+            a.Device.SetProperty("Translation", Nothing)
+            Assert.True(a.Contacts.DoAction("CreateContact", "", New dbPacket("Values", "Tel=01632 960123")).Success)
             Dim oForm As Form = OpenForm("frmContact")
+            CType(Field(oForm, "Tabs"), TabControl).SelectedIndex = 1
+            Dim oCalls As DataGridView = CType(Field(oForm, "grdCalls"), DataGridView)
+            Assert.Equal("Missed", CStr(oCalls.Rows(1).Cells(5).Value))
+            Assert.NotEqual("", CStr(oCalls.Rows(0).Cells(2).Value))
+            oForm.Close()
+
+            Assert.True(a.Contacts.DoAction("CreateContact", "", New dbPacket("Values", "Tel=0118 496 0000")).Success)
+            oForm = OpenForm("frmContact")
             Assert.Equal("0118 496 0000", Field(oForm, "txtPhone1").Text)
             Field(oForm, "txtName").Text = "Eve Green"
             Field(oForm, "txtCompany").Text = "Green Gardens"
